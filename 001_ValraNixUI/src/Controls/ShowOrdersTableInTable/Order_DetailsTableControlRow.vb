@@ -1,0 +1,33 @@
+#Region "Imports statements"
+
+Option Strict On
+Imports Microsoft.VisualBasic
+Imports BaseClasses.Web.UI.WebControls
+Imports System
+Imports System.Web
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports BaseClasses.Data
+Imports BaseClasses
+
+Imports ValraNix.Business
+Imports ValraNix.Data
+
+#End Region
+
+  
+Namespace Controls.ShowOrdersTableInTable
+  
+Public Class Order_DetailsTableControlRow
+        Inherits BaseOrder_DetailsTableControlRow
+        ' The BaseOrder_DetailsTableControlRow implements code for a ROW within the
+        ' the Order_DetailsTableControl table.  The BaseOrder_DetailsTableControlRow implements the DataBind and SaveData methods.  
+        ' The loading of data is actually performed by the LoadData method in the base class of Order_DetailsTableControl.
+
+        ' This is the ideal place to add your code customizations.  For example, you can override the DataBind, 
+        ' SaveData or LoadData methods.
+
+  
+End Class
+
+End Namespace

@@ -1,0 +1,5 @@
+Imports System.Web.UI.WebControls
+
+Partial Public Class EmailHeader
+  
+End Class
