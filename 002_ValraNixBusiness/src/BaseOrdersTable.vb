@@ -439,7 +439,7 @@ Public Class BaseOrdersTable
 	''' Creates a strongly typed OrdersRecord object for the record identified by
 	''' the primary key value provided.
 	''' </summary>
-	Public Shared Function GetRecord(where As String) As OrdersRecord
+	Public Shared Overloads Function GetRecord(where As String) As OrdersRecord
 		' The typed Nothing selects the GetRecord(String, OrderBy) overload instead of
 		' GetRecord(String, Boolean).
 		Dim orderBy As OrderBy = Nothing
@@ -450,7 +450,7 @@ Public Class BaseOrdersTable
 	''' Creates a strongly typed OrdersRecord object for the record identified by
 	''' the primary key value provided.
 	''' </summary>
-	Public Shared Function GetRecord(where As String, orderBy As OrderBy) As OrdersRecord
+	Public Shared Overloads Function GetRecord(where As String, orderBy As OrderBy) As OrdersRecord
 		Dim whereFilter As SqlFilter = Nothing
 		If where IsNot Nothing AndAlso where.Trim() <> "" Then
 			whereFilter = New SqlFilter(where)

@@ -1,0 +1,4 @@
+Namespace BaseClasses
+    Public Interface ISingleton
+    End Interface
+End Namespace
