@@ -13,7 +13,7 @@ Partial Public Class PaginationShort
      Global.System.ComponentModel.Category("Behavior"), Global.System.ComponentModel.Bindable(True), _
      Global.System.ComponentModel.DefaultValue(""), _
      Global.System.ComponentModel.NotifyParentProperty(True)> _
-    Public ReadOnly Property CurrentPage() As Global.System.Web.UI.WebControls.TextBox
+    Public ReadOnly Property CurrentPage() As Global.System.Web.UI.WebControls.TextBox Implements IPaginationShort.CurrentPage
         Get
             Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "_CurrentPage"), Global.System.Web.UI.WebControls.TextBox)
         End Get
@@ -30,7 +30,7 @@ Partial Public Class PaginationShort
      Global.System.ComponentModel.Category("Behavior"), Global.System.ComponentModel.Bindable(True), _
      Global.System.ComponentModel.DefaultValue(""), _
      Global.System.ComponentModel.NotifyParentProperty(True)> _
-    Public ReadOnly Property FirstPage() As Global.System.Web.UI.WebControls.ImageButton
+    Public ReadOnly Property FirstPage() As Global.System.Web.UI.WebControls.ImageButton Implements IPaginationShort.FirstPage
         Get
             Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "_FirstPage"), Global.System.Web.UI.WebControls.ImageButton)
         End Get
@@ -47,7 +47,7 @@ Partial Public Class PaginationShort
      Global.System.ComponentModel.Category("Behavior"), Global.System.ComponentModel.Bindable(True), _
      Global.System.ComponentModel.DefaultValue(""), _
      Global.System.ComponentModel.NotifyParentProperty(True)> _
-    Public ReadOnly Property LastPage() As Global.System.Web.UI.WebControls.ImageButton
+    Public ReadOnly Property LastPage() As Global.System.Web.UI.WebControls.ImageButton Implements IPaginationShort.LastPage
         Get
             Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "_LastPage"), Global.System.Web.UI.WebControls.ImageButton)
         End Get
@@ -64,7 +64,7 @@ Partial Public Class PaginationShort
      Global.System.ComponentModel.Category("Behavior"), Global.System.ComponentModel.Bindable(True), _
      Global.System.ComponentModel.DefaultValue(""), _
      Global.System.ComponentModel.NotifyParentProperty(True)> _
-    Public ReadOnly Property NextPage() As Global.System.Web.UI.WebControls.ImageButton
+    Public ReadOnly Property NextPage() As Global.System.Web.UI.WebControls.ImageButton Implements IPaginationShort.NextPage
         Get
             Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "_NextPage"), Global.System.Web.UI.WebControls.ImageButton)
         End Get
@@ -81,7 +81,7 @@ Partial Public Class PaginationShort
      Global.System.ComponentModel.Category("Behavior"), Global.System.ComponentModel.Bindable(True), _
      Global.System.ComponentModel.DefaultValue(""), _
      Global.System.ComponentModel.NotifyParentProperty(True)> _
-    Public ReadOnly Property PageSizeButton() As Global.System.Web.UI.WebControls.LinkButton
+    Public ReadOnly Property PageSizeButton() As Global.System.Web.UI.WebControls.LinkButton Implements IPaginationShort.PageSizeButton
         Get
             Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "_PageSizeButton"), Global.System.Web.UI.WebControls.LinkButton)
         End Get
@@ -117,7 +117,7 @@ Partial Public Class PaginationShort
      Global.System.ComponentModel.Category("Behavior"), Global.System.ComponentModel.Bindable(True), _
      Global.System.ComponentModel.DefaultValue(""), _
      Global.System.ComponentModel.NotifyParentProperty(True)> _
-    Public ReadOnly Property PreviousPage() As Global.System.Web.UI.WebControls.ImageButton
+    Public ReadOnly Property PreviousPage() As Global.System.Web.UI.WebControls.ImageButton Implements IPaginationShort.PreviousPage
         Get
             Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "_PreviousPage"), Global.System.Web.UI.WebControls.ImageButton)
         End Get
@@ -134,7 +134,7 @@ Partial Public Class PaginationShort
      Global.System.ComponentModel.Category("Behavior"), Global.System.ComponentModel.Bindable(True), _
      Global.System.ComponentModel.DefaultValue(""), _
      Global.System.ComponentModel.NotifyParentProperty(True)> _
-    Public ReadOnly Property TotalPages() As Global.System.Web.UI.WebControls.Label
+    Public ReadOnly Property TotalPages() As Global.System.Web.UI.WebControls.Label Implements IPaginationShort.TotalPages
         Get
             Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "_TotalPages"), Global.System.Web.UI.WebControls.Label)
         End Get

@@ -105,7 +105,7 @@ Partial Public Class PaginationShort
         End Sub ' LoadData
 
         Private Function EvaluateFormula_Base(ByVal formula As String, ByVal dataSourceForEvaluate As BaseClasses.Data.BaseRecord) As String
-            Dim formulaEvaluator As New BaseClasses.Utils.FormulaEvaluator()
+            Dim formulaEvaluator As New FormulaEvaluator()
             Dim exp As Object
             Dim value As String
             

@@ -88,7 +88,7 @@ Public Class ShowCustomersTable
 
     Public WithEvents CustomersImportButton As System.Web.UI.WebControls.ImageButton
 
-    Public WithEvents CustomersPagination As Global.ValraNix.Pagination
+    Public WithEvents CustomersPagination As Global.ValraNix.UI.Pagination
 
     Public WithEvents CustomersPDFButton As System.Web.UI.WebControls.ImageButton
 
@@ -98,7 +98,7 @@ Public Class ShowCustomersTable
 
     Public WithEvents CustomersSearch As System.Web.UI.WebControls.TextBox
 
-    Public WithEvents CustomersSearchButton As Global.ValraNix.ThemeButton
+    Public WithEvents CustomersSearchButton As Global.ValraNix.UI.ThemeButton
 
     Public WithEvents CustomersTableControl As Global.ValraNix.UI.Controls.ShowCustomersTable.CustomersTableControl
 

@@ -1,0 +1,1 @@
+<%@ Application Inherits="ValraNix.Global" Language="C#" %>

@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="ValraNix.UI.Menu_Item_HighlightedVertical" %>
+<asp:LinkButton ID="_Button" runat="server" CssClass="menu_item_highlightedvertical" />

@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="ValraNix.UI.ThemeButton" %>
+<asp:LinkButton ID="_Button" runat="server" CssClass="button" />

@@ -1,0 +1,31 @@
+#!/bin/sh
+# Builds ValraNix, makes the database if it is missing, starts fastcgi-mono-server4 and nginx on
+# 127.0.0.1:${PORT:-8080}. Stop with scripts/stop.sh (same PORT).
+set -e
+ROOT=$(cd "$(dirname "$0")/.." && pwd)
+PORT=${PORT:-8080}
+RUN=$ROOT/run
+WEB=$ROOT/001_ValraNixUI/src
+cd "$ROOT"
+if [ -z "$NO_BUILD" ]; then dotnet build ValraNix.sln -nologo -v q; fi
+mkdir -p "$WEB/App_Data" "$RUN/tmp-$PORT"
+if [ ! -s "$WEB/App_Data/ValraNix.db" ]; then
+  rm -f "$WEB/App_Data/ValraNix.db"
+  sqlite3 "$WEB/App_Data/ValraNix.db" < database/ValraNix.sql
+fi
+"$ROOT/scripts/stop.sh" >/dev/null 2>&1 || true
+SOCK=$RUN/mono-$PORT.sock
+rm -f "$SOCK"
+MONO_IOMAP=all nohup fastcgi-mono-server4 --applications=/:"$WEB" --socket=unix:"$SOCK" \
+  --logfile="$RUN/mono-$PORT.log" --loglevels=Standard >"$RUN/mono-$PORT.out" 2>&1 &
+echo $! > "$RUN/mono-$PORT.pid"
+sed -e "s|@PORT@|$PORT|g" -e "s|@RUN@|$RUN|g" -e "s|@WEBROOT@|$WEB|g" \
+  "$ROOT/scripts/nginx.conf.in" > "$RUN/nginx-$PORT.conf"
+i=0
+while [ ! -S "$SOCK" ]; do
+  i=$((i+1)); [ $i -le 100 ] || { echo "fastcgi-mono-server4 did not start; see $RUN/mono-$PORT.out" >&2; exit 1; }
+  sleep 0.2
+done
+chmod 666 "$SOCK"
+nginx -p "$RUN" -c "$RUN/nginx-$PORT.conf" -e "$RUN/nginx-$PORT-error.log"
+echo "ValraNix is running: http://127.0.0.1:$PORT/"

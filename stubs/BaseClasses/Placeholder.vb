@@ -1,4 +1,0 @@
-Namespace BaseClasses
-    Public Interface ISingleton
-    End Interface
-End Namespace
