@@ -5,7 +5,7 @@ Namespace Global.ValraNix.Data
         Public Shared Function GetXMLString() As String
             Return _
 <TableDefinition Name="Order_Details" ConnectionName="DatabaseValraNix">
-    <Column Name="OrderID" Type="Number" PrimaryKey="true" Nullable="false" FKTable="Orders" FKColumn="OrderID" FKDisplay="OrderID" DisplayName="Order ID"/>
+    <Column Name="OrderID" Type="Number" PrimaryKey="true" Nullable="false" FKTable="Orders" FKColumn="OrderID" DisplayName="Order ID"/>
     <Column Name="ProductID" Type="Number" PrimaryKey="true" Nullable="false" FKTable="Products" FKColumn="ProductID" FKDisplay="ProductName" DisplayName="Product"/>
     <Column Name="UnitPrice" Type="Currency" Nullable="false" Default="0" Format="C" DisplayName="Unit Price"/>
     <Column Name="Quantity" Type="Number" Nullable="false" Default="1"/>
