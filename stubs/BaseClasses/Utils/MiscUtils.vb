@@ -138,16 +138,10 @@ Namespace BaseClasses.Utils
             End Using
         End Function
 
-        ' Text of one field: table by assembly-qualified class name, record by its ID (KeyValue text or XML), column by any name.
+        ' Text of one field: table by assembly-qualified class name, record by its ID (KeyValue text or XML form), column by any name.
         Public Function GetFieldData(tableName As String, recordId As String, columnName As String) As String
             Dim table As PrimaryKeyTable = CType(BaseTable.CreateInstance(tableName), PrimaryKeyTable)
-            Dim rec As PrimaryKeyRecord
-            If KeyValue.IsXmlKey(recordId) Then
-                rec = CType(table.GetRecordData(KeyValue.XmlToKey(recordId), False), PrimaryKeyRecord)
-            Else
-                rec = CType(table.GetRecordData(recordId, False), PrimaryKeyRecord)
-            End If
-            If rec Is Nothing Then Return ""
+            Dim rec As PrimaryKeyRecord = CType(table.GetRecordData(recordId, False), PrimaryKeyRecord)
             Return rec.Format(table.TableDefinition.ColumnList.GetByAnyName(columnName))
         End Function
     End Module
