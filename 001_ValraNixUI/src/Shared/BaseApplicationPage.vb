@@ -28,20 +28,13 @@ Public Class BaseApplicationPage
         End Get
     End Property
 
-    ' The form's encoding: multipart when the page has a file upload box.
+    ' The form's encoding: multipart, which carries file uploads and plain fields alike. (Searching the tree for upload
+    ' boxes at Init would make the repeaters build their rows before their view state is loaded.)
     Public ReadOnly Property Enctype As String
         Get
-            Return If(HasFileInput(Me), "multipart/form-data", "")
+            Return "multipart/form-data"
         End Get
     End Property
-
-    Private Shared Function HasFileInput(ctl As Control) As Boolean
-        If TypeOf ctl Is FileUpload OrElse TypeOf ctl Is HtmlControls.HtmlInputFile Then Return True
-        For Each c As Control In ctl.Controls
-            If HasFileInput(c) Then Return True
-        Next
-        Return False
-    End Function
 
     ' Each rendered form carries a new ticket; a posted ticket that the session has already seen is a refresh.
     Protected Overrides Sub OnPreLoad(e As EventArgs)
@@ -148,7 +141,7 @@ Public Class BaseApplicationPage
         ClientScript.RegisterHiddenField("__LASTFOCUS", "")
         For Each c As Control In ctl.Controls
             Dim w As WebControl = TryCast(c, WebControl)
-            If w IsNot Nothing AndAlso IsControlEditable(w, True) AndAlso w.Attributes("onfocus") Is Nothing Then
+            If w IsNot Nothing AndAlso IsControlEditable(w, False) AndAlso w.Attributes("onfocus") Is Nothing Then
                 w.Attributes("onfocus") = "var f=document.getElementById('__LASTFOCUS');if(f)f.value=this.id;"
             End If
             If c.HasControls() Then LoadFocusScripts(c)

@@ -1,0 +1,38 @@
+' Stand-in for the generated code's runtime library (BaseClasses): encryption of the names and keys that URLs and page
+' method arguments carry (Page.Encrypt; GetFieldData and the pages that read them decrypt). AES with a key made from
+' the appSetting "URLEncryptionKey" (default "ValraNix"); URL-safe base64. The same text always encrypts the same way.
+Imports System.Configuration
+Imports System.Security.Cryptography
+Imports System.Text
+
+Namespace BaseClasses.Utils
+    Public Class CryptoUtils
+        Private Shared Function NewAes() As Aes
+            Dim key() As Byte
+            Using sha As SHA256 = SHA256.Create()
+                key = sha.ComputeHash(Encoding.UTF8.GetBytes(If(ConfigurationManager.AppSettings("URLEncryptionKey"), "ValraNix")))
+            End Using
+            Dim a As Aes = Aes.Create()
+            a.Key = key
+            a.IV = key.Take(16).ToArray()
+            Return a
+        End Function
+
+        Public Shared Function Encrypt(text As String) As String
+            If String.IsNullOrEmpty(text) Then Return text
+            Using a As Aes = NewAes(), t As ICryptoTransform = a.CreateEncryptor()
+                Dim data() As Byte = Encoding.UTF8.GetBytes(text)
+                Return Convert.ToBase64String(t.TransformFinalBlock(data, 0, data.Length)).TrimEnd("="c).Replace("+"c, "-"c).Replace("/"c, "_"c)
+            End Using
+        End Function
+
+        Public Shared Function Decrypt(text As String) As String
+            If String.IsNullOrEmpty(text) Then Return text
+            Dim b64 As String = text.Replace("-"c, "+"c).Replace("_"c, "/"c)
+            Using a As Aes = NewAes(), t As ICryptoTransform = a.CreateDecryptor()
+                Dim data() As Byte = Convert.FromBase64String(b64.PadRight(b64.Length + (4 - b64.Length Mod 4) Mod 4, "="c))
+                Return Encoding.UTF8.GetString(t.TransformFinalBlock(data, 0, data.Length))
+            End Using
+        End Function
+    End Class
+End Namespace
