@@ -29,7 +29,7 @@ Public Class EditOrders
 
 #Region "Controls"
 
-        Public WithEvents CancelButton As Global.BaseClasses.Web.UI.WebControls.ThemeButton
+        Public WithEvents CancelButton As Global.ValraNix.UI.ThemeButton
 
         Public WithEvents CustomerID As Global.System.Web.UI.WebControls.DropDownList
 
@@ -49,7 +49,7 @@ Public Class EditOrders
 
         Public WithEvents Order_DetailsDeleteButton As Global.System.Web.UI.WebControls.ImageButton
 
-        Public WithEvents Order_DetailsPagination As Global.BaseClasses.Web.UI.WebControls.Pagination
+        Public WithEvents Order_DetailsPagination As Global.ValraNix.UI.Pagination
 
         Public WithEvents Order_DetailsResetButton As Global.System.Web.UI.WebControls.ImageButton
 
@@ -71,7 +71,7 @@ Public Class EditOrders
 
         Public WithEvents RequiredDateLabel As Global.System.Web.UI.WebControls.Literal
 
-        Public WithEvents SaveButton As Global.BaseClasses.Web.UI.WebControls.ThemeButton
+        Public WithEvents SaveButton As Global.ValraNix.UI.ThemeButton
 
         Public WithEvents ShipAddressLabel As Global.System.Web.UI.WebControls.Literal
 

@@ -154,7 +154,7 @@ Partial Public Class ShowOrders
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Public WithEvents Order_DetailsPagination As Global.ValraNix.UI.Controls.Pagination
+    Public WithEvents Order_DetailsPagination As Global.ValraNix.UI.Pagination
 
     '''<summary>
     '''Order_DetailsPDFButton control.

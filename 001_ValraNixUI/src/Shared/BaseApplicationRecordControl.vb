@@ -4,8 +4,8 @@ Public Class BaseApplicationRecordControl
 
     ' What the user has typed or chosen in this record's input controls, by control ID, so that a reload
     ' (adding rows to a table) can put it back.
-    Public Function PreservedUIData() As Hashtable
-        Dim data As New Hashtable()
+    Public Function PreservedUIData() As BaseClasses.Data.ControlRowUIData
+        Dim data As New BaseClasses.Data.ControlRowUIData()
         CollectUIData(Me, data)
         Return data
     End Function

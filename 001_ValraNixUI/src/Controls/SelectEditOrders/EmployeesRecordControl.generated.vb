@@ -37,7 +37,7 @@ Namespace Controls.SelectEditOrders
 ''' EmployeesRecordControl.vb).
 ''' </summary>
 Public Class BaseEmployeesRecordControl
-   Inherits ValraNix.UI.Controls.SelectEditOrders.BaseApplicationRecordControl
+   Inherits ValraNix.UI.BaseApplicationRecordControl
 
 
 #Region "LoadData Methods"    
