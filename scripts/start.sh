@@ -1,6 +1,6 @@
 #!/bin/sh
 # Builds ValraNix, makes the database if it is missing, starts fastcgi-mono-server4 and nginx on
-# 127.0.0.1:${PORT:-8080}. Stop with scripts/stop.sh (same PORT).
+# 127.0.0.1:${PORT:-8080} (NO_BUILD=1 skips the build). Stop with scripts/stop.sh (same PORT).
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 PORT=${PORT:-8080}
@@ -9,14 +9,14 @@ WEB=$ROOT/001_ValraNixUI/src
 cd "$ROOT"
 if [ -z "$NO_BUILD" ]; then dotnet build ValraNix.sln -nologo -v q; fi
 mkdir -p "$WEB/App_Data" "$RUN/tmp-$PORT"
-if [ ! -s "$WEB/App_Data/ValraNix.db" ]; then
-  rm -f "$WEB/App_Data/ValraNix.db"
-  sqlite3 "$WEB/App_Data/ValraNix.db" < database/ValraNix.sql
+DB=$WEB/App_Data/ValraNix.db
+if [ ! -s "$DB" ]; then
+  rm -f "$DB.new"; sqlite3 "$DB.new" < database/ValraNix.sql; mv "$DB.new" "$DB"
 fi
 "$ROOT/scripts/stop.sh" >/dev/null 2>&1 || true
 SOCK=$RUN/mono-$PORT.sock
 rm -f "$SOCK"
-MONO_IOMAP=all nohup fastcgi-mono-server4 --applications=/:"$WEB" --socket=unix:"$SOCK" \
+MONO_IOMAP=all TMPDIR="$RUN/tmp-$PORT" nohup fastcgi-mono-server4 --applications=/:"$WEB" --socket=unix:"$SOCK" \
   --logfile="$RUN/mono-$PORT.log" --loglevels=Standard >"$RUN/mono-$PORT.out" 2>&1 &
 echo $! > "$RUN/mono-$PORT.pid"
 sed -e "s|@PORT@|$PORT|g" -e "s|@RUN@|$RUN|g" -e "s|@WEBROOT@|$WEB|g" \
@@ -27,5 +27,5 @@ while [ ! -S "$SOCK" ]; do
   sleep 0.2
 done
 chmod 666 "$SOCK"
-nginx -p "$RUN" -c "$RUN/nginx-$PORT.conf" -e "$RUN/nginx-$PORT-error.log"
+nginx -p "$RUN" -c "$RUN/nginx-$PORT.conf" -e "$RUN/nginx-$PORT-error.log" || { "$ROOT/scripts/stop.sh"; exit 1; }
 echo "ValraNix is running: http://127.0.0.1:$PORT/"
