@@ -78,7 +78,11 @@ Public Class BaseApplicationPage
         Return Regex.Replace(s, "\{(\w+:\w+)\}", Function(m) GetResourceValue(m.Groups(1).Value))
     End Function
 
+    ' Input that a validator refused is not saved: the caller rolls back and shows the validator's message.
     Public Shadows Sub CommitTransaction(sender As Object)
+        For Each v As IValidator In Validators
+            If Not v.IsValid Then Throw New Exception(v.ErrorMessage)
+        Next
         BaseClasses.Utils.DbUtils.CommitTransaction()
     End Sub
 

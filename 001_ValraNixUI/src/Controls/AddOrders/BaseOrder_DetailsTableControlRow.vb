@@ -203,7 +203,7 @@ Public Class BaseOrder_DetailsTableControlRow
             ' The "--PLEASE_SELECT--" string must match the placeholder value added in
             ' PopulateProductIDDropDownList. If it changes in only one place, the placeholder
             ' would be passed to PARSEDECIMAL instead of yielding 0.
-            UnitPrice.Text = Me.EvaluateFormula("IF(Order_DetailsTableControlRow.ProductID.SelectedValue = ""--PLEASE_SELECT--"",0, GETCOLUMNVALUE(""Products"", PARSEDECIMAL(Order_DetailsTableControlRow.ProductID.SelectedValue), ""ProductID""))", Me.DataSource, "$#,##0.00;($#,##0.00)")
+            UnitPrice.Text = Me.EvaluateFormula("IF(Order_DetailsTableControlRow.ProductID.SelectedValue = ""--PLEASE_SELECT--"",0, GETCOLUMNVALUE(""Products"", PARSEDECIMAL(Order_DetailsTableControlRow.ProductID.SelectedValue), ""UnitPrice""))", Me.DataSource, "$#,##0.00;($#,##0.00)")
         End Sub
 
         Public Overridable Sub SetExtendedPrice()
