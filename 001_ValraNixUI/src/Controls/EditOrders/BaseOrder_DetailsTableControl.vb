@@ -667,7 +667,7 @@ Namespace Controls.EditOrders
           ' rows carried over from the form. With AddNewRecord = 1 and two carried rows, the order
           ' is blank, new1, new2, then the database rows.
           newRecordList.Insert(0, new Order_DetailsRecord())
-          newUIDataList.Insert(0, New Hashtable())
+          newUIDataList.Insert(0, New ControlRowUIData())
         Next
         ' Finally, add any new records to the DataSource.
         Me.AddNewRecord = 0
