@@ -99,6 +99,8 @@ Public Class BaseApplicationPage
     ' ancestors and then on the whole page.
     Public Function EvaluateExpressions(url As String, arg As String, bEncrypt As Boolean, ctl As Control) As String
         Dim own As BaseApplicationControl = TryCast(ctl, BaseApplicationControl)
+        ' On the page itself, tokens without a control name are for the page's record: its first record control.
+        If own Is Nothing AndAlso ctl Is Me Then own = FirstRecordControl(Me)
         If own IsNot Nothing Then url = own.EvaluateExpressions(url, arg, bEncrypt)
         For Each m As Match In BaseApplicationControl.UrlToken.Matches(url)
             Dim name As String = m.Groups(1).Value
@@ -111,6 +113,14 @@ Public Class BaseApplicationPage
             If TypeOf target Is BaseApplicationControl Then url = CType(target, BaseApplicationControl).EvaluateExpressions(url, arg, bEncrypt)
         Next
         Return url
+    End Function
+
+    Private Shared Function FirstRecordControl(parent As Control) As BaseApplicationRecordControl
+        For Each c As Control In parent.Controls
+            Dim r As BaseApplicationRecordControl = If(TryCast(c, BaseApplicationRecordControl), FirstRecordControl(c))
+            If r IsNot Nothing Then Return r
+        Next
+        Return Nothing
     End Function
 
     Public Function ModifyRedirectUrl(url As String, arg As String, bEncrypt As Boolean) As String
