@@ -45,8 +45,9 @@ Public Class FormulaFunctions
         Return ValraNix.Data.BaseFormulaUtils.Format(value, fmt)
     End Function
 
-    ' A number from text as the controls show it ("$1,234.50", "(12.00)", "&nbsp;"); blank is 0.
+    ' A number from text as the controls show it ("$1,234.50", "(12.00)", "10 %" is 0.1, "&nbsp;"); blank is 0.
     Public Shared Function PARSEDECIMAL(text As String) As Decimal
+        If If(text, "").Contains("%") Then Return PARSEDECIMAL(text.Replace("%", "")) / 100D
         Dim d As Decimal
         If Decimal.TryParse(text, NumberStyles.Any, CultureInfo.CurrentCulture, d) Then Return d
         Dim digits As String = Regex.Replace(If(text, "").Replace("&nbsp;", ""), "[^0-9.,()-]", "")
