@@ -1,4 +1,4 @@
-Class ShowOrdersRecordInSeparateColumn
+Public Class ShowOrdersRecordInSeparateColumn
     Inherits BaseApplicationPage
 	
     Public Sub SetPageFocus()
