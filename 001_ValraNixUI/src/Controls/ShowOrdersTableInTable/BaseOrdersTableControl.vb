@@ -67,7 +67,7 @@ Public Class BaseOrdersTableControl
             AddHandler Me.CustomerIDLabel1.Click, AddressOf CustomerIDLabel1_Click
             AddHandler Me.EmployeeIDLabel1.Click, AddressOf EmployeeIDLabel1_Click
             AddHandler Me.FreightLabel.Click, AddressOf FreightLabel_Click
-            AddHandler Me.RequiredDateLabel.Click, AddressOf RequiredDateLabel_Click
+            AddHandler Me.ShipAddressLabel.Click, AddressOf ShipAddressLabel_Click
             AddHandler Me.ShipViaLabel.Click, AddressOf ShipViaLabel_Click
             AddHandler Me.OrdersCopyButton.Click, AddressOf OrdersCopyButton_Click
             AddHandler Me.OrdersDeleteButton.Click, AddressOf OrdersDeleteButton_Click
@@ -940,12 +940,12 @@ Public Class BaseOrdersTableControl
             Me.DataChanged = True
 
         End Sub
-        Public Overridable Sub RequiredDateLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
+        Public Overridable Sub ShipAddressLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
 
-            Dim all As OrderByItem = Me.CurrentSortOrder.Find(Business.OrdersTable.RequiredDate)
+            Dim all As OrderByItem = Me.CurrentSortOrder.Find(Business.OrdersTable.ShipAddress)
             If (all Is Nothing) Then
                 Me.CurrentSortOrder.Reset()
-                Me.CurrentSortOrder.Add(Business.OrdersTable.RequiredDate, OrderByItem.OrderDir.Asc)
+                Me.CurrentSortOrder.Add(Business.OrdersTable.ShipAddress, OrderByItem.OrderDir.Asc)
             Else
                 all.Reverse()
             End If
@@ -1618,15 +1618,15 @@ Public Class BaseOrdersTableControl
             End Get
         End Property
 
-        Public ReadOnly Property RequiredDateLabel() As System.Web.UI.WebControls.LinkButton
+        Public ReadOnly Property RequiredDateLabel() As System.Web.UI.WebControls.Literal
             Get
-                Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "RequiredDateLabel"), System.Web.UI.WebControls.LinkButton)
+                Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "RequiredDateLabel"), System.Web.UI.WebControls.Literal)
             End Get
         End Property
 
-        Public ReadOnly Property ShipAddressLabel() As System.Web.UI.WebControls.Label
+        Public ReadOnly Property ShipAddressLabel() As System.Web.UI.WebControls.LinkButton
             Get
-                Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "ShipAddressLabel"), System.Web.UI.WebControls.Label)
+                Return CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Me, "ShipAddressLabel"), System.Web.UI.WebControls.LinkButton)
             End Get
         End Property
 
