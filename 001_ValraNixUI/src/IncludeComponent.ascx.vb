@@ -131,7 +131,7 @@ Public Class IncludeComponent
         'Evaluates the provided formula using the values of the dataSource. This method is essentially a wrapper for the formula evaluator. 
 
         Dim result As Object
-        Dim formulaEvaluator As Ciloci.Flee.IDynamicExpression
+        Dim formulaEvaluator As FormulaEvaluator
 
         formulaEvaluator = New FormulaEvaluator
         CType(formulaEvaluator, FormulaEvaluator).DataSource = dataSourceForEvaluate

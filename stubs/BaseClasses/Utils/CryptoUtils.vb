@@ -34,5 +34,14 @@ Namespace BaseClasses.Utils
                 Return Encoding.UTF8.GetString(t.TransformFinalBlock(data, 0, data.Length))
             End Using
         End Function
+
+        ' Text that Encrypt made, decrypted; any other text (a plain name or key) as it is.
+        Public Shared Function DecryptIfEncrypted(text As String) As String
+            Try
+                Return Decrypt(text)
+            Catch ex As Exception
+                Return text
+            End Try
+        End Function
     End Class
 End Namespace

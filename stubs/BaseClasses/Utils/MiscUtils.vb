@@ -138,8 +138,12 @@ Namespace BaseClasses.Utils
             End Using
         End Function
 
-        ' Text of one field: table by assembly-qualified class name, record by its ID (KeyValue text or XML form), column by any name.
+        ' Text of one field: table by assembly-qualified class name, record by its ID (KeyValue text or XML form), column by any name;
+        ' each of them plain or encrypted (CryptoUtils).
         Public Function GetFieldData(tableName As String, recordId As String, columnName As String) As String
+            tableName = CryptoUtils.DecryptIfEncrypted(tableName)
+            recordId = CryptoUtils.DecryptIfEncrypted(recordId)
+            columnName = CryptoUtils.DecryptIfEncrypted(columnName)
             Dim table As PrimaryKeyTable = CType(BaseTable.CreateInstance(tableName), PrimaryKeyTable)
             Dim rec As PrimaryKeyRecord = CType(table.GetRecordData(recordId, False), PrimaryKeyRecord)
             Return rec.Format(table.TableDefinition.ColumnList.GetByAnyName(columnName))
