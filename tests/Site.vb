@@ -8,6 +8,9 @@ Imports System.Runtime.CompilerServices
 Imports System.Text.RegularExpressions
 Imports Xunit
 
+' Each test class starts its own site on the one web root and database file: one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class Site
     Implements IDisposable
     Public ReadOnly Root As String = Path.GetDirectoryName(Path.GetDirectoryName(ThisFile()))
@@ -100,7 +103,8 @@ Public Class Browser
     ''' <summary>Posts the form back: changes applied to its fields, then a button pressed (image button, submit
     ''' button, or an __EVENTTARGET for link buttons and auto-postback lists).</summary>
     Public Function Post(Optional changes As Dictionary(Of String, String) = Nothing, Optional imageButton As String = Nothing,
-                         Optional eventTarget As String = Nothing, Optional submit As String = Nothing) As String
+                         Optional eventTarget As String = Nothing, Optional submit As String = Nothing,
+                         Optional fileField As String = Nothing, Optional fileName As String = Nothing, Optional fileText As String = Nothing) As String
         Dim f = Fields()
         If changes IsNot Nothing Then
             For Each kv In changes
@@ -113,7 +117,18 @@ Public Class Browser
         Dim action = WebUtility.HtmlDecode(Regex.Match(Html, "<form\b[^>]*\baction=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
         Dim target = New Uri(New Uri(Url), action)
         Dim body = String.Join("&", f.Select(Function(kv) WebUtility.UrlEncode(kv.Key) & "=" & WebUtility.UrlEncode(kv.Value)))
-        Return Take(client.PostAsync(target, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        If fileField Is Nothing Then Return Take(client.PostAsync(target, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        Dim m As New MultipartFormDataContent()
+        For Each kv In f
+            m.Add(New StringContent(kv.Value), kv.Key)
+        Next
+        m.Add(New ByteArrayContent(Text.Encoding.UTF8.GetBytes(fileText)), fileField, fileName)
+        Return Take(client.PostAsync(target, m).Result)
+    End Function
+
+    ''' <summary>Calls a page method as the pages' client script does: a POST of JSON.</summary>
+    Public Function PostJson(relUrl As String, json As String) As String
+        Return Take(client.PostAsync(relUrl, New StringContent(json, Text.Encoding.UTF8, "application/json")).Result)
     End Function
 
     Private Shared Function Attr(tag As String, name As String) As String
