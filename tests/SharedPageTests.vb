@@ -63,6 +63,10 @@ Public Class SharedPageTests
         b.PostJson("Customers/ShowCustomersTable.aspx/GetRecordFieldValue", "{""tableName"":""ValraNix.Business.CustomersTable, ValraNix.Business"",""recordID"":""ALFKI"",""columnName"":""City""," &
                    """fieldName"":""City"",""title"":""City"",""persist"":false,""popupWindowHeight"":200,""popupWindowWidth"":300,""popupWindowScrollBar"":true}")
         Assert.Contains("""Berlin""", b.Html)
+        b.PostJson("Customers/ShowCustomersTable.aspx/GetImage", "{""tableName"":""" & CryptoUtils.Encrypt("Employees") & """,""recordID"":""" & CryptoUtils.Encrypt("3") & """,""columnName"":""" &
+                   CryptoUtils.Encrypt("Photo") & """,""title"":""Photo"",""persist"":false,""popupWindowHeight"":200,""popupWindowWidth"":300,""popupWindowScrollBar"":true}")
+        b.Get("Customers/" & Regex.Match(Regex.Unescape(b.Html), "<IMG src =""([^""]+)""").Groups(1).Value)
+        Assert.Equal("image/png", b.Response.Content.Headers.ContentType.MediaType)
         b.PostJson("Customers/ShowCustomersTable.aspx/GetAutoCompletionList_CustomersSearch", "{""prefixText"":""ber"",""count"":10}")
         Dim items = Regex.Matches(b.Html.Substring(b.Html.IndexOf("[")), """((?:[^""\\]|\\.)*)""").Cast(Of Match)().Select(Function(m) Regex.Unescape(m.Groups(1).Value).Trim(""""c, "."c, " "c)).ToList()
         Assert.NotEmpty(items)
