@@ -643,7 +643,7 @@ Public Class BaseProductsRecordControl
     ''' becomes an empty string, and the format is applied only when one is given.
     ''' </summary>
     Public Overridable Function EvaluateFormula(ByVal formula As String, Optional ByVal dataSourceForEvaluate As BaseClasses.Data.BaseRecord = Nothing, Optional ByVal format As String = Nothing) As String
-        Dim eval As New Data.FormulaEvaluator
+        Dim eval As New FormulaEvaluator
         If dataSourceForEvaluate Is Nothing Then
             eval.DataSource = Me.DataSource
         Else

@@ -23,6 +23,7 @@ Imports ReportTools.[Shared]
   
 Namespace Controls.ShowCategoriesTableInTable
 
+#If False Then
 
 #Region "Section 1: Do not modify this section."
   
@@ -65,6 +66,7 @@ Private Property CategoriesTableControlRow_DataSource() As  ValraNix.Business.Ca
 
 End Class
 #End Region
+#End If
 
 
 ' Base class for the table control that lists the categories.
