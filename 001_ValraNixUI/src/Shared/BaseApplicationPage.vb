@@ -57,6 +57,16 @@ Public Class BaseApplicationPage
         If Not IsPostBack AndAlso Request.UrlReferrer IsNot Nothing Then ViewState("ReturnUrl") = Request.UrlReferrer.ToString()
     End Sub
 
+    ' A button's click is not acted on while the validators fail (as the browser's script would not post the form).
+    Protected Overrides Sub RaisePostBackEvent(sourceControl As IPostBackEventHandler, eventArgument As String)
+        Dim b As IButtonControl = TryCast(sourceControl, IButtonControl)
+        If b IsNot Nothing AndAlso b.CausesValidation Then
+            Validate(b.ValidationGroup)
+            If Not IsValid Then Return
+        End If
+        MyBase.RaisePostBackEvent(sourceControl, eventArgument)
+    End Sub
+
     ' Pages that save records override this.
     Public Overridable Sub SaveData()
     End Sub

@@ -54,6 +54,12 @@ Public Class FormulaFunctions
         Return Decimal.Parse(digits, NumberStyles.Any, CultureInfo.CurrentCulture)
     End Function
 
+    ' The value of the request's cookie of that name; "" when there is none.
+    Public Shared Function COOKIE(name As String) As String
+        Dim c As HttpCookie = HttpContext.Current.Request.Cookies(name)
+        Return If(c Is Nothing, "", c.Value)
+    End Function
+
     Public Shared Function TODAY() As DateTime
         Return DateTime.Today
     End Function
