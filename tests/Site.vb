@@ -8,6 +8,9 @@ Imports System.Runtime.CompilerServices
 Imports System.Text.RegularExpressions
 Imports Xunit
 
+' Each test class starts its own site on the one web root and database file: one class at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class Site
     Implements IDisposable
     Public ReadOnly Root As String = Path.GetDirectoryName(Path.GetDirectoryName(ThisFile()))
