@@ -1,9 +1,0 @@
-<%@ Control Language="C#" Inherits="ValraNix.UI.PaginationShort" %>
-<span class="pagination">
-  <asp:ImageButton ID="_FirstPage" runat="server" ImageUrl="~/Images/ButtonBarFirst.gif" AlternateText="First" ToolTip="First record" />
-  <asp:ImageButton ID="_PreviousPage" runat="server" ImageUrl="~/Images/ButtonBarPrevious.gif" AlternateText="Previous" ToolTip="Previous record" />
-  <asp:TextBox ID="_CurrentPage" runat="server" Columns="3" /> of <asp:Label ID="_TotalPages" runat="server" />
-  <asp:LinkButton ID="_PageSizeButton" runat="server" Text="Go" CssClass="button" />
-  <asp:ImageButton ID="_NextPage" runat="server" ImageUrl="~/Images/ButtonBarNext.gif" AlternateText="Next" ToolTip="Next record" />
-  <asp:ImageButton ID="_LastPage" runat="server" ImageUrl="~/Images/ButtonBarLast.gif" AlternateText="Last" ToolTip="Last record" />
-</span>
