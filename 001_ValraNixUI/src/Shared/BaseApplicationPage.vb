@@ -57,6 +57,16 @@ Public Class BaseApplicationPage
         If Not IsPostBack AndAlso Request.UrlReferrer IsNot Nothing Then ViewState("ReturnUrl") = Request.UrlReferrer.ToString()
     End Sub
 
+    ' A button's click is not acted on while the validators fail (as the browser's script would not post the form).
+    Protected Overrides Sub RaisePostBackEvent(sourceControl As IPostBackEventHandler, eventArgument As String)
+        Dim b As IButtonControl = TryCast(sourceControl, IButtonControl)
+        If b IsNot Nothing AndAlso b.CausesValidation Then
+            Validate(b.ValidationGroup)
+            If Not IsValid Then Return
+        End If
+        MyBase.RaisePostBackEvent(sourceControl, eventArgument)
+    End Sub
+
     ' Pages that save records override this.
     Public Overridable Sub SaveData()
     End Sub
@@ -78,11 +88,7 @@ Public Class BaseApplicationPage
         Return Regex.Replace(s, "\{(\w+:\w+)\}", Function(m) GetResourceValue(m.Groups(1).Value))
     End Function
 
-    ' Input that a validator refused is not saved: the caller rolls back and shows the validator's message.
     Public Shadows Sub CommitTransaction(sender As Object)
-        For Each v As IValidator In Validators
-            If Not v.IsValid Then Throw New Exception(v.ErrorMessage)
-        Next
         BaseClasses.Utils.DbUtils.CommitTransaction()
     End Sub
 
