@@ -6,7 +6,7 @@
 <asp:UpdatePanel ID="UpdatePanel1" runat="server"><ContentTemplate>
 <ValraNix:OrdersRecordControl ID="OrdersRecordControl" runat="server">
   <div class="title"><asp:Literal ID="OrdersTitle" runat="server" Text="Order" />
-    <asp:ImageButton ID="OrdersDialogEditButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Edit" ToolTip="Edit in a dialog" CausesValidation="false" /></div>
+    <asp:ImageButton ID="OrdersDialogEditButton" runat="server" ImageUrl="~/Images/icon_edit.gif" AlternateText="Edit" ToolTip="Edit in a dialog" CausesValidation="false" /></div>
   <asp:Panel ID="OrdersRecordControlPanel" runat="server">
   <table class="record">
     <tr><td><asp:Literal ID="CustomerIDLabel" runat="server" Text="Customer" /></td><td><asp:LinkButton ID="CustomerID" runat="server" CausesValidation="false" /></td>
