@@ -1,5 +1,4 @@
 #Region "Imports statements"
-
 Imports Microsoft.VisualBasic
 Imports System
 Imports System.Data
@@ -25,7 +24,6 @@ Imports CarlosAg.ExcelXmlWriter
 #End Region
 
 Namespace Controls.ShowOrdersTableInTable
-
 ''' <summary>
 ''' The orders list, each row holding its order's lines: search, sort, page, export, import, new, edit, copy, delete.
 ''' </summary>
@@ -46,19 +44,14 @@ Public Class BaseOrdersTableControl
             Else
                 Me.CurrentSortOrder = New OrderBy(True, True)
             End If
-
             Me.PageSize = CInt(Me.GetFromSession(Me, "Page_Size", "10"))
-
             Me.PageIndex = CInt(Me.GetFromSession(Me, "Page_Index", "0"))
-
             Me.ClearControlsFromSession()
         End Sub
 
         Protected Overridable Sub Control_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
             Me.SaveControlsToSession_Ajax()
-        
             Me.OrdersDeleteButton.Attributes.Add("onClick", "return (confirm('" & Page.GetResourceValue("DeleteConfirm", "ValraNix") & "'));")
-
             AddHandler Me.OrdersPagination.FirstPage.Click, AddressOf OrdersPagination_FirstPage_Click
             AddHandler Me.OrdersPagination.LastPage.Click, AddressOf OrdersPagination_LastPage_Click
             AddHandler Me.OrdersPagination.NextPage.Click, AddressOf OrdersPagination_NextPage_Click
@@ -89,51 +82,28 @@ Public Class BaseOrdersTableControl
 #Region "DataBinding Code"
 
         Public Overridable Sub LoadData()
-
             Try
                 Dim wc As WhereClause = CreateWhereClause()
                 If wc IsNot Nothing AndAlso Not wc.RunQuery Then
                     Dim alist As New ArrayList(0)
                     Me.DataSource = DirectCast(alist.ToArray(GetType(OrdersRecord)), OrdersRecord())
-                    Me.AddNewRecords()
                     Return
                 End If
-
                 Dim sortOrder As OrderBy = CreateOrderBy()
-
                 GetPageSize()
-
                 Me.TotalRecords = Business.OrdersTable.GetRecordCount(wc)
-
                 If Me.TotalPages <= 0 OrElse Me.PageIndex < 0 Then
                     Me.PageIndex = 0
                 ElseIf Me.DisplayLastPage OrElse Me.PageIndex >= Me.TotalPages Then
                     Me.PageIndex = Me.TotalPages - 1
                 End If
-
                 If Me.TotalRecords <= 0 Then
                     Dim alist As New ArrayList(0)
                     Me.DataSource = DirectCast(alist.ToArray(GetType(OrdersRecord)), OrdersRecord())
                 Else
-                    If Me.AddNewRecord > 0 Then
-                        Dim a As New ArrayList
-                        For Each rc As OrdersTableControlRow In Me.GetRecordControls()
-                            If Not rc.IsNewRecord Then
-                                rc.DataSource = rc.GetRecord()
-                                rc.GetUIData()
-                                a.Add(rc.DataSource)
-                                UIData.Add(rc.PreservedUIData())
-                            End If
-                        Next
-                        Me.DataSource = DirectCast((a.ToArray(GetType(OrdersRecord))), OrdersRecord())
-                    Else
-                        Me.DataSource = Business.OrdersTable.GetRecords(wc, sortOrder, Me.PageIndex, Me.PageSize)
-                    End If
+                    Me.DataSource = Business.OrdersTable.GetRecords(wc, sortOrder, Me.PageIndex, Me.PageSize)
                 End If
-
-                Me.AddNewRecords()
                 Me.OrdersToggleAll.Checked = False
-
             Catch ex As Exception
                 Dim msg As String = ex.Message
                 If ex.InnerException IsNot Nothing Then
@@ -141,26 +111,19 @@ Public Class BaseOrdersTableControl
                 End If
                 Throw New Exception(msg, ex.InnerException)
             End Try
-
         End Sub
 
         Public Overrides Sub DataBind()
-
             MyBase.DataBind()
-
             If Me.DataSource Is Nothing Then
                 Return
             End If
-
             Me.PreFetchForeignKeyValues()
-
             Me.BindPaginationControls()
-
             Dim rep As System.Web.UI.WebControls.Repeater = CType(Me.FindControl("OrdersTableControlRepeater"), System.Web.UI.WebControls.Repeater)
             If rep Is Nothing Then return
             rep.DataSource = Me.DataSource
             rep.DataBind()
-
             Dim index As Integer = 0
             For Each repItem As System.Web.UI.WebControls.RepeaterItem In rep.Items
                 Dim recControl As OrdersTableControlRow = CType(repItem.FindControl("OrdersTableControlRow"), OrdersTableControlRow)
@@ -172,27 +135,16 @@ Public Class BaseOrdersTableControl
                 recControl.Visible = Not Me.InDeletedRecordIds(recControl)
                 index += 1
             Next
-
             Me.SetAuditTrailLabel()
-
             Me.SetCustomerIDLabel1()
-
             Me.SetEmployeeIDLabel1()
-
             Me.SetFreightLabel()
-
             Me.SetOrdersSearch()
-
             Me.SetRequiredDateLabel()
-
             Me.SetShipAddressLabel()
-
             Me.SetShipCountryLabel()
-
             Me.SetShipViaLabel()
-
             Me.SetFormulaControls()
-
         End Sub
 
         Public Overridable Sub SetFormulaControls()
@@ -203,7 +155,6 @@ Public Class BaseOrdersTableControl
             Page.PregetDfkaRecords(OrdersTable.CustomerID, Me.DataSource)
             Page.PregetDfkaRecords(OrdersTable.EmployeeID, Me.DataSource)
             Page.PregetDfkaRecords(OrdersTable.ShipVia, Me.DataSource)
-
         End Sub
 
         Public Overridable Sub RegisterPostback()
@@ -221,7 +172,6 @@ Public Class BaseOrdersTableControl
             evaulator.DataSource = dataSourceForEvaluate
             evaulator.CallingControl = Me
             Dim result As Object = evaulator.Evaluate(formula)
-
             If result Is Nothing Then
                 Return ""
             ElseIf format IsNot Nothing Then
@@ -235,9 +185,7 @@ Public Class BaseOrdersTableControl
 
 #Region "ResetControl"
         Public Overridable Sub ResetControl()
-
             Me.OrdersSearch.Text = ""
-
             Me.CurrentSortOrder.Reset()
             If Me.InSession(Me, "Order_By") Then
                 Me.CurrentSortOrder = OrderBy.FromXmlString(Me.GetFromSession(Me, "Order_By", Nothing))
@@ -245,26 +193,21 @@ Public Class BaseOrdersTableControl
                 Me.CurrentSortOrder = New OrderBy(true, true)
             End If
             Me.PageIndex = 0
-
         End Sub
 
 #End Region  'ResetControl method
 
         Protected Overridable Sub BindPaginationControls()
-
             Me.OrdersPagination.FirstPage.Enabled = Not (Me.PageIndex = 0)
             Me.OrdersPagination.LastPage.Enabled = Not (Me.PageIndex = Me.TotalPages - 1)
             If Me.TotalPages = 0 Then
                 Me.OrdersPagination.LastPage.Enabled = False
             End If
-
             Me.OrdersPagination.NextPage.Enabled = Not (Me.PageIndex = Me.TotalPages - 1)
             If Me.TotalPages = 0 Then
                 Me.OrdersPagination.NextPage.Enabled = False
             End If
-
             Me.OrdersPagination.PreviousPage.Enabled = Not (Me.PageIndex = 0)
-
             If Me.TotalPages > 0 Then
                 Me.OrdersPagination.CurrentPage.Text = (Me.PageIndex + 1).ToString()
             Else
@@ -273,7 +216,6 @@ Public Class BaseOrdersTableControl
             Me.OrdersPagination.PageSize.Text = Me.PageSize.ToString()
             Me.OrdersPagination.TotalItems.Text = Me.TotalRecords.ToString()
             Me.OrdersPagination.TotalPages.Text = Me.TotalPages.ToString()
-
         End Sub
 
 #Region "Save Data"
@@ -289,15 +231,12 @@ Public Class BaseOrdersTableControl
                     End If
                 End If
             Next
-
             Me.DataChanged = True
             Me.ResetData = True
-
             For Each recCtl In Me.GetRecordControls()
                 recCtl.IsNewRecord = False
             Next
             Me.DeletedRecordIds = Nothing
-
         End Sub
 
 #End Region
@@ -311,7 +250,6 @@ Public Class BaseOrdersTableControl
         Public Overridable Function CreateWhereClause() As WhereClause
             OrdersTable.Instance.InnerFilter = Nothing
             Dim wc As WhereClause = New WhereClause()
-
             If Utils.MiscUtils.IsValueSelected(Me.OrdersSearch) Then
                 If (Me.OrdersSearch.Text.StartsWith("...")) Then
                     Me.OrdersSearch.Text = Me.OrdersSearch.Text.Substring(3, (Me.OrdersSearch.Text.Length - 3))
@@ -328,7 +266,6 @@ Public Class BaseOrdersTableControl
                     wc.iAND(search)
                 End If
             End If
-
             Return wc
         End Function
 
@@ -336,10 +273,8 @@ Public Class BaseOrdersTableControl
             Business.OrdersTable.Instance.InnerFilter = Nothing
             Dim wc As WhereClause = New WhereClause()
             Dim appRelativeVirtualPath As String = CStr(System.Web.HttpContext.Current.Session("AppRelativeVirtualPath"))
-
             If ((Utils.MiscUtils.IsValueSelected(searchText)) And fromSearchControl = "OrdersSearch") Then
                 Dim formatedSearchValue As String = searchText
-
                 If (searchText.StartsWith("...")) Then
                     formatedSearchValue = searchText.Substring(3, (searchText.Length - 3))
                 End If
@@ -347,30 +282,23 @@ Public Class BaseOrdersTableControl
                     formatedSearchValue = searchText.Substring(0, (searchText.Length - 3))
                 End If
                     formatedSearchValue = formatedSearchValue.Trim()
-
                 If (Utils.MiscUtils.IsValueSelected(formatedSearchValue)) Then
                     Dim search As New WhereClause
                     If StringUtils.InvariantLCase(AutoTypeAheadSearch).Equals("wordsstartingwithsearchstring") Then
                         search.iOR(OrdersTable.ShipPostalCode, BaseFilter.ComparisonOperator.Starts_With, formatedSearchValue, True, False)
                         search.iOR(OrdersTable.ShipPostalCode, BaseFilter.ComparisonOperator.Contains, AutoTypeAheadWordSeparators + formatedSearchValue, True, False)
-
                         search.iOR(OrdersTable.CustomerID, BaseFilter.ComparisonOperator.Starts_With, formatedSearchValue, True, False)
                         search.iOR(OrdersTable.CustomerID, BaseFilter.ComparisonOperator.Contains, AutoTypeAheadWordSeparators + formatedSearchValue, True, False)
-
                         search.iOR(OrdersTable.EmployeeID, BaseFilter.ComparisonOperator.Starts_With, formatedSearchValue, True, False)
                         search.iOR(OrdersTable.EmployeeID, BaseFilter.ComparisonOperator.Contains, AutoTypeAheadWordSeparators + formatedSearchValue, True, False)
                     Else
                         search.iOR(OrdersTable.ShipPostalCode, BaseFilter.ComparisonOperator.Contains, formatedSearchValue, True, False)
-
                         search.iOR(OrdersTable.CustomerID, BaseFilter.ComparisonOperator.Contains, formatedSearchValue, True, False)
-
                         search.iOR(OrdersTable.EmployeeID, BaseFilter.ComparisonOperator.Contains, formatedSearchValue, True, False)
                     End If
-
                     wc.iAND(search)
                 End If
             End If
-
             Return wc
         End Function
 #End Region
@@ -383,16 +311,12 @@ Public Class BaseOrdersTableControl
             Dim wc As WhereClause = New WhereClause()
             Dim rowColl As New ArrayList
             Dim recList() As OrdersRecord
-
             iCountOuter = 0
-
             wc = CreateWhereClause(prefixText, "OrdersSearch", "WordsStartingWithSearchString", "[!a-zA-Z0-9]")
             While resultList.Count < count AndAlso iCountOuter < 5
-
                 recList = Business.OrdersTable.GetRecords(wc, Nothing, iCountOuter, 100) ' get 100 records
                 Dim rec As OrdersRecord = Nothing
                 Dim resultItem As String = ""
-
                 If Not (recList Is Nothing) Then
                     For Each rec In recList
                         If resultList.Count >= count Then
@@ -444,7 +368,6 @@ Public Class BaseOrdersTableControl
 
         Public Overridable Function FormatSuggestions(ByVal prefixText As String, ByVal resultItem As String, ByVal columnLength As Integer, ByVal AutoTypeAheadDisplayFoundText As String, ByVal autoTypeAheadSearch As String, ByVal AutoTypeAheadWordSeparators As String, ByVal resultList As ArrayList) As Boolean
             Dim searchIndex As Integer = resultItem.ToUpper(Threading.Thread.CurrentThread.CurrentCulture).IndexOf(prefixText.ToUpper(Threading.Thread.CurrentThread.CurrentCulture))
-
             Dim wordStartPosition As Integer
             Dim wordEndPosition As Integer
             Dim wordPosition As Integer
@@ -452,7 +375,6 @@ Public Class BaseOrdersTableControl
             Dim matchIsAtWordBeginning As Boolean = False
             Dim addSuggestion As Boolean = False
             Dim filteredResult As Boolean = False
-
             If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And searchIndex <> 0) Then
                 Dim expression As New Regex(AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
                 If expression.IsMatch(resultItem) Then
@@ -467,9 +389,8 @@ Public Class BaseOrdersTableControl
                     End If
                 End If
             End If
-
             If searchIndex = 0 Or matchIsAtWordBeginning Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
-                If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then 'Display name starting from the first occurence of the searchstring in the resultItem 
+                If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then 'Display name starting from the first occurence of the searchstring in the resultItem
                     Dim R3 As New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If R3.IsMatch(resultItem) Then
@@ -477,7 +398,6 @@ Public Class BaseOrdersTableControl
                             matchIsAtWordBeginning = True
                         End If
                     End If
-
                     If (Len(resultItem) - searchIndex) <= columnLength Then
                         If searchIndex = 0 Then
                             searchResult = resultItem
@@ -491,7 +411,6 @@ Public Class BaseOrdersTableControl
                             searchResult = "..." & resultItem.Substring(searchIndex, columnLength - 6) & "..."
                         End If
                     End If
-
                 ElseIf StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("inmiddleofmatchedstring") Then 'Display name with the searchstring in the middle (if possible)
                     Dim padding As Integer = CInt(columnLength / 2)
                     If Len(resultItem) <= columnLength Then
@@ -531,7 +450,6 @@ Public Class BaseOrdersTableControl
                         End If
                     End If
                 End If
-
                 Dim resultItemSearchStringIndex As Integer = searchResult.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim nextCrLfFromSearchString As Integer = -1
                 Dim R4 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
@@ -542,10 +460,9 @@ Public Class BaseOrdersTableControl
                     If searchResult.EndsWith("...") Then
                         searchResult = searchResult.Substring(0, nextCrLfFromSearchString) & "..."
                     Else
-                        searchResult = searchResult.Substring(0, nextCrLfFromSearchString)                     
+                        searchResult = searchResult.Substring(0, nextCrLfFromSearchString)
                     End If
                 End If
-
                 Dim lastCrLfFromSearchString As Integer = -1
                 Dim R5 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 If R5.IsMatch(searchResult, resultItemSearchStringIndex) Then
@@ -569,82 +486,10 @@ Public Class BaseOrdersTableControl
 #End Region
 
         Protected Overridable Sub GetPageSize()
-
             If OrdersPagination.PageSize.Text.Trim() <> "" Then
                 Try
                 Catch ex As Exception
                 End Try
-            End If
-        End Sub
-
-        Protected Overridable Sub AddNewRecords()
-
-            Dim newRecordList As ArrayList = New ArrayList()
-            Dim newUIDataList As List(Of Hashtable) = New List(Of Hashtable)()
-
-            If Not Me.ResetData Then
-                Dim rep As System.Web.UI.WebControls.Repeater = CType(Me.FindControl("OrdersTableControlRepeater"), System.Web.UI.WebControls.Repeater)
-                If rep Is Nothing Then return
-                Dim repItem As System.Web.UI.WebControls.RepeaterItem
-                For Each repItem In rep.Items
-                    Dim recControl As OrdersTableControlRow = CType(repItem.FindControl("OrdersTableControlRow"), OrdersTableControlRow)
-
-                    If recControl.Visible AndAlso recControl.IsNewRecord() Then
-
-                        Dim rec As OrdersRecord = New OrdersRecord()
-
-                        If recControl.CreatedOn.Text <> "" Then
-                            rec.Parse(recControl.CreatedOn.Text, OrdersTable.CreatedOn)
-                        End If
-                        If recControl.CustomerID.Text <> "" Then
-                            rec.Parse(recControl.CustomerID.Text, OrdersTable.CustomerID)
-                        End If
-                        If recControl.EmployeeID.Text <> "" Then
-                            rec.Parse(recControl.EmployeeID.Text, OrdersTable.EmployeeID)
-                        End If
-                        If recControl.Freight.Text <> "" Then
-                            rec.Parse(recControl.Freight.Text, OrdersTable.Freight)
-                        End If
-                        If recControl.OrderDate.Text <> "" Then
-                            rec.Parse(recControl.OrderDate.Text, OrdersTable.OrderDate)
-                        End If
-                        If recControl.RequiredDate.Text <> "" Then
-                            rec.Parse(recControl.RequiredDate.Text, OrdersTable.RequiredDate)
-                        End If
-                        If recControl.ShipAddress.Text <> "" Then
-                            rec.Parse(recControl.ShipAddress.Text, OrdersTable.ShipAddress)
-                        End If
-                        If recControl.ShippedDate.Text <> "" Then
-                            rec.Parse(recControl.ShippedDate.Text, OrdersTable.ShippedDate)
-                        End If
-                        If recControl.ShipVia.Text <> "" Then
-                            rec.Parse(recControl.ShipVia.Text, OrdersTable.ShipVia)
-                        End If
-                        If recControl.UpdatedOn.Text <> "" Then
-                            rec.Parse(recControl.UpdatedOn.Text, OrdersTable.UpdatedOn)
-                        End If
-                        newUIDataList.Add(recControl.PreservedUIData())
-
-                        newRecordList.Add(rec)
-                    End If
-                Next
-            End If
-
-            For index As Integer = 1 To Me.AddNewRecord
-                newRecordList.Insert(0, New OrdersRecord())
-                newUIDataList.Insert(0, New Hashtable())
-            Next
-            Me.AddNewRecord = 0
-
-            If newRecordList.Count > 0 Then
-                Dim finalList As ArrayList = New ArrayList(Me.DataSource)
-                finalList.InsertRange(0, newRecordList)
-
-                Me.DataSource = DirectCast(finalList.ToArray(GetType(OrdersRecord)), OrdersRecord())
-            End If
-
-            If newUIDataList.Count > 0 Then
-                Me.UIData.InsertRange(0, newUIDataList)
             End If
         End Sub
 
@@ -653,11 +498,9 @@ Public Class BaseOrdersTableControl
             If rec.IsNewRecord() Then
                 Return
             End If
-
             If Me.DeletedRecordIds IsNot Nothing AndAlso Me.DeletedRecordIds.Trim() <> "" Then
                 Me.DeletedRecordIds += ","
             End If
-
             Me.DeletedRecordIds += "[" & rec.RecordUniqueId & "]"
         End Sub
 
@@ -665,7 +508,6 @@ Public Class BaseOrdersTableControl
             If Me.DeletedRecordIds Is Nothing OrElse Me.DeletedRecordIds.Trim() = "" Then
                 Return False
             End If
-
             Return Me.DeletedRecordIds.IndexOf("[" & rec.RecordUniqueId & "]") >= 0
         End Function
 
@@ -732,20 +574,15 @@ Public Class BaseOrdersTableControl
 #Region "Control Event Functions"
 
         Protected Overridable Sub Control_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
-
             Try
                 DbUtils.StartTransaction()
-
                 Me.RegisterPostback()
-
                 If Not Me.Page.ErrorOnPage AndAlso (Me.Page.IsPageRefresh OrElse Me.DataChanged OrElse Me.ResetData) Then
                     Me.LoadData()
                     Me.DataBind()
                 End If
-
             Catch ex As Exception
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
                 DbUtils.EndTransaction()
             End Try
@@ -756,15 +593,12 @@ Public Class BaseOrdersTableControl
 #Region "State Management"
         Protected Overrides Sub SaveControlsToSession()
             MyBase.SaveControlsToSession()
-
             Me.SaveToSession(Me.OrdersSearch, Me.OrdersSearch.Text)
-            
             If (Not (Me.CurrentSortOrder) Is Nothing) Then
                 Me.SaveToSession(Me, "Order_By", Me.CurrentSortOrder.ToXmlString())
             End If
             Me.SaveToSession(Me, "Page_Index", Me.PageIndex.ToString())
             Me.SaveToSession(Me, "Page_Size", Me.PageSize.ToString())
-       
             Me.SaveToSession(Me, "DeletedRecordIds", Me.DeletedRecordIds)
         End Sub
 
@@ -775,7 +609,6 @@ Public Class BaseOrdersTableControl
 
         Protected Overrides Sub ClearControlsFromSession()
             MyBase.ClearControlsFromSession()
-	
             Me.RemoveFromSession(Me.OrdersSearch)
             Me.RemoveFromSession(Me, "Order_By")
             Me.RemoveFromSession(Me, "Page_Index")
@@ -785,41 +618,31 @@ Public Class BaseOrdersTableControl
 
         Protected Overrides Sub LoadViewState(ByVal savedState As Object)
             MyBase.LoadViewState(savedState)
-
             Dim orderByStr As String = CType(ViewState("OrdersTableControl_OrderBy"), String)
-
             If (orderByStr IsNot Nothing) AndAlso (orderByStr.Trim() <> "") Then
                 Me.CurrentSortOrder = BaseClasses.Data.OrderBy.FromXmlString(orderByStr)
             Else
                 Me.CurrentSortOrder = New OrderBy(True, True)
             End If
-
             Dim pageIndexStr As String = CType(Me.ViewState("Page_Index"), String)
             If pageIndexStr IsNot Nothing Then
                 Me.PageIndex = CInt(pageIndexStr)
             End If
-
             Dim pageSizeStr As String = CType(Me.ViewState("Page_Size"), String)
             If pageSizeStr IsNot Nothing Then
                 Me.PageSize = CInt(pageSizeStr)
             End If
-
             Me.DeletedRecordIds = CType(Me.ViewState("DeletedRecordIds"), String)
-
         End Sub
 
         Protected Overrides Function SaveViewState() As Object
             If (Not (Me.CurrentSortOrder) Is Nothing) Then
                 Me.ViewState("OrdersTableControl_OrderBy") = Me.CurrentSortOrder.ToXmlString()
             End If
-
             Me.ViewState("Page_Index") = Me.PageIndex
-
             Me.ViewState("Page_Size") = Me.PageSize
-
             Me.ViewState("DeletedRecordIds") = Me.DeletedRecordIds
             Return MyBase.SaveViewState()
-
         End Function
 
 #End Region
@@ -827,85 +650,64 @@ Public Class BaseOrdersTableControl
 #Region "Event Handlers"
 
         Public Overridable Sub OrdersPagination_FirstPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 Me.PageIndex = 0
                 Me.DataChanged = True
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersPagination_LastPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 Me.DisplayLastPage = True
                 Me.DataChanged = True
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersPagination_NextPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 Me.PageIndex += 1
                 Me.DataChanged = True
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersPagination_PageSizeButton_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Try
                 Me.DataChanged = True
                 Me.PageSize = Integer.Parse(Me.OrdersPagination.PageSize.Text)
                 Me.PageIndex = Integer.Parse(Me.OrdersPagination.CurrentPage.Text) - 1
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersPagination_PreviousPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 If Me.PageIndex > 0 Then
                     Me.PageIndex = Me.PageIndex - 1
                     Me.DataChanged = True
                 End If
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
         Public Overridable Sub CustomerIDLabel1_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Dim all As OrderByItem = Me.CurrentSortOrder.Find(Business.OrdersTable.CustomerID)
             If (all Is Nothing) Then
                 Me.CurrentSortOrder.Reset()
@@ -914,10 +716,8 @@ Public Class BaseOrdersTableControl
                 all.Reverse()
             End If
             Me.DataChanged = True
-
         End Sub
         Public Overridable Sub EmployeeIDLabel1_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Dim all As OrderByItem = Me.CurrentSortOrder.Find(Business.OrdersTable.EmployeeID)
             If (all Is Nothing) Then
                 Me.CurrentSortOrder.Reset()
@@ -926,10 +726,8 @@ Public Class BaseOrdersTableControl
                 all.Reverse()
             End If
             Me.DataChanged = True
-
         End Sub
         Public Overridable Sub FreightLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Dim all As OrderByItem = Me.CurrentSortOrder.Find(Business.OrdersTable.Freight)
             If (all Is Nothing) Then
                 Me.CurrentSortOrder.Reset()
@@ -938,10 +736,8 @@ Public Class BaseOrdersTableControl
                 all.Reverse()
             End If
             Me.DataChanged = True
-
         End Sub
         Public Overridable Sub ShipAddressLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Dim all As OrderByItem = Me.CurrentSortOrder.Find(Business.OrdersTable.ShipAddress)
             If (all Is Nothing) Then
                 Me.CurrentSortOrder.Reset()
@@ -950,10 +746,8 @@ Public Class BaseOrdersTableControl
                 all.Reverse()
             End If
             Me.DataChanged = True
-
         End Sub
         Public Overridable Sub ShipViaLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Dim all As OrderByItem = Me.CurrentSortOrder.Find(Business.OrdersTable.ShipVia)
             If (all Is Nothing) Then
                 Me.CurrentSortOrder.Reset()
@@ -962,21 +756,17 @@ Public Class BaseOrdersTableControl
                 all.Reverse()
             End If
             Me.DataChanged = True
-
         End Sub
         Public Overridable Sub OrdersCopyButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Dim url As String = "../Orders/AddOrders.aspx?Orders={PK}"
             Dim appName As String = Nothing
             Dim appField As String = Nothing
             Dim okToRedirect As Boolean = True
             Dim msg As String = Nothing
             Dim focusId As String = Nothing
-
             Try
                 DbUtils.StartTransaction
                 url = ModifyRedirectUrl(url, "", false)
-
                 url = Me.Page.ModifyRedirectUrl(url, "", False)
                 Me.Page.CommitTransaction(sender)
             Catch ex As Exception
@@ -994,43 +784,34 @@ Public Class BaseOrdersTableControl
                 Me.Page.ShouldSaveControlsToSession = True
                 Me.Page.CloseWindow(True)
             End If
-
         End Sub
 
         Public Overridable Sub OrdersDeleteButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 DbUtils.StartTransaction()
-
                 If Not Me.Page.IsPageRefresh Then
                     Me.DeleteSelectedRecords(False)
                 End If
                 Me.Page.CommitTransaction(sender)
-
             Catch ex As Exception
                 Me.Page.RollBackTransaction(sender)
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
                 DbUtils.EndTransaction()
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersEditButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Dim url As String = "../Orders/EditOrders.aspx?Orders={PK}"
             Dim appName As String = Nothing
             Dim appField As String = Nothing
             Dim okToRedirect As Boolean = True
             Dim msg As String = Nothing
             Dim focusId As String = Nothing
-
             Try
                 DbUtils.StartTransaction
                 url = ModifyRedirectUrl(url, "", false)
-
                 url = Me.Page.ModifyRedirectUrl(url, "", False)
                 Me.Page.CommitTransaction(sender)
             Catch ex As Exception
@@ -1048,47 +829,34 @@ Public Class BaseOrdersTableControl
                 Me.Page.ShouldSaveControlsToSession = True
                 Me.Page.CloseWindow(True)
             End If
-
         End Sub
 
         Public Overridable Sub OrdersExportCSVButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 DbUtils.StartTransaction()
                 Dim wc As WhereClause = CreateWhereClause()
                 Dim orders As OrderBy = Nothing
-
                 orders = CreateOrderBy()
-
                 Dim columns() As BaseColumn = {OrdersTable.CustomerID, OrdersTable.EmployeeID, OrdersTable.OrderDate, OrdersTable.RequiredDate, OrdersTable.ShippedDate, OrdersTable.ShipVia, OrdersTable.Freight, OrdersTable.ShipName, OrdersTable.CreatedOn, OrdersTable.UpdatedOn, Nothing}
-
                 Dim export As New ExportDataToCSV(OrdersTable.Instance, wc, orders, columns)
-
                 export.Export(Me.Page.Response)
                 Me.Page.CommitTransaction(sender)
-
             Catch ex As Exception
                 Me.Page.RollBackTransaction(sender)
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
                 DbUtils.EndTransaction()
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersExportExcelButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 DbUtils.StartTransaction()
                 Dim wc As WhereClause = CreateWhereClause()
                 Dim orders As OrderBy = Nothing
-
                 orders = CreateOrderBy()
-
                 Dim export As New ExportDataToExcel(OrdersTable.Instance, wc, orders)
-
                 export.AddColumn(New ExcelColumn(OrdersTable.CustomerID, "Default"))
                 export.AddColumn(New ExcelColumn(OrdersTable.EmployeeID, "Default"))
                 export.AddColumn(New ExcelColumn(OrdersTable.OrderDate, "Short Date"))
@@ -1101,24 +869,19 @@ Public Class BaseOrdersTableControl
                 export.AddColumn(New ExcelColumn(OrdersTable.UpdatedOn, "Short Date"))
                 export.Export(Me.Page.Response)
                 Me.Page.CommitTransaction(sender)
-
             Catch ex As Exception
                 Me.Page.RollBackTransaction(sender)
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
                 DbUtils.EndTransaction()
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersImportButton_Click(ByVal sender As Object, ByVal e As ImageClickEventArgs)
-
             Try
                 DbUtils.StartTransaction()
                 Me.Page.CommitTransaction(sender)
-
             Catch ex As Exception
                 Me.Page.RollBackTransaction(sender)
                 Me.Page.ErrorOnPage = True
@@ -1126,21 +889,17 @@ Public Class BaseOrdersTableControl
             Finally
                 DbUtils.EndTransaction()
             End Try
-
         End Sub
         Public Overridable Sub OrdersNewButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Dim url As String = "../Orders/AddOrders.aspx"
             Dim appName As String = Nothing
             Dim appField As String = Nothing
             Dim okToRedirect As Boolean = True
             Dim msg As String = Nothing
             Dim focusId As String = Nothing
-
             Try
                 DbUtils.StartTransaction
                 url = ModifyRedirectUrl(url, "", false)
-
                 url = Me.Page.ModifyRedirectUrl(url, "", False)
                 Me.Page.CommitTransaction(sender)
             Catch ex As Exception
@@ -1158,17 +917,12 @@ Public Class BaseOrdersTableControl
                 Me.Page.ShouldSaveControlsToSession = True
                 Me.Page.CloseWindow(True)
             End If
-
         End Sub
         Public Overridable Sub OrdersPDFButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 DbUtils.StartTransaction()
-
                 Dim report As New PDFReport
-
                 report.SpecificReportFileName = Me.Page.Server.MapPath("ShowOrdersTableInTable.OrdersPDFButton.report")
-
                 report.Title = "Orders"
                 report.AddColumn(OrdersTable.CustomerID.Name, ReportEnum.Align.Left, "${CustomerID}", ReportEnum.Align.Left, 28)
                 report.AddColumn(OrdersTable.EmployeeID.Name, ReportEnum.Align.Left, "${EmployeeID}", ReportEnum.Align.Left, 20)
@@ -1180,27 +934,20 @@ Public Class BaseOrdersTableControl
                 report.AddColumn(OrdersTable.ShipName.Name, ReportEnum.Align.Left, "${ShipName}", ReportEnum.Align.Left, 28)
                 report.AddColumn(OrdersTable.CreatedOn.Name, ReportEnum.Align.Left, "${CreatedOn}", ReportEnum.Align.Left, 20)
                 report.AddColumn(OrdersTable.UpdatedOn.Name, ReportEnum.Align.Left, "${UpdatedOn}", ReportEnum.Align.Left, 20)
-
                 Dim rowsPerBatch As Integer = 5000
                 Dim numRows As Integer = 0
                 report.Page = Page.GetResourceValue("Txt:Page", "ValraNix")
                 report.ApplicationPath = Me.Page.MapPath(Me.Page.Request.ApplicationPath)
                 Dim wc As WhereClause = CreateWhereClause()
-
                 Dim orders As OrderBy = CreateOrderBy()
-
                 Dim iCount As Integer = 0
                 Dim totalRows As Integer = OrdersTable.GetRecordCount(wc)
-
                 Dim columns As ColumnList = OrdersTable.GetColumnList()
-
                 Dim records() As OrdersRecord = Nothing
-
                 Do
                     records = Business.OrdersTable.GetRecords(wc, orders, iCount, rowsPerBatch)
                     If ((Not (records) Is Nothing)) AndAlso ((records.Length > 0)) AndAlso (wc.RunQuery) Then
                         Dim rec As OrdersRecord
-
                         For Each rec In records
                             report.AddData("${CustomerID}", rec.Format(OrdersTable.CustomerID), ReportEnum.Align.Left)
                             report.AddData("${EmployeeID}", rec.Format(OrdersTable.EmployeeID), ReportEnum.Align.Left, 100)
@@ -1212,7 +959,6 @@ Public Class BaseOrdersTableControl
                             report.AddData("${ShipName}", rec.Format(OrdersTable.ShipName), ReportEnum.Align.Left, 100)
                             report.AddData("${CreatedOn}", rec.Format(OrdersTable.CreatedOn), ReportEnum.Align.Left, 100)
                             report.AddData("${UpdatedOn}", rec.Format(OrdersTable.UpdatedOn), ReportEnum.Align.Left, 100)
-
                             report.WriteRow()
                         Next
                         iCount = iCount + 1
@@ -1222,20 +968,16 @@ Public Class BaseOrdersTableControl
                 report.Close()
                 Utils.NetUtils.WriteResponseBinaryAttachment(Me.Page.Response, report.Title + ".pdf", report.ReportInByteArray, 0, True)
                 Me.Page.CommitTransaction(sender)
-
             Catch ex As Exception
                 Me.Page.RollBackTransaction(sender)
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
                 DbUtils.EndTransaction()
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersRefreshButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 Dim OrdersControl As OrdersTableControl = CType(Me.Page.FindControlRecursively("OrdersTableControl"), OrdersTableControl)
                 OrdersControl.ResetData = True
@@ -1244,44 +986,32 @@ Public Class BaseOrdersTableControl
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
-        Public Overridable Sub OrdersResetButton_Click(ByVal Sender As Object, ByVal args As ImageClickEventArgs) 
-
+        Public Overridable Sub OrdersResetButton_Click(ByVal Sender As Object, ByVal args As ImageClickEventArgs)
             Try
-
                 Me.OrdersSearch.Text = ""
-
                 Me.CurrentSortOrder.Reset()
                 If Me.InSession(Me, "Order_By") Then
                     Me.CurrentSortOrder = OrderBy.FromXmlString(Me.GetFromSession(Me, "Order_By", Nothing))
                 Else
                     Me.CurrentSortOrder = New OrderBy(true, true)
                 End If
-
                 Me.DataChanged = True
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersWordButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
-
             Try
                 DbUtils.StartTransaction()
                 Dim report As New WordReport
-
                 report.SpecificReportFileName = Me.Page.Server.MapPath("ShowOrdersTableInTable.OrdersWordButton.word")
-
                 report.Title = "Orders"
                 report.AddColumn(OrdersTable.CustomerID.Name, ReportEnum.Align.Left, "${CustomerID}", ReportEnum.Align.Left, 28)
                 report.AddColumn(OrdersTable.EmployeeID.Name, ReportEnum.Align.Left, "${EmployeeID}", ReportEnum.Align.Left, 20)
@@ -1298,19 +1028,15 @@ Public Class BaseOrdersTableControl
                 Dim rowsPerBatch As Integer = 5000
                 Dim iCount As Integer = 0
                 Dim numRows As Integer = 0
-
                 Dim totalRows As Integer = OrdersTable.GetRecordCount(wc)
                 report.Page = Page.GetResourceValue("Txt:Page", "ValraNix")
                 report.ApplicationPath = Me.Page.MapPath(Me.Page.Request.ApplicationPath)
-
                 Dim columns As ColumnList = OrdersTable.GetColumnList()
-
                 Dim records() As OrdersRecord = Nothing
                 Do
                     records = Business.OrdersTable.GetRecords(wc, orders, iCount, rowsPerBatch)
                     If ((Not (records) Is Nothing)) AndAlso ((records.Length > 0)) AndAlso (wc.RunQuery) Then
                         Dim rec As OrdersRecord
-
                         For Each rec In records
                             report.AddData("${CustomerID}", rec.Format(OrdersTable.CustomerID), ReportEnum.Align.Left)
                             report.AddData("${EmployeeID}", rec.Format(OrdersTable.EmployeeID), ReportEnum.Align.Left, 100)
@@ -1322,7 +1048,6 @@ Public Class BaseOrdersTableControl
                             report.AddData("${ShipName}", rec.Format(OrdersTable.ShipName), ReportEnum.Align.Left, 100)
                             report.AddData("${CreatedOn}", rec.Format(OrdersTable.CreatedOn), ReportEnum.Align.Left, 100)
                             report.AddData("${UpdatedOn}", rec.Format(OrdersTable.UpdatedOn), ReportEnum.Align.Left, 100)
-
                             report.WriteRow()
                         Next
                         iCount = iCount + 1
@@ -1332,44 +1057,33 @@ Public Class BaseOrdersTableControl
                 report.save()
                 Utils.NetUtils.WriteResponseBinaryAttachment(Me.Page.Response, report.Title + ".doc", report.ReportInByteArray, 0, True)
                 Me.Page.CommitTransaction(sender)
-
             Catch ex As Exception
                 Me.Page.RollBackTransaction(sender)
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
                 DbUtils.EndTransaction()
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersFilterButton_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Try
                 Me.DataChanged = True
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 
         Public Overridable Sub OrdersSearchButton_Click(ByVal sender As Object, ByVal args As EventArgs)
-
             Try
                 Me.DataChanged = True
-
             Catch ex As Exception
                 Me.Page.ErrorOnPage = True
                 Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
-
             Finally
             End Try
-
         End Sub
 #End Region ' Event Handlers
 
@@ -1389,7 +1103,6 @@ Public Class BaseOrdersTableControl
             Get
                 Return Me._PageSize
             End Get
-
             Set(ByVal value As Integer)
                 Me._PageSize = value
             End Set
@@ -1400,7 +1113,6 @@ Public Class BaseOrdersTableControl
             Get
                 Return Me._PageIndex
             End Get
-
             Set(ByVal value As Integer)
                 Me._PageIndex = value
             End Set
@@ -1411,7 +1123,6 @@ Public Class BaseOrdersTableControl
             Get
                 Return Me._TotalRecords
             End Get
-
             Set(ByVal value As Integer)
                 If Me.PageSize > 0 Then
                     Me.TotalPages = CInt(Math.Ceiling(CType(value, Double) / CType(Me.PageSize, Double)))
@@ -1461,16 +1172,6 @@ Public Class BaseOrdersTableControl
             End Set
         End Property
         Private _ResetData As Boolean = False
-
-        Public Property AddNewRecord() As Integer
-            Get
-                Return Me._AddNewRecord
-            End Get
-            Set(ByVal value As Integer)
-                Me._AddNewRecord = value
-            End Set
-        End Property
-        Private _AddNewRecord As Integer = 0
 
         Public Property CurrentSortOrder() As OrderBy
             Get
@@ -1670,18 +1371,6 @@ Public Class BaseOrdersTableControl
 
 #Region "Get Selected records"
 
-        Public Overridable Function GetSelectedRecordIndex() As Integer
-            Dim counter As Integer = 0
-            Dim recControl As OrdersTableControlRow
-            For Each recControl In Me.GetRecordControls()
-                If recControl.OrdersRecordRowSelection.Checked Then
-                    Return counter
-                End If
-                counter += 1
-            Next
-            Return -1
-        End Function
-
         Public Overridable Function GetSelectedRecordControl() As OrdersTableControlRow
             Dim selectedList() As OrdersTableControlRow = Me.GetSelectedRecordControls()
             If selectedList.Length = 0 Then
@@ -1691,7 +1380,6 @@ Public Class BaseOrdersTableControl
         End Function
 
         Public Overridable Function GetSelectedRecordControls() As OrdersTableControlRow()
-
             Dim recControl As OrdersTableControlRow
             Dim selectedList As ArrayList = New ArrayList(25)
             For Each recControl In Me.GetRecordControls()
@@ -1711,23 +1399,16 @@ Public Class BaseOrdersTableControl
             If recList.Length = 0 Then
                 Throw new Exception(Page.GetResourceValue("Err:NoRecSelected", "ValraNix"))
             End If
-
             Dim recCtl As OrdersTableControlRow
             For Each recCtl In  recList
                 If deferDeletion Then
                     If Not recCtl.IsNewRecord Then
-
                         Me.AddToDeletedRecordIds(recCtl)
-
                     End If
                     recCtl.Visible = False
-
                     recCtl.OrdersRecordRowSelection.Checked = False
-
                 Else
-
                     recCtl.Delete()
-
                     Me.DataChanged = True
                     Me.ResetData = True
                 End If
@@ -1746,12 +1427,11 @@ Public Class BaseOrdersTableControl
             End If
             Dim repItem As System.Web.UI.WebControls.RepeaterItem
             For Each repItem In rep.Items
-                Dim recControl as OrdersTableControlRow 
+                Dim recControl as OrdersTableControlRow
                 recControl = CType(repItem.FindControl("OrdersTableControlRow"), OrdersTableControlRow)
                 recList.Add(recControl)
             Next
             Return DirectCast(recList.ToArray(GetType(OrdersTableControlRow)), OrdersTableControlRow())
-
         End Function
 
         Public Shadows ReadOnly Property Page() As ValraNix.UI.BaseApplicationPage
@@ -1763,5 +1443,4 @@ Public Class BaseOrdersTableControl
 #End Region
 
     End Class
-
 End Namespace
