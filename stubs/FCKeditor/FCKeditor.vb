@@ -46,7 +46,7 @@ Namespace FredCK.FCKeditorV2
         End Sub
 
         Protected Overrides Sub RenderContents(writer As HtmlTextWriter)
-            writer.WriteLine()
+            writer.Write(vbLf)
             HttpUtility.HtmlEncode(Value, writer)
         End Sub
 
