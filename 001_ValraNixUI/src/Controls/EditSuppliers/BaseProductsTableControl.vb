@@ -1453,11 +1453,6 @@ Public Class BaseProductsTableControl
                 Me._DataSource = value
             End Set
         End Property
-        ''' <summary>
-        ''' Records are excluded from serialization. The grid is rebuilt from the database on every
-        ''' reload.
-        ''' </summary>
-        <System.NonSerialized()> _
         Private _DataSource() As ProductsRecord = Nothing
 
 

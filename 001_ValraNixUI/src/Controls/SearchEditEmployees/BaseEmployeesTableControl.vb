@@ -368,7 +368,7 @@ Public Class BaseEmployeesTableControl
             Dim wc As WhereClause = New WhereClause()
             ' The MasterPageKey is an xml key that points to the master table record.
             Dim masterPageKeyValue As New KeyValue()
-            Dim tempRecordControl As ValraNix.UI.Controls.MasterEditEmployees.EmployeesRecordControl = CType(MiscUtils.FindControlRecursively(Me.Page, "EmployeesRecordControl"), ValraNix.UI.Controls.MasterEditEmployees.EmployeesRecordControl)
+            Dim tempRecordControl As ValraNix.UI.Controls.SearchEditEmployees.EmployeesRecordControl = CType(MiscUtils.FindControlRecursively(Me.Page, "EmployeesRecordControl"), ValraNix.UI.Controls.SearchEditEmployees.EmployeesRecordControl)
             If (Not IsNothing(tempRecordControl)) AndAlso _
                 (Not IsNothing(tempRecordControl.GetRecord())) AndAlso _
                 (Not IsNothing(CType(tempRecordControl.GetRecord(), ValraNix.Business.EmployeesRecord).EmployeeID)) _

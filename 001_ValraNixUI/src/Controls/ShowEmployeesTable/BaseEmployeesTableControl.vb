@@ -1,0 +1,614 @@
+Imports System.Text.RegularExpressions
+Imports System.Web
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports BaseClasses
+Imports BaseClasses.Data
+Imports BaseClasses.Utils
+Imports ValraNix.Business
+
+Namespace Controls.ShowEmployeesTable
+
+''' <summary>
+''' The generated superclass for the <see cref="EmployeesTableControl"></see> class: the employees
+''' list with its search box, sorting, paging, exports and deletes.
+''' </summary>
+Public Class BaseEmployeesTableControl
+    Inherits BaseApplicationTableControl
+
+    Protected Overridable Sub Control_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+      If Not Me.Page.IsPostBack AndAlso Me.InSession(Me.EmployeesSearch) Then
+        Me.EmployeesSearch.Text = Me.GetFromSession(Me.EmployeesSearch)
+      End If
+      If InSession(Me, "Order_By") Then
+        Me.CurrentSortOrder = OrderBy.FromXmlString(Me.GetFromSession(Me, "Order_By", Nothing))
+      Else
+        Me.CurrentSortOrder = New OrderBy(True, True)
+      End If
+      Me.PageSize = CInt(Me.GetFromSession(Me, "Page_Size", "10"))
+      Me.PageIndex = CInt(Me.GetFromSession(Me, "Page_Index", "0"))
+      Me.ClearControlsFromSession()
+    End Sub
+
+    Protected Overridable Sub Control_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+      Me.SaveControlsToSession_Ajax()
+      EmployeesDeleteButton.Attributes.Add("onClick", "return (confirm('" & Me.Page.GetResourceValue("DeleteConfirm", "ValraNix") & "'));")
+
+      AddHandler EmployeesPagination.FirstPage.Click, AddressOf EmployeesPagination_FirstPage_Click
+      AddHandler EmployeesPagination.LastPage.Click, AddressOf EmployeesPagination_LastPage_Click
+      AddHandler EmployeesPagination.NextPage.Click, AddressOf EmployeesPagination_NextPage_Click
+      AddHandler EmployeesPagination.PageSizeButton.Click, AddressOf EmployeesPagination_PageSizeButton_Click
+      AddHandler EmployeesPagination.PreviousPage.Click, AddressOf EmployeesPagination_PreviousPage_Click
+
+      AddHandler AddressLabel.Click, AddressOf AddressLabel_Click
+      AddHandler EmailAddressLabel.Click, AddressOf EmailAddressLabel_Click
+      AddHandler ExtensionLabel.Click, AddressOf ExtensionLabel_Click
+      AddHandler HomePhoneLabel.Click, AddressOf HomePhoneLabel_Click
+      AddHandler ReportsToLabel1.Click, AddressOf ReportsToLabel1_Click
+      AddHandler TitleLabel.Click, AddressOf TitleLabel_Click
+      AddHandler TitleOfCourtesyLabel.Click, AddressOf TitleOfCourtesyLabel_Click
+
+      AddHandler Me.EmployeesDeleteButton.Click, AddressOf EmployeesDeleteButton_Click
+      AddHandler Me.EmployeesExportCSVButton.Click, AddressOf EmployeesExportCSVButton_Click
+      AddHandler Me.EmployeesExportExcelButton.Click, AddressOf EmployeesExportExcelButton_Click
+      Me.EmployeesImportButton.PostBackUrl = "../Shared/SelectFileToImport.aspx?TableName=Employees"
+      Me.EmployeesImportButton.Attributes("onClick") = "window.open('" & Me.Page.EncryptUrlParameter(Me.EmployeesImportButton.PostBackUrl) & "','importWindow', 'width=700, height=500,top=' +(screen.availHeight-500)/2 + ',left=' + (screen.availWidth-700)/2+ ', resizable=yes, scrollbars=yes,modal=yes'); return false;"
+      AddHandler Me.EmployeesPDFButton.Click, AddressOf EmployeesPDFButton_Click
+      AddHandler Me.EmployeesRefreshButton.Click, AddressOf EmployeesRefreshButton_Click
+      AddHandler Me.EmployeesResetButton.Click, AddressOf EmployeesResetButton_Click
+      AddHandler Me.EmployeesWordButton.Click, AddressOf EmployeesWordButton_Click
+      AddHandler Me.EmployeesSearchButton.Button.Click, AddressOf EmployeesSearchButton_Click
+      AddHandler Me.EmployeesFilterButton.Button.Click, AddressOf EmployeesFilterButton_Click
+    End Sub
+
+    Public Overridable Sub LoadData()
+      Try
+        Dim wc As WhereClause = Me.CreateWhereClause()
+        Dim sortOrder As OrderBy = CreateOrderBy()
+        Me.TotalRecords = EmployeesTable.GetRecordCount(wc)
+        If Me.TotalPages <= 0 OrElse Me.PageIndex < 0 Then
+          PageIndex = 0
+        ElseIf Me.DisplayLastPage OrElse Me.PageIndex >= Me.TotalPages Then
+          PageIndex = Me.TotalPages - 1
+        End If
+        If Me.TotalRecords <= 0 Then
+          Me.DataSource = New EmployeesRecord() {}
+        Else
+          Me.DataSource = EmployeesTable.GetRecords(wc, sortOrder, Me.PageIndex, Me.PageSize)
+        End If
+        EmployeesToggleAll.Checked = False
+      Catch ex As Exception
+        Dim msg As String = ex.Message
+        If ex.InnerException IsNot Nothing Then msg = msg & " InnerException: " & ex.InnerException.Message
+        Throw New Exception(msg, ex.InnerException)
+      End Try
+    End Sub
+
+    Public Overrides Sub DataBind()
+      MyBase.DataBind()
+      If Me.DataSource Is Nothing Then Return
+      Me.BindPaginationControls()
+      Dim panel As Repeater = CType(Me.FindControl("EmployeesTableControlRepeater"), Repeater)
+      If panel Is Nothing Then Return
+      panel.DataSource = Me.DataSource
+      panel.DataBind()
+      Dim index As Integer = 0
+      For Each repItem As RepeaterItem In panel.Items
+        Dim recCtl As EmployeesTableControlRow = CType(repItem.FindControl("EmployeesTableControlRow"), EmployeesTableControlRow)
+        recCtl.DataSource = Me.DataSource(index)
+        recCtl.DataBind()
+        index += 1
+      Next
+    End Sub
+
+    Public Overridable Sub RegisterPostback()
+      Page.RegisterPostBackTrigger(MiscUtils.FindControlRecursively(Me, "EmployeesExportCSVButton"))
+      Page.RegisterPostBackTrigger(MiscUtils.FindControlRecursively(Me, "EmployeesExportExcelButton"))
+      Page.RegisterPostBackTrigger(MiscUtils.FindControlRecursively(Me, "EmployeesPDFButton"))
+      Page.RegisterPostBackTrigger(MiscUtils.FindControlRecursively(Me, "EmployeesWordButton"))
+    End Sub
+
+    Protected Overridable Sub BindPaginationControls()
+      Me.EmployeesPagination.FirstPage.Enabled = Not (Me.PageIndex = 0)
+      Me.EmployeesPagination.LastPage.Enabled = Me.TotalPages > 0 AndAlso Not (Me.PageIndex = Me.TotalPages - 1)
+      Me.EmployeesPagination.NextPage.Enabled = Me.TotalPages > 0 AndAlso Not (Me.PageIndex = Me.TotalPages - 1)
+      Me.EmployeesPagination.PreviousPage.Enabled = Not (Me.PageIndex = 0)
+      Me.EmployeesPagination.CurrentPage.Text = If(Me.TotalPages > 0, (Me.PageIndex + 1).ToString(), "0")
+      Me.EmployeesPagination.PageSize.Text = Me.PageSize.ToString()
+      Me.EmployeesPagination.TotalItems.Text = Me.TotalRecords.ToString()
+      Me.EmployeesPagination.TotalPages.Text = Me.TotalPages.ToString()
+    End Sub
+
+    Public Overridable Sub SaveData()
+      For Each recCtl As EmployeesTableControlRow In Me.GetRecordControls()
+        If recCtl.Visible Then recCtl.SaveData()
+      Next
+      Me.DataChanged = True
+      Me.ResetData = True
+    End Sub
+
+    Public Overridable Function CreateOrderBy() As OrderBy
+      Return Me.CurrentSortOrder
+    End Function
+
+    Protected Overridable Function SearchColumns() As BaseColumn()
+      Return New BaseColumn() {EmployeesTable.LastName, EmployeesTable.FirstName, EmployeesTable.Title, EmployeesTable.City, EmployeesTable.Country}
+    End Function
+
+    Public Overridable Function CreateWhereClause() As WhereClause
+      EmployeesTable.Instance.InnerFilter = Nothing
+      Dim wc As WhereClause = New WhereClause()
+      If IsValueSelected(EmployeesSearch) Then
+        Dim search As WhereClause = New WhereClause()
+        For Each col As BaseColumn In SearchColumns()
+          search.iOR(col, BaseFilter.ComparisonOperator.Contains, EmployeesSearch.Text.Trim(), True, False)
+        Next
+        wc.iAND(search)
+      End If
+      Return wc
+    End Function
+
+    Public Overridable Function CreateWhereClause(ByVal searchText As String, ByVal fromSearchControl As String, ByVal AutoTypeAheadSearch As String, ByVal AutoTypeAheadWordSeparators As String) As WhereClause
+      EmployeesTable.Instance.InnerFilter = Nothing
+      Dim wc As WhereClause = New WhereClause()
+      If MiscUtils.IsValueSelected(searchText) AndAlso fromSearchControl = "EmployeesSearch" Then
+        Dim search As WhereClause = New WhereClause()
+        For Each col As BaseColumn In SearchColumns()
+          search.iOR(col, BaseFilter.ComparisonOperator.Starts_With, searchText.Trim(), True, False)
+          search.iOR(col, BaseFilter.ComparisonOperator.Contains, " " & searchText.Trim(), True, False)
+        Next
+        wc.iAND(search)
+      End If
+      Return wc
+    End Function
+
+    Public Overridable Function GetAutoCompletionList_EmployeesSearch(ByVal prefixText As String, ByVal count As Integer) As String()
+      Dim resultList As New ArrayList()
+      Dim wc As WhereClause = CreateWhereClause(prefixText, "EmployeesSearch", "WordsStartingWithSearchString", "[^a-zA-Z0-9]")
+      For Each record As EmployeesRecord In EmployeesTable.GetRecords(wc, Nothing, 0, 100)
+        For Each col As BaseColumn In SearchColumns()
+          Dim resultItem As String = record.Format(col)
+          If resultList.Count < count AndAlso resultItem IsNot Nothing AndAlso resultItem.ToUpper().Contains(prefixText.ToUpper()) AndAlso Not resultList.Contains(resultItem) Then
+            resultList.Add(resultItem)
+            Exit For
+          End If
+        Next
+      Next
+      resultList.Sort()
+      Return CType(resultList.ToArray(GetType(String)), String())
+    End Function
+
+    Protected Overridable Sub Control_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+      Try
+        DbUtils.StartTransaction()
+        Me.RegisterPostback()
+        If Not Page.ErrorOnPage AndAlso (Page.IsPageRefresh OrElse Me.DataChanged OrElse Me.ResetData) Then
+          Me.LoadData()
+          Me.DataBind()
+        End If
+      Catch ex As Exception
+        Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
+      Finally
+        DbUtils.EndTransaction()
+      End Try
+    End Sub
+
+    Protected Overrides Sub SaveControlsToSession()
+      MyBase.SaveControlsToSession()
+      SaveToSession(Me.EmployeesSearch, Me.EmployeesSearch.Text)
+      If Me.CurrentSortOrder IsNot Nothing Then Me.SaveToSession(Me, "Order_By", Me.CurrentSortOrder.ToXmlString())
+      Me.SaveToSession(Me, "Page_Index", Me.PageIndex.ToString())
+      Me.SaveToSession(Me, "Page_Size", Me.PageSize.ToString())
+    End Sub
+
+    Protected Sub SaveControlsToSession_Ajax()
+      SaveToSession("EmployeesSearch_Ajax", Me.EmployeesSearch.Text)
+      HttpContext.Current.Session("AppRelativeVirtualPath") = Page.AppRelativeVirtualPath
+    End Sub
+
+    Protected Overrides Sub ClearControlsFromSession()
+      MyBase.ClearControlsFromSession()
+      RemoveFromSession(Me.EmployeesSearch)
+      RemoveFromSession(Me, "Order_By")
+      RemoveFromSession(Me, "Page_Index")
+      RemoveFromSession(Me, "Page_Size")
+    End Sub
+
+    Protected Overrides Sub LoadViewState(ByVal savedState As Object)
+      MyBase.LoadViewState(savedState)
+      Dim orderByStr As String = CType(ViewState("EmployeesTableControl_OrderBy"), String)
+      If orderByStr IsNot Nothing AndAlso orderByStr.Trim <> "" Then
+        Me.CurrentSortOrder = OrderBy.FromXmlString(orderByStr)
+      Else
+        Me.CurrentSortOrder = New OrderBy(True, True)
+      End If
+      If ViewState("Page_Index") IsNot Nothing Then Me.PageIndex = CInt(ViewState("Page_Index"))
+      If ViewState("Page_Size") IsNot Nothing Then Me.PageSize = CInt(ViewState("Page_Size"))
+    End Sub
+
+    Protected Overrides Function SaveViewState() As Object
+      If Me.CurrentSortOrder IsNot Nothing Then ViewState("EmployeesTableControl_OrderBy") = Me.CurrentSortOrder.ToXmlString()
+      ViewState("Page_Index") = Me.PageIndex
+      ViewState("Page_Size") = Me.PageSize
+      Return MyBase.SaveViewState()
+    End Function
+
+    Public Overridable Sub EmployeesPagination_FirstPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Me.PageIndex = 0
+      Me.DataChanged = True
+    End Sub
+
+    Public Overridable Sub EmployeesPagination_LastPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Me.DisplayLastPage = True
+      Me.DataChanged = True
+    End Sub
+
+    Public Overridable Sub EmployeesPagination_NextPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Me.PageIndex += 1
+      Me.DataChanged = True
+    End Sub
+
+    Public Overridable Sub EmployeesPagination_PageSizeButton_Click(ByVal sender As Object, ByVal args As EventArgs)
+      Try
+        Me.DataChanged = True
+        Me.PageSize = Integer.Parse(Me.EmployeesPagination.PageSize.Text)
+        Me.PageIndex = Integer.Parse(Me.EmployeesPagination.CurrentPage.Text) - 1
+      Catch ex As Exception
+        Page.ErrorOnPage = True
+        Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
+      End Try
+    End Sub
+
+    Public Overridable Sub EmployeesPagination_PreviousPage_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      If Me.PageIndex > 0 Then Me.PageIndex -= 1
+      Me.DataChanged = True
+    End Sub
+
+    Protected Overridable Sub SortBy(ByVal col As BaseColumn)
+      Dim sd As OrderByItem = Me.CurrentSortOrder.Find(col)
+      If sd Is Nothing Then
+        Me.CurrentSortOrder.Reset()
+        Me.CurrentSortOrder.Add(col, OrderByItem.OrderDir.Asc)
+      Else
+        sd.Reverse()
+      End If
+      Me.DataChanged = True
+    End Sub
+
+    Public Overridable Sub AddressLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
+      SortBy(EmployeesTable.Address)
+    End Sub
+
+    Public Overridable Sub EmailAddressLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
+      SortBy(EmployeesTable.EmailAddress)
+    End Sub
+
+    Public Overridable Sub ExtensionLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
+      SortBy(EmployeesTable.Extension)
+    End Sub
+
+    Public Overridable Sub HomePhoneLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
+      SortBy(EmployeesTable.HomePhone)
+    End Sub
+
+    Public Overridable Sub ReportsToLabel1_Click(ByVal sender As Object, ByVal args As EventArgs)
+      SortBy(EmployeesTable.ReportsTo)
+    End Sub
+
+    Public Overridable Sub TitleLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
+      SortBy(EmployeesTable.Title)
+    End Sub
+
+    Public Overridable Sub TitleOfCourtesyLabel_Click(ByVal sender As Object, ByVal args As EventArgs)
+      SortBy(EmployeesTable.TitleOfCourtesy)
+    End Sub
+
+    Public Overridable Sub EmployeesDeleteButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Try
+        DbUtils.StartTransaction()
+        If Not Page.IsPageRefresh Then Me.DeleteSelectedRecords()
+        Page.CommitTransaction(sender)
+      Catch ex As Exception
+        Page.RollBackTransaction(sender)
+        Page.ErrorOnPage = True
+        Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
+      Finally
+        DbUtils.EndTransaction()
+      End Try
+    End Sub
+
+    Protected Overridable Function ExportColumns() As BaseColumn()
+      Return New BaseColumn() {EmployeesTable.LastName, EmployeesTable.FirstName, EmployeesTable.Title, EmployeesTable.TitleOfCourtesy, EmployeesTable.BirthDate, EmployeesTable.HireDate, EmployeesTable.Address, EmployeesTable.City, EmployeesTable.Region, EmployeesTable.PostalCode, EmployeesTable.Country, EmployeesTable.HomePhone, EmployeesTable.Extension, EmployeesTable.EmailAddress, EmployeesTable.ReportsTo}
+    End Function
+
+    Public Overridable Sub EmployeesExportCSVButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Try
+        DbUtils.StartTransaction()
+        Dim exporter As New ExportDataToCSV(EmployeesTable.Instance, Me.CreateWhereClause(), Me.CreateOrderBy(), ExportColumns())
+        exporter.Export(Page.Response)
+        Page.CommitTransaction(sender)
+      Catch ex As Exception
+        Page.RollBackTransaction(sender)
+        Page.ErrorOnPage = True
+        Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
+      Finally
+        DbUtils.EndTransaction()
+      End Try
+    End Sub
+
+    Public Overridable Sub EmployeesExportExcelButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Try
+        DbUtils.StartTransaction()
+        Dim exporter As New ExportDataToExcel(EmployeesTable.Instance, Me.CreateWhereClause(), Me.CreateOrderBy())
+        For Each col As BaseColumn In ExportColumns()
+          exporter.AddColumn(New ExcelColumn(col, "Default"))
+        Next
+        exporter.Export(Page.Response)
+        Page.CommitTransaction(sender)
+      Catch ex As Exception
+        Page.RollBackTransaction(sender)
+        Page.ErrorOnPage = True
+        Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
+      Finally
+        DbUtils.EndTransaction()
+      End Try
+    End Sub
+
+    ' Fills a PDF or Word report with the listed employees, all pages of the current search and sort.
+    Protected Overridable Sub FillReport(ByVal report As Object)
+      Dim rpt As Object = report
+      rpt.Title = "Employees"
+      rpt.Page = Page.GetResourceValue("Txt:Page", "ValraNix")
+      rpt.ApplicationPath = Page.MapPath(Page.Request.ApplicationPath)
+      For Each col As BaseColumn In ExportColumns()
+        rpt.AddColumn(col.Name, ReportTools.Shared.ReportEnum.Align.Left, "${" & col.Name & "}", ReportTools.Shared.ReportEnum.Align.Left, 15)
+      Next
+      Dim wc As WhereClause = Me.CreateWhereClause()
+      For Each record As EmployeesRecord In EmployeesTable.GetRecords(wc, Me.CreateOrderBy(), 0, 5000)
+        For Each col As BaseColumn In ExportColumns()
+          rpt.AddData("${" & col.Name & "}", record.Format(col), ReportTools.Shared.ReportEnum.Align.Left, 100)
+        Next
+        rpt.WriteRow()
+      Next
+    End Sub
+
+    Public Overridable Sub EmployeesPDFButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Try
+        DbUtils.StartTransaction()
+        Dim _report As New ReportTools.ReportCreator.PDFReport()
+        _report.SpecificReportFileName = Page.Server.MapPath("ShowEmployeesTable.EmployeesPDFButton.report")
+        FillReport(_report)
+        _report.Close()
+        Utils.NetUtils.WriteResponseBinaryAttachment(Page.Response, _report.Title & ".pdf", _report.ReportInByteArray, 0, True)
+        Page.CommitTransaction(sender)
+      Catch ex As Exception
+        Page.RollBackTransaction(sender)
+        Page.ErrorOnPage = True
+        Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
+      Finally
+        DbUtils.EndTransaction()
+      End Try
+    End Sub
+
+    Public Overridable Sub EmployeesWordButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Try
+        DbUtils.StartTransaction()
+        Dim _report As New ReportTools.ReportCreator.WordReport()
+        _report.SpecificReportFileName = Page.Server.MapPath("ShowEmployeesTable.EmployeesWordButton.word")
+        FillReport(_report)
+        _report.save()
+        Utils.NetUtils.WriteResponseBinaryAttachment(Page.Response, _report.Title & ".doc", _report.ReportInByteArray, 0, True)
+        Page.CommitTransaction(sender)
+      Catch ex As Exception
+        Page.RollBackTransaction(sender)
+        Page.ErrorOnPage = True
+        Utils.MiscUtils.RegisterJScriptAlert(Me, "BUTTON_CLICK_MESSAGE", ex.Message)
+      Finally
+        DbUtils.EndTransaction()
+      End Try
+    End Sub
+
+    Public Overridable Sub EmployeesRefreshButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Me.ResetData = True
+    End Sub
+
+    Public Overridable Sub EmployeesResetButton_Click(ByVal sender As Object, ByVal args As ImageClickEventArgs)
+      Me.EmployeesSearch.Text = ""
+      Me.CurrentSortOrder = New OrderBy(True, True)
+      Me.PageIndex = 0
+      Me.DataChanged = True
+    End Sub
+
+    Public Overridable Sub EmployeesSearchButton_Click(ByVal sender As Object, ByVal args As EventArgs)
+      Me.PageIndex = 0
+      Me.DataChanged = True
+    End Sub
+
+    Public Overridable Sub EmployeesFilterButton_Click(ByVal sender As Object, ByVal args As EventArgs)
+      Me.PageIndex = 0
+      Me.DataChanged = True
+    End Sub
+
+    Public Property PageSize As Integer
+    Public Property PageIndex As Integer
+    Public Property TotalPages As Integer
+    Public Property DisplayLastPage As Boolean
+    Public Property DataChanged As Boolean = False
+    Public Property ResetData As Boolean = False
+    Public Property CurrentSortOrder As OrderBy = Nothing
+    Public Property DataSource As EmployeesRecord() = Nothing
+
+    Private _TotalRecords As Integer
+    Public Property TotalRecords() As Integer
+      Get
+        Return _TotalRecords
+      End Get
+      Set(ByVal value As Integer)
+        If Me.PageSize > 0 Then Me.TotalPages = CInt(Math.Ceiling(value / Me.PageSize))
+        _TotalRecords = value
+      End Set
+    End Property
+
+#Region "Controls"
+    Private Function Ctl(Of T As Control)(ByVal id As String) As T
+      Return CType(MiscUtils.FindControlRecursively(Me, id), T)
+    End Function
+    Public ReadOnly Property AddressLabel() As LinkButton
+      Get
+        Return Ctl(Of LinkButton)("AddressLabel")
+      End Get
+    End Property
+    Public ReadOnly Property EmailAddressLabel() As LinkButton
+      Get
+        Return Ctl(Of LinkButton)("EmailAddressLabel")
+      End Get
+    End Property
+    Public ReadOnly Property ExtensionLabel() As LinkButton
+      Get
+        Return Ctl(Of LinkButton)("ExtensionLabel")
+      End Get
+    End Property
+    Public ReadOnly Property HomePhoneLabel() As LinkButton
+      Get
+        Return Ctl(Of LinkButton)("HomePhoneLabel")
+      End Get
+    End Property
+    Public ReadOnly Property ReportsToLabel1() As LinkButton
+      Get
+        Return Ctl(Of LinkButton)("ReportsToLabel1")
+      End Get
+    End Property
+    Public ReadOnly Property TitleLabel() As LinkButton
+      Get
+        Return Ctl(Of LinkButton)("TitleLabel")
+      End Get
+    End Property
+    Public ReadOnly Property TitleOfCourtesyLabel() As LinkButton
+      Get
+        Return Ctl(Of LinkButton)("TitleOfCourtesyLabel")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesDeleteButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesDeleteButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesExportCSVButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesExportCSVButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesExportExcelButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesExportExcelButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesImportButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesImportButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesPDFButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesPDFButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesWordButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesWordButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesRefreshButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesRefreshButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesResetButton() As ImageButton
+      Get
+        Return Ctl(Of ImageButton)("EmployeesResetButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesSearch() As TextBox
+      Get
+        Return Ctl(Of TextBox)("EmployeesSearch")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesSearchButton() As IThemeButton
+      Get
+        Return Ctl(Of Control)("EmployeesSearchButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesFilterButton() As IThemeButton
+      Get
+        Return Ctl(Of Control)("EmployeesFilterButton")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesPagination() As IPagination
+      Get
+        Return Ctl(Of Control)("EmployeesPagination")
+      End Get
+    End Property
+    Public ReadOnly Property EmployeesToggleAll() As CheckBox
+      Get
+        Return Ctl(Of CheckBox)("EmployeesToggleAll")
+      End Get
+    End Property
+#End Region
+
+    Public Overrides Function ModifyRedirectUrl(ByVal url As String, ByVal arg As String, ByVal bEncrypt As Boolean) As String
+      Return Me.Page.EvaluateExpressions(url, arg, bEncrypt, Me)
+    End Function
+
+    Public Overrides Function EvaluateExpressions(ByVal url As String, ByVal arg As String, ByVal bEncrypt As Boolean) As String
+      If Me.AreAnyUrlParametersForMe(url, arg) Then
+        Dim rc As EmployeesTableControlRow = Me.GetSelectedRecordControl()
+        If rc Is Nothing AndAlso url.IndexOf("{") >= 0 Then Throw New Exception(Page.GetResourceValue("Err:NoRecSelected", "ValraNix"))
+        Return Me.EvaluateExpressions(url, arg, If(rc Is Nothing, Nothing, rc.GetRecord()), bEncrypt)
+      End If
+      Return url
+    End Function
+
+    Public Overridable Function GetSelectedRecordControl() As EmployeesTableControlRow
+      Dim selectedList() As EmployeesTableControlRow = Me.GetSelectedRecordControls()
+      If selectedList.Length = 0 Then Return Nothing
+      Return selectedList(0)
+    End Function
+
+    Public Overridable Function GetSelectedRecordControls() As EmployeesTableControlRow()
+      Dim selectedList As New ArrayList()
+      For Each recControl As EmployeesTableControlRow In Me.GetRecordControls()
+        If recControl.EmployeesRecordRowSelection.Checked Then selectedList.Add(recControl)
+      Next
+      Return CType(selectedList.ToArray(GetType(EmployeesTableControlRow)), EmployeesTableControlRow())
+    End Function
+
+    Public Overridable Sub DeleteSelectedRecords()
+      Dim recList() As EmployeesTableControlRow = Me.GetSelectedRecordControls()
+      If recList.Length = 0 Then Throw New Exception(Page.GetResourceValue("Err:NoRecSelected", "ValraNix"))
+      For Each recCtl As EmployeesTableControlRow In recList
+        recCtl.Delete()
+      Next
+      Me.DataChanged = True
+      Me.ResetData = True
+    End Sub
+
+    Public Function GetRecordControls() As EmployeesTableControlRow()
+      Dim recList As New ArrayList()
+      Dim panel As Repeater = CType(Me.FindControl("EmployeesTableControlRepeater"), Repeater)
+      If panel IsNot Nothing Then
+        For Each repItem As RepeaterItem In panel.Items
+          recList.Add(repItem.FindControl("EmployeesTableControlRow"))
+        Next
+      End If
+      Return CType(recList.ToArray(GetType(EmployeesTableControlRow)), EmployeesTableControlRow())
+    End Function
+
+    Public Shadows ReadOnly Property Page() As BaseApplicationPage
+      Get
+        Return CType(MyBase.Page, BaseApplicationPage)
+      End Get
+    End Property
+
+End Class
+
+End Namespace
