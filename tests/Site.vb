@@ -8,6 +8,9 @@ Imports System.Runtime.CompilerServices
 Imports System.Text.RegularExpressions
 Imports Xunit
 
+' The page test classes each start a site on the one database file, so they run one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class Site
     Implements IDisposable
     Public ReadOnly Root As String = Path.GetDirectoryName(Path.GetDirectoryName(ThisFile()))
