@@ -8,7 +8,7 @@ Imports System.Runtime.CompilerServices
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-' The page test classes each start a site on the one database file, so they run one after another.
+' Each test class starts its own site on the one web root and database file: one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class Site

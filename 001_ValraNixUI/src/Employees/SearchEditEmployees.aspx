@@ -133,7 +133,7 @@
     <ValraNix:OrdersTableControl1Row ID="OrdersTableControl1Row" runat="server">
     <tr>
       <td><asp:CheckBox ID="OrdersRecordRowSelection1" runat="server" /></td>
-      <td><asp:ImageButton ID="OrdersRowViewButton1" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="View" ToolTip="View" CausesValidation="false" /> <asp:ImageButton ID="OrdersRowEditButton1" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Edit" ToolTip="Edit" CausesValidation="false" /> <asp:ImageButton ID="OrdersRowDeleteButton1" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete" CausesValidation="false" /></td>
+      <td><asp:ImageButton ID="OrdersRowViewButton1" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="View" ToolTip="View" CausesValidation="false" /> <asp:ImageButton ID="OrdersRowEditButton1" runat="server" ImageUrl="~/Images/icon_edit.gif" AlternateText="Edit" ToolTip="Edit" CausesValidation="false" /> <asp:ImageButton ID="OrdersRowDeleteButton1" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete" CausesValidation="false" /></td>
       <td><asp:TextBox ID="OrderDate1" runat="server" Columns="9" /></td>
       <td><asp:DropDownList ID="CustomerID1" runat="server" /></td>
       <td><asp:DropDownList ID="EmployeeID" runat="server" /></td>

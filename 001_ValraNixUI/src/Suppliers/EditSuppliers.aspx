@@ -49,7 +49,7 @@
     <ValraNix:ProductsTableControlRow ID="ProductsTableControlRow" runat="server">
     <tr>
       <td><asp:CheckBox ID="ProductsRecordRowSelection" runat="server" /></td>
-      <td><asp:ImageButton ID="ProductsRowEditButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Edit" ToolTip="Edit product" CausesValidation="false" />
+      <td><asp:ImageButton ID="ProductsRowEditButton" runat="server" ImageUrl="~/Images/icon_edit.gif" AlternateText="Edit" ToolTip="Edit product" CausesValidation="false" />
         <asp:ImageButton ID="ProductsRowDeleteButton" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete row" CausesValidation="false" /></td>
       <td><asp:TextBox ID="ProductName" runat="server" Columns="24" /></td>
       <td><asp:DropDownList ID="CategoryID" runat="server" /></td>

@@ -45,7 +45,7 @@
     <tr>
       <td><asp:CheckBox ID="SuppliersRecordRowSelection" runat="server" /></td>
       <td><asp:ImageButton ID="SuppliersRowUpdatePanelsButton" runat="server" ImageUrl="~/Images/icon_updatepanels.gif" AlternateText="Products" ToolTip="Show the supplier's products" CausesValidation="false" />
-        <asp:ImageButton ID="SuppliersRowEditButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Edit" ToolTip="Edit record" CausesValidation="false" />
+        <asp:ImageButton ID="SuppliersRowEditButton" runat="server" ImageUrl="~/Images/icon_edit.gif" AlternateText="Edit" ToolTip="Edit record" CausesValidation="false" />
         <asp:ImageButton ID="SuppliersRowDeleteButton" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete record" CausesValidation="false" /></td>
       <td><asp:Literal ID="CompanyName" runat="server" /></td>
       <td><asp:Literal ID="ContactName" runat="server" /></td>
