@@ -110,7 +110,7 @@ Partial Public Class EditCustomersTable
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Public WithEvents CustomersPagination As Global.ValraNix.UI.Controls.Pagination
+    Public WithEvents CustomersPagination As Global.ValraNix.UI.Pagination
 
     '''<summary>
     '''CustomersRefreshButton control.

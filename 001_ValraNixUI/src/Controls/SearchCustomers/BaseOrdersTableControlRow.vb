@@ -1068,7 +1068,7 @@ Public Class BaseOrdersTableControlRow
             End Get
         End Property
 
-        Public Overrides Function ModifyRedirectUrl(url As String, arg As String, Optional ByVal bEncrypt As Boolean = False) As String
+        Public Overrides Function ModifyRedirectUrl(url As String, arg As String, ByVal bEncrypt As Boolean) As String
             ' Passing Me lets the page resolve URL tokens against this row's record.
             Return Me.Page.EvaluateExpressions(url, arg, bEncrypt, Me)
         End Function
