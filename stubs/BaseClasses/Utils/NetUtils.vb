@@ -16,7 +16,8 @@ Namespace BaseClasses.Utils
             response.ContentType = MimeMapping.GetMimeMapping(fileName)
             response.AddHeader("Content-Disposition", "attachment; filename=""" & fileName.Replace("""", "") & """")
             If data IsNot Nothing Then response.OutputStream.Write(data, startIndex, data.Length - startIndex)
-            If endResponse Then response.End()
+            ' Mono's End() may only complete the request without stopping the page: keep its rendering out of the file.
+            If endResponse Then response.Flush() : response.SuppressContent = True : response.End()
         End Sub
     End Class
 End Namespace
