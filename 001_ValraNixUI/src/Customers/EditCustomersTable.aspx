@@ -1,7 +1,7 @@
 <%@ Page Language="C#" Inherits="ValraNix.UI.EditCustomersTable" MasterPageFile="../Master Pages/Default.master" Title="Edit Customers Table" %>
 <%@ Register TagPrefix="ValraNix" Namespace="ValraNix.UI.Controls.EditCustomersTable" Assembly="ValraNix.UI" %>
 <asp:Content ContentPlaceHolderID="PageContent" runat="server">
-<div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Customers" /></div>
+<div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Edit Customers" /></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server" />
 <asp:UpdatePanel ID="UpdatePanel1" runat="server"><ContentTemplate>
 <ValraNix:CustomersTableControl ID="CustomersTableControl" runat="server">
@@ -11,8 +11,8 @@
     <ValraNix:ThemeButton ID="CustomersSearchButton" runat="server" Button-Text="Search" />
   </div>
   <div class="toolbar">
-    <asp:ImageButton ID="CustomersAddButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Add" ToolTip="Add a row" CausesValidation="false" />
-    <asp:ImageButton ID="CustomersSaveButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Save" ToolTip="Save the changes" />
+    <asp:ImageButton ID="CustomersAddButton" runat="server" ImageUrl="~/Images/ButtonBarAdd.gif" AlternateText="Add" ToolTip="Add a row" CausesValidation="false" />
+    <asp:ImageButton ID="CustomersSaveButton" runat="server" ImageUrl="~/Images/ButtonBarSave.gif" AlternateText="Save" ToolTip="Save the changes" />
     <asp:ImageButton ID="CustomersDeleteButton" runat="server" CausesValidation="false" ImageUrl="~/Images/ButtonBarDelete.gif" AlternateText="Delete" ToolTip="Delete the selected records" />
     <asp:ImageButton ID="CustomersResetButton" runat="server" CausesValidation="false" ImageUrl="~/Images/ButtonBarReset.gif" AlternateText="Reset" ToolTip="Reset filters and search" />
     <asp:ImageButton ID="CustomersRefreshButton" runat="server" CausesValidation="false" ImageUrl="~/Images/ButtonBarRefresh.gif" AlternateText="Refresh" ToolTip="Refresh" />

@@ -1,7 +1,7 @@
 <%@ Page Language="C#" Inherits="ValraNix.UI.SearchAndShowCustomersTable" MasterPageFile="../Master Pages/Default.master" Title="Customers" %>
 <%@ Register TagPrefix="ValraNix" Namespace="ValraNix.UI.Controls.SearchAndShowCustomersTable" Assembly="ValraNix.UI" %>
 <asp:Content ContentPlaceHolderID="PageContent" runat="server">
-<div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Customers" /></div>
+<div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Search Customers" /></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server" />
 <asp:UpdatePanel ID="UpdatePanel1" runat="server"><ContentTemplate>
 <ValraNix:CustomersTableControl ID="CustomersTableControl" runat="server">

@@ -1,7 +1,7 @@
 <%@ Page Language="C#" Inherits="ValraNix.UI.SearchCustomers" MasterPageFile="../Master Pages/Default.master" Title="Search Customers" %>
 <%@ Register TagPrefix="ValraNix" Namespace="ValraNix.UI.Controls.SearchCustomers" Assembly="ValraNix.UI" %>
 <asp:Content ContentPlaceHolderID="PageContent" runat="server">
-<div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Customer" /></div>
+<div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Search Customers" /></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server" />
 <asp:UpdatePanel ID="UpdatePanel1" runat="server"><ContentTemplate>
 <ValraNix:CustomersRecordControl ID="CustomersRecordControl" runat="server">
@@ -40,9 +40,9 @@
 <ValraNix:OrdersTableControl ID="OrdersTableControl" runat="server">
   <h2>Orders</h2>
   <div class="toolbar">
-    <asp:ImageButton ID="OrdersNewButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="New" ToolTip="New order" CausesValidation="false" />
-    <asp:ImageButton ID="OrdersEditButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Edit" ToolTip="Edit the selected order" CausesValidation="false" />
-    <asp:ImageButton ID="OrdersCopyButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Copy" ToolTip="Copy the selected order" CausesValidation="false" />
+    <asp:ImageButton ID="OrdersNewButton" runat="server" ImageUrl="~/Images/ButtonBarNew.gif" AlternateText="New" ToolTip="New order" CausesValidation="false" />
+    <asp:ImageButton ID="OrdersEditButton" runat="server" ImageUrl="~/Images/ButtonBarEdit.gif" AlternateText="Edit" ToolTip="Edit the selected order" CausesValidation="false" />
+    <asp:ImageButton ID="OrdersCopyButton" runat="server" ImageUrl="~/Images/ButtonBarCopy.gif" AlternateText="Copy" ToolTip="Copy the selected order" CausesValidation="false" />
     <asp:ImageButton ID="OrdersDeleteButton" runat="server" ImageUrl="~/Images/ButtonBarDelete.gif" AlternateText="Delete" ToolTip="Delete the selected orders" CausesValidation="false" />
     <asp:ImageButton ID="OrdersExportCSVButton" runat="server" ImageUrl="~/Images/ButtonBarCSV.gif" AlternateText="Export CSV" ToolTip="Export to CSV" />
     <asp:ImageButton ID="OrdersExportExcelButton" runat="server" ImageUrl="~/Images/ButtonBarExcel.gif" AlternateText="Export Excel" ToolTip="Export to Excel" />
@@ -76,8 +76,8 @@
     <tr>
       <td><asp:CheckBox ID="OrdersRecordRowSelection" runat="server" /></td>
       <td><asp:ImageButton ID="OrdersRowViewButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="View" ToolTip="View order" CausesValidation="false" />
-        <asp:ImageButton ID="OrdersRowEditButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Edit" ToolTip="Edit order" CausesValidation="false" />
-        <asp:ImageButton ID="OrdersRowCopyButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Copy" ToolTip="Copy order" CausesValidation="false" />
+        <asp:ImageButton ID="OrdersRowEditButton" runat="server" ImageUrl="~/Images/ButtonBarEdit.gif" AlternateText="Edit" ToolTip="Edit order" CausesValidation="false" />
+        <asp:ImageButton ID="OrdersRowCopyButton" runat="server" ImageUrl="~/Images/ButtonBarCopy.gif" AlternateText="Copy" ToolTip="Copy order" CausesValidation="false" />
         <asp:ImageButton ID="OrdersRowDeleteButton" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete order" CausesValidation="false" /></td>
       <td><asp:Literal ID="OrderDate" runat="server" /></td>
       <td><asp:Literal ID="RequiredDate" runat="server" /></td>

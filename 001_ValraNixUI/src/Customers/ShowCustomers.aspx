@@ -25,9 +25,9 @@
 <ValraNix:OrdersTableControl ID="OrdersTableControl" runat="server">
   <h2>Orders</h2>
   <div class="toolbar">
-    <asp:ImageButton ID="OrdersNewButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="New" ToolTip="New order" CausesValidation="false" />
-    <asp:ImageButton ID="OrdersEditButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Edit" ToolTip="Edit the selected order" CausesValidation="false" />
-    <asp:ImageButton ID="OrdersCopyButton" runat="server" ImageUrl="~/Images/icon_view.gif" AlternateText="Copy" ToolTip="Copy the selected order" CausesValidation="false" />
+    <asp:ImageButton ID="OrdersNewButton" runat="server" ImageUrl="~/Images/ButtonBarNew.gif" AlternateText="New" ToolTip="New order" CausesValidation="false" />
+    <asp:ImageButton ID="OrdersEditButton" runat="server" ImageUrl="~/Images/ButtonBarEdit.gif" AlternateText="Edit" ToolTip="Edit the selected order" CausesValidation="false" />
+    <asp:ImageButton ID="OrdersCopyButton" runat="server" ImageUrl="~/Images/ButtonBarCopy.gif" AlternateText="Copy" ToolTip="Copy the selected order" CausesValidation="false" />
     <asp:ImageButton ID="OrdersDeleteButton" runat="server" ImageUrl="~/Images/ButtonBarDelete.gif" AlternateText="Delete" ToolTip="Delete the selected orders" CausesValidation="false" />
     <asp:ImageButton ID="OrdersExportCSVButton" runat="server" ImageUrl="~/Images/ButtonBarCSV.gif" AlternateText="Export CSV" ToolTip="Export to CSV" />
     <asp:ImageButton ID="OrdersExportExcelButton" runat="server" ImageUrl="~/Images/ButtonBarExcel.gif" AlternateText="Export Excel" ToolTip="Export to Excel" />

@@ -208,7 +208,6 @@ Public Class BaseCustomersTableControl
 
     Public Overridable Sub RegisterPostback()
 
-
     End Sub
 
     Public Overridable Function EvaluateFormula(ByVal formula As String, Optional ByVal dataSourceForEvaluate As BaseClasses.Data.BaseRecord = Nothing, Optional ByVal format As String = Nothing) As String
@@ -231,21 +230,6 @@ Public Class BaseCustomersTableControl
       End If
 
     End Function
-
-    Public Overridable Sub ResetControl()
-
-      Me.CustomersSearch.Text = ""
-
-        Me.CurrentSortOrder.Reset()
-        If InSession(Me,"Order_By") Then
-            Me.CurrentSortOrder = BaseClasses.Data.OrderBy.FromXmlString(Me.GetFromSession(Me, "Order_By", Nothing))
-        Else
-            Me.CurrentSortOrder = New BaseClasses.Data.OrderBy(true, true)
-        End If
-
-        Me.PageIndex = 0
-
-    End Sub
 
     Protected Overridable Sub BindPaginationControls()
 
@@ -839,8 +823,6 @@ Public Class BaseCustomersTableControl
     Protected Overrides Sub SaveControlsToSession()
       Call MyBase.SaveControlsToSession
 
-
-
             SaveToSession(Me.CustomersSearch, Me.CustomersSearch.Text)
 
           If Not Me.CurrentSortOrder Is Nothing Then
@@ -854,8 +836,6 @@ Public Class BaseCustomersTableControl
     End Sub
 
     Protected Sub SaveControlsToSession_Ajax()
-
-
 
             SaveToSession("CustomersSearch_Ajax", Me.CustomersSearch.Text)
 
@@ -1610,23 +1590,6 @@ Public Class BaseCustomersTableControl
         Return EvaluateExpressions(url, arg, rec, bEncrypt)
       End If
       Return url
-
-    End Function
-
-    Public Overridable Function GetSelectedRecordIndex() As Integer
-
-      Dim counter As Integer = 0
-      Dim recControl As CustomersTableControlRow
-
-      For Each recControl In Me.GetRecordControls()
-        If recControl.CustomersRecordRowSelection.Checked Then
-          Return counter
-        End If
-        counter += 1
-
-      Next
-
-      Return -1
 
     End Function
 

@@ -178,8 +178,6 @@ Public Class BaseOrdersTableControl
             index += 1
         Next
 
-
-
         Me.SetEmployeeIDLabel1()
 
         Me.SetFreightLabel()
@@ -203,8 +201,6 @@ Public Class BaseOrdersTableControl
         Me.SetShipRegionLabel()
 
         Me.SetShipViaLabel1()
-
-
 
         Me.SetFormulaControls()
 
@@ -1426,18 +1422,6 @@ Public Class BaseOrdersTableControl
         Return url
     End Function
 
-    Public Overridable Function GetSelectedRecordIndex() As Integer
-        Dim counter As Integer = 0
-        Dim recControl As OrdersTableControlRow
-        For Each recControl In Me.GetRecordControls()
-            If recControl.OrdersRecordRowSelection.Checked Then
-                Return counter
-            End If
-            counter += 1
-        Next
-        Return -1
-    End Function
-
     Public Overridable Function GetSelectedRecordControl() As OrdersTableControlRow
         Dim selectedList() As OrdersTableControlRow = Me.GetSelectedRecordControls()
         If selectedList.Length = 0 Then
@@ -1525,7 +1509,6 @@ Public Class BaseOrdersTableControl
 
         Return wc
     End Function
-
 
     Protected Overridable Sub GetPageSize()
 
