@@ -1,6 +1,7 @@
 <%@ Page Language="C#" Inherits="ValraNix.UI.EmailProductsTable" MasterPageFile="../Master Pages/Default.master" Title="Products E-mail" %>
 <%@ Register TagPrefix="ValraNix" Namespace="ValraNix.UI.Controls.EmailProductsTable" Assembly="ValraNix.UI" %>
 <asp:Content ContentPlaceHolderID="PageContent" runat="server">
+<ValraNix:EmailHeader ID="EmailHeader" runat="server" />
 <div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Products E-mail" /></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server" />
 <ValraNix:ProductsTableControl ID="ProductsTableControl" runat="server">

@@ -1,6 +1,8 @@
 <%@ Page Language="C#" Inherits="ValraNix.UI.PrintProductsTable" MasterPageFile="../Master Pages/Default.master" Title="Print Products" %>
 <%@ Register TagPrefix="ValraNix" Namespace="ValraNix.UI.Controls.PrintProductsTable" Assembly="ValraNix.UI" %>
 <asp:Content ContentPlaceHolderID="PageContent" runat="server">
+<style type="text/css">@media print { .header, .menu, .footer, .noprint { display: none; } }</style>
+<ValraNix:PrintHeader ID="PrintHeader" runat="server" />
 <div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Print Products" /></div>
 <asp:ValidationSummary ID="ValidationSummary1" runat="server" />
 <ValraNix:ProductsTableControl ID="ProductsTableControl" runat="server">
