@@ -10,11 +10,6 @@ Public Class EmployeesSuppliersPageTests
         site = s
     End Sub
 
-    ' The __doPostBack target of a theme button (a link button inside the user control).
-    Private Shared Function Link(b As Browser, id As String) As String
-        Return Regex.Match(b.Html, "__doPostBack\(&#39;([^&]*\$" & id & "\$_Button)&#39;").Groups(1).Value
-    End Function
-
     ' The name of the last idEnd element before text: the button of the row that shows text.
     Private Shared Function RowOf(b As Browser, text As String, idEnd As String) As String
         Dim ms = Regex.Matches(b.Html.Substring(0, b.Html.IndexOf(text)), "name=""([^""]*" & Regex.Escape(idEnd) & ")""")
@@ -68,7 +63,7 @@ Public Class EmployeesSuppliersPageTests
     Private Sub EditsEmployeeAndOrders(page As String, lastName As String)
         Dim b = site.NewBrowser()
         b.Get("Employees/" & page & ".aspx")
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("EmployeesSearch"), lastName}}, eventTarget:=Link(b, "EmployeesSearchButton"))
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("EmployeesSearch"), lastName}}, eventTarget:=b.NameOf_("_EmployeesSearchButton__Button"))
         Assert.Contains("value=""" & lastName & """", b.Html)
         Dim ship = b.Fields().Keys.First(Function(k) k.EndsWith("$ctl00$ShipName1"))
         b.Post(New Dictionary(Of String, String) From {{"ctl00$PageContent$Title", "Senior Rep"},
@@ -76,7 +71,7 @@ Public Class EmployeesSuppliersPageTests
         NoAlert(b)
         b = site.NewBrowser()
         b.Get("Employees/" & page & ".aspx")
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("EmployeesSearch"), lastName}}, eventTarget:=Link(b, "EmployeesSearchButton"))
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("EmployeesSearch"), lastName}}, eventTarget:=b.NameOf_("_EmployeesSearchButton__Button"))
         Dim f = b.Fields()
         Assert.Equal("Senior Rep", f("ctl00$PageContent$Title"))
         Assert.Equal("<p>Likes <b>tea</b>.</p>", f("ctl00$PageContent$Notes").Trim())
@@ -108,7 +103,7 @@ Public Class EmployeesSuppliersPageTests
         b.Post(New Dictionary(Of String, String) From {{b.NameOf_("ContactName"), "Charlotte C."}, {p & "ProductName", "Test Tea"},
             {p & "CategoryID", "1"}, {Prefix(b, "ProductName", "Chai") & "UnitPrice", "20"}},
             RowOf(b, "value=""Aniseed Syrup""", "ProductsRowDeleteButton"))
-        b.Post(eventTarget:=Link(b, "SaveButton"))
+        b.Post(eventTarget:=b.NameOf_("_SaveButton__Button"))
         b.Get("Suppliers/EditSuppliers.aspx?Suppliers=1")
         NoAlert(b)
         Assert.Contains("Charlotte C.", b.Html)

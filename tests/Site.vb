@@ -80,7 +80,7 @@ Public Class Browser
         Next
         For Each m As Match In Regex.Matches(Html, "<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim name = Attr(m.Groups(1).Value, "name")
-            If name IsNot Nothing Then f(name) = WebUtility.HtmlDecode(m.Groups(2).Value)
+            If name IsNot Nothing Then f(name) = WebUtility.HtmlDecode(Regex.Replace(m.Groups(2).Value, "^\r?\n", "")) ' as a browser, without the newline after the tag
         Next
         For Each m As Match In Regex.Matches(Html, "<select\b([^>]*)>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim name = Attr(m.Groups(1).Value, "name")
@@ -93,11 +93,12 @@ Public Class Browser
         Return f
     End Function
 
-    ''' <summary>The name attribute of the element whose id ends with idEnd (ASP.NET prefixes naming containers).</summary>
+    ''' <summary>The name attribute of the element whose id ends with idEnd (ASP.NET prefixes naming containers); for a
+    ''' link, the target its __doPostBack posts.</summary>
     Public Function NameOf_(idEnd As String) As String
         Dim m = Regex.Match(Html, "<[^>]*\bid=""([^""]*" & Regex.Escape(idEnd) & ")""[^>]*>", RegexOptions.IgnoreCase)
         Assert.True(m.Success, "no element " & idEnd & " on " & Url)
-        Return If(Attr(m.Value, "name"), m.Groups(1).Value.Replace("_", "$"))
+        Return If(Attr(m.Value, "name"), Regex.Match(m.Value, "__doPostBack\(&#39;([^&]*)&#39;").Groups(1).Value)
     End Function
 
     ''' <summary>Posts the form back: changes applied to its fields, then a button pressed (image button, submit
