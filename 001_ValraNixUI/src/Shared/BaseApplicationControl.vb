@@ -47,7 +47,7 @@ Public Class BaseApplicationControl
     Private Function UrlValue(m As Match, rec As BaseClasses.IRecord, bEncrypt As Boolean) As String
         Dim value As String
         Select Case m.Groups(2).Value.ToUpperInvariant()
-            Case "PK" : value = RecordValues.KeyText(rec.GetID())
+            Case "PK" : value = rec.GetID().ToString() ' a one-column key bare, a composite one as XML
             Case "FK" : value = RecordValues.ForeignKeyText(rec, m.Groups(3).Value)
             Case Else : value = RecordValues.FieldText(rec, m.Groups(3).Value)
         End Select

@@ -4,11 +4,6 @@ Imports BaseClasses.Data
 
 Friend Module RecordValues
 
-    ' A one-column key as its bare value, a composite one in its XML form.
-    Function KeyText(key As KeyValue) As String
-        Return key.ToString()
-    End Function
-
     Function FieldText(rec As BaseClasses.IRecord, field As String) As String
         Dim r As PrimaryKeyRecord = CType(rec, PrimaryKeyRecord)
         Return If(r.GetValue(Column(r.TableAccess, field)).ToString(), "")

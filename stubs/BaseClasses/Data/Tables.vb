@@ -129,8 +129,7 @@ Namespace BaseClasses.Data
         Public Function CreateDataTable(recs As BaseRecord(), sel As SqlBuilderColumnSelection) As DataTable
             Dim dt As New DataTable(TableDefinition.Name)
             For Each c As BaseColumn In TableDefinition.ColumnList
-                dt.Columns.Add(c.InternalName)
-                dt.Columns(c.InternalName).DataType = GetType(Object)
+                dt.Columns.Add(c.InternalName, GetType(Object))
             Next
             For Each r As PrimaryKeyRecord In recs
                 dt.Rows.Add(r.Values.Select(Function(v) If(v, DBNull.Value)).ToArray())

@@ -7,14 +7,13 @@ Imports System.Text
 
 Namespace BaseClasses.Utils
     Public Class CryptoUtils
+        ' Made once from the setting: every call encrypts with the same key.
+        Private Shared ReadOnly Key() As Byte = SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(If(ConfigurationManager.AppSettings("URLEncryptionKey"), "ValraNix")))
+
         Private Shared Function NewAes() As Aes
-            Dim key() As Byte
-            Using sha As SHA256 = SHA256.Create()
-                key = sha.ComputeHash(Encoding.UTF8.GetBytes(If(ConfigurationManager.AppSettings("URLEncryptionKey"), "ValraNix")))
-            End Using
             Dim a As Aes = Aes.Create()
-            a.Key = key
-            a.IV = key.Take(16).ToArray()
+            a.Key = Key
+            a.IV = Key.Take(16).ToArray()
             Return a
         End Function
 
