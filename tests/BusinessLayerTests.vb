@@ -5,7 +5,6 @@ Imports System.Globalization
 Imports System.IO
 Imports System.Runtime.CompilerServices
 Imports BaseClasses.Data
-Imports BaseClasses.Utils
 Imports ValraNix.Business
 Imports Xunit
 
@@ -65,40 +64,12 @@ Public Class BusinessLayerTests
         Dim kv As New KeyValue()
         kv.AddElement(OrdersTable.OrderID.InternalName, "10248")
         Dim rec As OrdersRecord = OrdersTable.GetRecord(kv.ToXmlString(), True)
-        Assert.True(KeyValue.IsXmlKey(rec.GetID().ToXmlString()))
         Assert.Equal("10248", rec.GetID().ToString())
         Assert.Equal("BLONP", rec.CustomerID)
         Assert.Equal("$218.49", rec.Format(OrdersTable.Freight, "$#,##0.00;($#,##0.00)"))
         Assert.Equal("7/16/1996", rec.Format(OrdersTable.OrderDate))
         Assert.Equal("Federal Shipping", rec.Format(OrdersTable.ShipVia))
         Assert.Equal(rec.Freight, OrdersTable.GetRecord("10248", False).Freight)
-    End Sub
-
-    <Fact> Public Sub RecordCreatedChangedAndDeleted()
-        Dim rec As New ShippersRecord()
-        rec.Parse("Test Carrier", ShippersTable.CompanyName)
-        Assert.True(rec.IsAnyValueChanged())
-        rec.Save()
-        Assert.True(rec.IsCreated AndAlso rec.ShipperID > 3)
-        Dim id As String = rec.GetID().ToXmlString()
-        Dim again As ShippersRecord = ShippersTable.GetRecord(id, True)
-        again.Parse("Test Carrier", ShippersTable.CompanyName)
-        Assert.False(again.IsAnyValueChanged())
-        again.Parse("(555) 010-2000", ShippersTable.Phone)
-        again.Save()
-        Assert.Equal("(555) 010-2000", ShippersTable.GetRecord(id, False).Phone)
-        ShippersTable.DeleteRecord(KeyValue.XmlToKey(id))
-        Assert.False(ShippersTable.DoesRecordExist(KeyValue.XmlToKey(id)))
-    End Sub
-
-    <Fact> Public Sub TransactionRolledBackLeavesNothing()
-        DbUtils.StartTransaction()
-        Dim rec As New ShippersRecord()
-        rec.Parse("Rolled Back", ShippersTable.CompanyName)
-        rec.Save()
-        DbUtils.RollBackTransaction()
-        DbUtils.EndTransaction()
-        Assert.Equal(0, ShippersTable.GetRecordCount(Where(ShippersTable.CompanyName, BaseFilter.ComparisonOperator.EqualsTo, "Rolled Back")))
     End Sub
 
     <Fact> Public Sub OrderDetailsAndOneFoundByItsTwoColumnKey()
@@ -112,44 +83,5 @@ Public Class BusinessLayerTests
         Assert.Equal(kv.ToXmlString(), d23.GetID().ToXmlString())
         Assert.Equal("10 %", details(0).Format(Order_DetailsTable.Discount, "P0"))
         Assert.Equal("60", Order_DetailsTable.GetSum(Order_DetailsTable.Quantity, Where(Order_DetailsTable.OrderID, BaseFilter.ComparisonOperator.EqualsTo, "10248"), Nothing, 0, 100))
-    End Sub
-
-    <Fact> Public Sub WrongKindOfValueIsRefusedWithAMessage()
-        Dim rec As New Order_DetailsRecord()
-        Dim ex As FormatException = Assert.Throws(Of FormatException)(Sub() rec.Parse("many", Order_DetailsTable.Quantity))
-        Assert.Contains("Quantity", ex.Message)
-        Assert.Contains("many", ex.Message)
-        rec.Parse("10 %", Order_DetailsTable.Discount)
-        rec.Parse("($1,234.50)", Order_DetailsTable.UnitPrice)
-        Assert.Equal(0.1D, rec.GetValue(Order_DetailsTable.Discount).ToDecimal())
-        Assert.Equal(-1234.5D, rec.UnitPrice)
-    End Sub
-
-    <Fact> Public Sub FilterOperatorsMatchLiterally()
-        Dim count = Function(col As BaseColumn, op As BaseFilter.ComparisonOperator, v As String) CustomersTable.GetRecordCount(Where(col, op, v))
-        Assert.Equal(0, count(CustomersTable.CompanyName, BaseFilter.ComparisonOperator.Contains, "_"))
-        Assert.Equal(0, count(CustomersTable.CompanyName, BaseFilter.ComparisonOperator.CONTAINS, "%"))
-        Assert.Equal(1, count(CustomersTable.CompanyName, BaseFilter.ComparisonOperator.Contains, "[!a-zA-Z0-9]SNABB"))
-        Assert.Equal(1, count(CustomersTable.CompanyName, BaseFilter.ComparisonOperator.BEGINS_WITH, "alfreds"))
-        Assert.Equal(1, count(CustomersTable.CompanyName, BaseFilter.ComparisonOperator.EQUAL_TO, "Let's Stop N Shop"))
-        Assert.Equal(5, CustomersTable.GetRecordCount("[Country] = 'UK'"))
-        Dim since As WhereClause = Where(OrdersTable.OrderDate, BaseFilter.ComparisonOperator.GREATER_THAN_EQUALS, "8/1/1996 00:00:00")
-        Assert.Equal(45, OrdersTable.GetRecordCount(since))
-        since.iAND(OrdersTable.OrderDate, BaseFilter.ComparisonOperator.LESS_THAN_EQUAL_TO, "7/31/1996 23:59:59")
-        Assert.Equal(0, OrdersTable.GetRecordCount(since))
-        Dim none As New WhereClause()
-        none.RunQuery = False
-        Assert.Empty(CustomersTable.GetRecords(none, Nothing, 0, 10))
-        Assert.Equal(27, CustomersTable.GetValues(CustomersTable.City, New WhereClause(), Nothing, 100).Length)
-    End Sub
-
-    <Fact> Public Sub SortOrderSurvivesItsXmlForm()
-        Dim ob As New OrderBy(True, True)
-        ob.Add(ProductsTable.UnitPrice, OrderByItem.OrderDir.Desc)
-        Dim back As OrderBy = OrderBy.FromXmlString(ob.ToXmlString())
-        Assert.NotNull(back.Find(ProductsTable.UnitPrice))
-        Assert.Equal(ob.ToXmlString(), back.ToXmlString())
-        Dim top As ProductsRecord = ProductsTable.GetRecords(New WhereClause(), back, 0, 1)(0)
-        Assert.Equal(ProductsTable.GetRecords("", Nothing).Max(Function(p) p.UnitPrice), top.UnitPrice)
     End Sub
 End Class

@@ -40,9 +40,10 @@ Public Class EmployeesSuppliersPageTests
         Assert.Equal("2", b.Fields()(p & "ReportsTo"))
         b.Post(New Dictionary(Of String, String) From {{p & "Title", "Buyer"}}, b.NameOf_("EmployeesSaveButton"))
         Assert.Equal("Buyer", b.Fields()(p & "Title"))
-        b.Post(New Dictionary(Of String, String) From {{p & "HireDate", "32/13/2020"}}, b.NameOf_("EmployeesSaveButton"))
+        b.Post(New Dictionary(Of String, String) From {{Prefix(b, "LastName", "Davolio") & "Title", "Chief"}, {p & "HireDate", "32/13/2020"}}, b.NameOf_("EmployeesSaveButton"))
         Assert.Contains("is not a valid date", b.Html)
         b.Get("Employees/EditEmployeesTable.aspx")
+        Assert.DoesNotContain("value=""Chief""", b.Html) ' the failed save left nothing
         b.Post(imageButton:=Prefix(b, "LastName", "Testperson") & "EmployeesRowDeleteButton")
         b.Post(imageButton:=b.NameOf_("EmployeesSaveButton"))
         NoAlert(b)

@@ -83,12 +83,10 @@ Public Class ProductsPageTests
         Assert.DoesNotContain("<font color='red'>Chai", b.Html)
     End Sub
 
-    <Fact> Public Sub SelectCategoriesShowsPictureAndArticleLink()
+    <Fact> Public Sub SelectCategoriesSearchesResetsFiltersAndDeletes()
         Dim b = site.NewBrowser()
         b.Get("Categories/SelectCategories.aspx")
         Assert.Contains("Beverages", b.Html)
-        Assert.Matches("<img [^>]*src=""\.\./Shared/ExportFieldValue\.aspx\?Table=", b.Html)
-        Assert.Matches("window\.open\(&#39;\.\./Shared/ExportFieldValue\.aspx\?Table=[^&]+&amp;Field=[^&]+&amp;Record=[^&]+&amp;Filename=Beverages", b.Html)
         b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoriesSearch"), "Sea"}}, eventTarget:=Content & "CategoriesSearchButton$_Button")
         Assert.Contains("Seaweed and fish", b.Html)
         b.Post(imageButton:=b.NameOf_("CategoriesResetButton"))

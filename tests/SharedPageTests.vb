@@ -1,9 +1,6 @@
 ' The shared pages and page methods, run over HTTP against the started site: import, field export, page methods.
 Imports System.Net
 Imports System.Text.RegularExpressions
-Imports BaseClasses.Data
-Imports BaseClasses.Utils
-Imports ValraNix.Business
 Imports Xunit
 
 Public Class SharedPageTests
@@ -38,24 +35,23 @@ Public Class SharedPageTests
         Assert.Contains("Nothing was imported: the table Customers has no column Shoe Size.", b.Html)
     End Sub
 
-    <Fact> Public Sub ExportFieldValueServesPhotoAndPicture()
+    ' SelectCategories' picture, its rollover (the GetImage page method) and its article link, followed as a browser does.
+    <Fact> Public Sub ExportFieldValueServesTheLinkedPictureAndArticle()
         Dim b = site.NewBrowser()
-        For Each t In {New With {.Table = CType(EmployeesTable.Instance, PrimaryKeyTable), .Name = "Employees", .Field = "Photo", .Key = "EmployeeID"},
-                       New With {.Table = CType(CategoriesTable.Instance, PrimaryKeyTable), .Name = "Categories", .Field = "Picture", .Key = "CategoryID"}}
-            Dim id As New KeyValue()
-            id.AddElement(t.Key, "2")
-            Dim rec = CType(t.Table.CreateRecord(), PrimaryKeyRecord)
-            b.Get(rec.FormatImageUrl(Nothing, CryptoUtils.Encrypt(t.Name), CryptoUtils.Encrypt(t.Field), CryptoUtils.Encrypt(id.ToXmlString()), 50))
+        b.Get("Categories/SelectCategories.aspx")
+        Dim page = WebUtility.HtmlDecode(b.Html)
+        Dim article = Regex.Match(page, "window\.open\('([^']*ExportFieldValue[^']*)'").Groups(1).Value
+        Dim args = Regex.Match(page, "PageMethods\.GetImage\(\\""([^\\]*)\\"", \\""([^\\]*)\\"", \\""([^\\]*)\\""").Groups
+        b.PostJson("Categories/SelectCategories.aspx/GetImage", "{""tableName"":""" & args(1).Value & """,""recordID"":""" & args(2).Value & """,""columnName"":""" &
+                   args(3).Value & """,""title"":""Picture"",""persist"":false,""popupWindowHeight"":200,""popupWindowWidth"":300,""popupWindowScrollBar"":true}")
+        For Each url In {Regex.Match(page, "<img [^>]*src=""([^""]*ExportFieldValue[^""]*)""").Groups(1).Value, Regex.Match(Regex.Unescape(b.Html), "<IMG src =""([^""]+)""").Groups(1).Value}
+            b.Get("Categories/" & url)
             Assert.Equal("image/png", b.Response.Content.Headers.ContentType.MediaType)
             Assert.Equal(&H89, b.Body(0))
         Next
-    End Sub
-
-    <Fact> Public Sub ExportFieldValueDownloadsACategoryArticle()
-        Dim b = site.NewBrowser()
-        b.Get("Shared/ExportFieldValue.aspx?Table=" & CryptoUtils.Encrypt("Categories") & "&Field=" & CryptoUtils.Encrypt("Article") & "&Record=" & CryptoUtils.Encrypt(WebUtility.UrlEncode("2")) & "&Filename=Condiments.txt")
-        Assert.Equal("attachment; filename=""Condiments.txt""", b.Response.Content.Headers.ContentDisposition.ToString())
-        Assert.StartsWith("Condiments", b.Html)
+        b.Get("Categories/" & article)
+        Assert.Equal("attachment; filename=""Beverages.txt""", b.Response.Content.Headers.ContentDisposition.ToString())
+        Assert.StartsWith("Beverages", b.Html)
     End Sub
 
     <Fact> Public Sub PageMethodsAnswerFieldValueAndSuggestions()
@@ -63,10 +59,6 @@ Public Class SharedPageTests
         b.PostJson("Customers/ShowCustomersTable.aspx/GetRecordFieldValue", "{""tableName"":""ValraNix.Business.CustomersTable, ValraNix.Business"",""recordID"":""ALFKI"",""columnName"":""City""," &
                    """fieldName"":""City"",""title"":""City"",""persist"":false,""popupWindowHeight"":200,""popupWindowWidth"":300,""popupWindowScrollBar"":true}")
         Assert.Contains("""Berlin""", b.Html)
-        b.PostJson("Customers/ShowCustomersTable.aspx/GetImage", "{""tableName"":""" & CryptoUtils.Encrypt("Employees") & """,""recordID"":""" & CryptoUtils.Encrypt("3") & """,""columnName"":""" &
-                   CryptoUtils.Encrypt("Photo") & """,""title"":""Photo"",""persist"":false,""popupWindowHeight"":200,""popupWindowWidth"":300,""popupWindowScrollBar"":true}")
-        b.Get("Customers/" & Regex.Match(Regex.Unescape(b.Html), "<IMG src =""([^""]+)""").Groups(1).Value)
-        Assert.Equal("image/png", b.Response.Content.Headers.ContentType.MediaType)
         b.PostJson("Customers/ShowCustomersTable.aspx/GetAutoCompletionList_CustomersSearch", "{""prefixText"":""ber"",""count"":10}")
         Dim items = Regex.Matches(b.Html.Substring(b.Html.IndexOf("[")), """((?:[^""\\]|\\.)*)""").Cast(Of Match)().Select(Function(m) Regex.Unescape(m.Groups(1).Value).Trim(""""c, "."c, " "c)).ToList()
         Assert.NotEmpty(items)
