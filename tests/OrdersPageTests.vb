@@ -155,5 +155,9 @@ Public Class OrdersPageTests
         b.Post(eventTarget:=b.NameOf_("ctl01_CustomerID"))
         Assert.Contains("Customers/ShowCustomers.aspx?Customers=", b.Url)
         RowAndExport(b, "Orders/ShowOrdersTableInTable.aspx", "Copy", "Orders/AddOrders.aspx?Orders=")
+        b.Get("Orders/ShowOrdersTableInTable.aspx")
+        b.Post(imageButton:=b.NameOf_("OrdersExportExcelButton"))
+        Assert.Contains(">Buchanan</Data>", b.Html)
+        Assert.Contains(">Federal Shipping</Data>", b.Html)
     End Sub
 End Class

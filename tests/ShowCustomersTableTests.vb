@@ -17,6 +17,21 @@ Public Class ShowCustomersTableTests
         Return Regex.Matches(b.Html, "RowDeleteButton""[^>]*/></td>\s*<td>([A-Z]{5})</td>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
     End Function
 
+    ''' <summary>The strings a PDF's pages draw, joined in drawing order, so that a value wrapped over lines reads whole.</summary>
+    Private Shared Function PdfText(pdf As Byte()) As String
+        Dim latin = Text.Encoding.GetEncoding("iso-8859-1"), drawn As New Text.StringBuilder()
+        For Each m As Match In Regex.Matches(latin.GetString(pdf), "<</Length \d+/Filter/FlateDecode>>\s*stream\n")
+            ' A content stream: zlib's two header bytes, then the deflated page content.
+            Dim at = m.Index + m.Length + 2
+            Using z As New IO.StreamReader(New IO.Compression.DeflateStream(New IO.MemoryStream(pdf, at, pdf.Length - at), IO.Compression.CompressionMode.Decompress), latin)
+                For Each t As Match In Regex.Matches(z.ReadToEnd(), "\((.*)\) Tj")
+                    drawn.Append(t.Groups(1).Value)
+                Next
+            End Using
+        Next
+        Return drawn.ToString()
+    End Function
+
     Private Function Open() As Browser
         Dim b = site.NewBrowser()
         b.Get(Page)
@@ -96,21 +111,22 @@ Public Class ShowCustomersTableTests
     <Theory>
     <InlineData("CustomersExportCSVButton", ".csv", "Alfreds Futterkiste")>
     <InlineData("CustomersExportExcelButton", ".xls", "Alfreds Futterkiste")>
-    <InlineData("CustomersPDFButton", ".pdf", "%PDF")>
+    <InlineData("CustomersPDFButton", ".pdf", "roland.mendel@ernsh.example")>
     <InlineData("CustomersWordButton", ".doc", "Alfreds Futterkiste")>
     Public Sub ExportsTheListedCustomers(button As String, extension As String, content As String)
         Dim b = Open()
         b.Post(imageButton:=P & button)
         Assert.EndsWith(extension, b.Response.Content.Headers.ContentDisposition.FileName.Trim(""""c))
-        Assert.Contains(content, Text.Encoding.UTF8.GetString(b.Body))
-        If extension = ".pdf" Then Assert.True(b.Body.Length > 2000)
+        Assert.Contains(content, If(extension = ".pdf", PdfText(b.Body), Text.Encoding.UTF8.GetString(b.Body)))
     End Sub
 
-    <Fact> Public Sub DeletesTheSelectedCustomersAndARow()
+    <Fact> Public Sub DeletesTheSelectedCustomersAndARowAfterAnExport()
         Dim b = Open()
         b.Post(Change("CustomersSearch", "Bodega"), eventTarget:=P & "CustomersSearchButton$_Button")
-        Dim listed = Ids(b)
+        Dim listed = Ids(b), form = b.Html
         Assert.True(listed.Length > 3)
+        b.Post(imageButton:=P & "CustomersExportCSVButton")
+        b.Html = form ' the browser keeps the page it had
         b.Post(New Dictionary(Of String, String) From {
             {P & "CustomersTableControlRepeater$ctl00$CustomersRecordRowSelection", "on"},
             {P & "CustomersTableControlRepeater$ctl01$CustomersRecordRowSelection", "on"}}, imageButton:=P & "CustomersDeleteButton")

@@ -18,7 +18,7 @@ Namespace ReportTools.ReportCreator
             End SyncLock
         End Sub
 
-        ' Landscape A4 pages: title and column headers on each, one line per row, "<Page> n / N" at the foot.
+        ' Landscape A4 pages: title and column headers on each, each row as tall as its most wrapped cell, "<Page> n / N" at the foot.
         Public Sub Close()
             UseDejaVu()
             Dim doc As New PdfDocument()
@@ -26,7 +26,7 @@ Namespace ReportTools.ReportCreator
             Dim font As New XFont("DejaVu Sans", 8, XFontStyleEx.Regular)
             Dim bold As New XFont("DejaVu Sans", 8, XFontStyleEx.Bold)
             Dim titleFont As New XFont("DejaVu Sans", 14, XFontStyleEx.Bold)
-            Dim gfx As XGraphics = Nothing, y As Double = 0, pageWidth As Double = 0, pageHeight As Double = 0
+            Dim gfx As XGraphics = Nothing, y As Double = 0, top As Double = 0, pageWidth As Double = 0, pageHeight As Double = 0
             Dim rowIndex As Integer = 0
             Do
                 If gfx Is Nothing Then
@@ -37,18 +37,19 @@ Namespace ReportTools.ReportCreator
                     gfx = XGraphics.FromPdfPage(pg)
                     gfx.DrawString(Title, titleFont, XBrushes.Black, New XRect(Margin, Margin, pageWidth - 2 * Margin, 20), XStringFormats.TopLeft)
                     y = Margin + 28
-                    DrawLine(gfx, font:=bold, y:=y, width:=pageWidth - 2 * Margin, cells:=Columns.Select(Function(c) c.Header).ToArray(), header:=True)
-                    y += LineHeight
+                    y += DrawLine(gfx, bold, y, pageWidth - 2 * Margin, Wrap(gfx, bold, pageWidth - 2 * Margin, Columns.Select(Function(c) c.Header).ToArray()), True)
                     gfx.DrawLine(XPens.Black, Margin, y, pageWidth - Margin, y)
-                    y += 3
+                    y += 3 : top = y
                 End If
                 If rowIndex >= Rows.Count Then Exit Do
-                DrawLine(gfx, font, y, pageWidth - 2 * Margin, Rows(rowIndex), False)
-                rowIndex += 1
-                y += LineHeight
-                If y + LineHeight > pageHeight - Margin - LineHeight AndAlso rowIndex < Rows.Count Then
+                ' A row that does not fit below the rows already on the page starts the next page.
+                Dim cells As List(Of String)() = Wrap(gfx, font, pageWidth - 2 * Margin, Rows(rowIndex))
+                If y > top AndAlso y + cells.Max(Function(c) c.Count) * LineHeight > pageHeight - Margin - LineHeight Then
                     gfx.Dispose() : gfx = Nothing
+                    Continue Do
                 End If
+                y += DrawLine(gfx, font, y, pageWidth - 2 * Margin, cells, False)
+                rowIndex += 1
             Loop
             gfx.Dispose()
             For i As Integer = 0 To doc.PageCount - 1
@@ -63,21 +64,43 @@ Namespace ReportTools.ReportCreator
             End Using
         End Sub
 
-        Private Sub DrawLine(gfx As XGraphics, font As XFont, y As Double, width As Double, cells As String(), header As Boolean)
-            Dim x As Double = Margin, total As Integer = TotalWidth
+        ' Draws one row, each cell's lines under each other in its column; returns the row's height.
+        Private Function DrawLine(gfx As XGraphics, font As XFont, y As Double, width As Double, lines As List(Of String)(), header As Boolean) As Double
+            Dim x As Double = Margin
             For i As Integer = 0 To Columns.Count - 1
-                Dim w As Double = width * Columns(i).Width / total
-                Dim text As String = If(cells(i), "").Replace(vbCr, " ").Replace(vbLf, " ")
-                ' Cut the text to the column so that it never runs into the next one.
-                Do While text.Length > 0 AndAlso gfx.MeasureString(text, font).Width > w - 4
-                    text = text.Substring(0, text.Length - 1)
-                Loop
+                Dim w As Double = width * Columns(i).Width / TotalWidth
                 Dim align As ReportEnum.Align = If(header, Columns(i).HeaderAlign, Columns(i).DataAlign)
-                gfx.DrawString(text, font, XBrushes.Black, New XRect(x + 2, y, w - 4, LineHeight),
-                               If(align = ReportEnum.Align.Right, XStringFormats.TopRight, XStringFormats.TopLeft))
+                For j As Integer = 0 To lines(i).Count - 1
+                    gfx.DrawString(lines(i)(j), font, XBrushes.Black, New XRect(x + 2, y + j * LineHeight, w - 4, LineHeight),
+                                   If(align = ReportEnum.Align.Right, XStringFormats.TopRight, XStringFormats.TopLeft))
+                Next
                 x += w
             Next
-        End Sub
+            Return lines.Max(Function(c) c.Count) * LineHeight
+        End Function
+
+        ' Each cell's text in lines that fit its column: broken at the last space that fits, or inside a longer word.
+        Private Function Wrap(gfx As XGraphics, font As XFont, width As Double, cells As String()) As List(Of String)()
+            Dim lines(Columns.Count - 1) As List(Of String)
+            For i As Integer = 0 To Columns.Count - 1
+                Dim w As Double = width * Columns(i).Width / TotalWidth - 4
+                Dim text As String = If(cells(i), "").Replace(vbCr, " ").Replace(vbLf, " ")
+                lines(i) = New List(Of String)
+                Do
+                    Dim n As Integer = text.Length
+                    If gfx.MeasureString(text, font).Width > w Then
+                        n = 1
+                        Do While gfx.MeasureString(text.Substring(0, n + 1), font).Width <= w
+                            n += 1
+                        Loop
+                        If text.LastIndexOf(" "c, n) > 0 Then n = text.LastIndexOf(" "c, n)
+                    End If
+                    lines(i).Add(text.Substring(0, n))
+                    text = text.Substring(n).TrimStart()
+                Loop While text.Length > 0
+            Next
+            Return lines
+        End Function
 
         ' Maps every font request to Debian's DejaVu Sans (fonts-dejavu-core).
         Private Class DejaVuFontResolver

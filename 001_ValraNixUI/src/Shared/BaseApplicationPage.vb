@@ -42,12 +42,14 @@ Public Class BaseApplicationPage
             Dim key As String = "RefreshTicket " & AppRelativeVirtualPath
             Dim ticket As String = CStr(ViewState("RefreshTicket"))
             _isPageRefresh = ticket IsNot Nothing AndAlso ticket = CStr(Session(key))
-            Session(key) = ticket
         End If
         MyBase.OnPreLoad(e)
     End Sub
 
+    ' The posted ticket is used up only by a response that draws the form again: after a file (an export) the browser
+    ' still holds the old form, and its next post is no refresh.
     Protected Overrides Function SaveViewState() As Object
+        If IsPostBack AndAlso Not Response.SuppressContent Then Session("RefreshTicket " & AppRelativeVirtualPath) = ViewState("RefreshTicket")
         ViewState("RefreshTicket") = Guid.NewGuid().ToString("N")
         Return MyBase.SaveViewState()
     End Function

@@ -72,7 +72,8 @@ Namespace BaseClasses.Utils
             cols.Add(col)
         End Sub
 
-        ' Numbers and dates go out as typed cells with the column's number format; everything else as formatted text.
+        ' Numbers and dates go out as typed cells with the column's number format; everything else, and a foreign key
+        ' that shows another table's column, as formatted text.
         Public Sub Export(response As HttpResponse)
             Dim fmts(cols.Count - 1) As String
             For i As Integer = 0 To cols.Count - 1
@@ -99,7 +100,7 @@ Namespace BaseClasses.Utils
                     Dim v As ColumnValue = rec.GetValue(col)
                     sb.Append("<Cell").Append(If(fmts(i) Is Nothing, "", " ss:StyleID=""c" & i & """")).Append(">")
                     If v Is Nothing OrElse v.IsNull Then
-                    ElseIf TypeOf col Is NumberColumn Then
+                    ElseIf TypeOf col Is NumberColumn AndAlso String.IsNullOrEmpty(col.FKDisplay) Then
                         sb.Append("<Data ss:Type=""Number"">").Append(v.ToDecimal().ToString(CultureInfo.InvariantCulture)).Append("</Data>")
                     ElseIf TypeOf col Is DateColumn Then
                         sb.Append("<Data ss:Type=""DateTime"">").Append(v.ToDateTime().ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture)).Append("</Data>")
