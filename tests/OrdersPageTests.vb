@@ -44,7 +44,7 @@ Public Class OrdersPageTests
         b.Post(Header(b, "BERAL"), eventTarget:=Btn("SaveButton"))
         Assert.DoesNotContain("AddOrders", b.Url)
         b.Get("Orders/ShowOrdersTableInTable.aspx")
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "BERAL"}}, eventTarget:=Btn("OrdersSearchButton"))
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "Alimentación Berg"}}, eventTarget:=Btn("OrdersSearchButton"))
         Assert.Contains("Alimentaci&#243;n Berg", b.Html)
         Assert.Contains("Chang", b.Html)
         Assert.Contains("Alice Mutton", b.Html)
@@ -104,20 +104,27 @@ Public Class OrdersPageTests
         b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CustomerIDFilter"), "ERNSH"}}, eventTarget:=Btn("OrdersFilterButton"))
         Assert.Contains("Ernst Handel", b.Html)
         b.Post(imageButton:=b.NameOf_("OrdersResetButton"))
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "VINET"}}, eventTarget:=Btn("OrdersSearchButton"))
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "Vins et alcools"}}, eventTarget:=Btn("OrdersSearchButton"))
         Assert.Contains("Vins et alcools Chevalier", b.Html)
         b.Post(imageButton:=b.NameOf_("OrdersEditButton"))
         Assert.EndsWith("Orders/EditOrders.aspx?Orders=10273", b.Url)
     End Sub
 
+    <Fact> Public Sub SelectOrdersSuggestsACustomerOnceOpenedWithBothFiltersOnAll()
+        Dim b = site.NewBrowser()
+        b.Get("Orders/SelectOrders.aspx")
+        b.PostJson("Orders/SelectOrders.aspx/GetAutoCompletionList_OrdersSearch", "{""prefixText"":""Er"",""count"":10}")
+        Assert.Contains("Ernst Handel", b.Html)
+    End Sub
+
     <Fact> Public Sub SelectEditOrdersFindsAnOrderAndSavesItsRecords()
         Dim b = site.NewBrowser()
         b.Get("Orders/SelectEditOrders.aspx")
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "VINET"}}, eventTarget:=Btn("OrdersSearchButton"))
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "Vins et alcools"}}, eventTarget:=Btn("OrdersSearchButton"))
         b.Post(New Dictionary(Of String, String) From {{b.NameOf_("ContactTitle"), "Head Buyer"}, {b.NameOf_("Notes"), "<b>Rich</b> notes"}},
                eventTarget:=Btn("SaveButton"))
         b.Get("Orders/SelectEditOrders.aspx")
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "VINET"}}, eventTarget:=Btn("OrdersSearchButton"))
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("OrdersSearch"), "Vins et alcools"}}, eventTarget:=Btn("OrdersSearchButton"))
         Assert.Contains("Head Buyer", b.Html)
         Assert.Contains("&lt;b&gt;Rich&lt;/b&gt; notes", b.Html)
     End Sub

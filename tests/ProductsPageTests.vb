@@ -39,12 +39,12 @@ Public Class ProductsPageTests
         Assert.Contains("value=""Gumbo Mix Deluxe""", b.Html)
     End Sub
 
-    <Fact> Public Sub SelectProductsFindsAProductAndItsButtonsWork()
+    <Fact> Public Sub SelectProductsFindsAProductByItsSupplierNameAndItsButtonsWork()
         Dim b = site.NewBrowser()
         For Each kv In {({"ProductsNewButton", "AddProducts.aspx"}), ({"ProductsEditButton", "EditProducts.aspx?Products=39"}),
                         ({"ProductsCopyButton", "AddProducts.aspx?Products=39"}), ({"ProductsDeleteButton", "SelectProducts.aspx"})}
             b.Get("Products/SelectProducts.aspx")
-            b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoryIDFilter"), "8"}, {b.NameOf_("ProductsSearch"), "Crab"}},
+            b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoryIDFilter"), "8"}, {b.NameOf_("ProductsSearch"), "Orleans Cajun"}},
                    eventTarget:=Content & "ProductsSearchButton$_Button")
             Assert.Contains("Boston Crab Meat", b.Html)
             b.Post(imageButton:=b.NameOf_(kv(0)))

@@ -90,6 +90,8 @@ Namespace BaseClasses.Data
         Friend Overrides Function ToSql(ps As List(Of Object)) As String
             Dim c As String = _col.SqlName
             If _op = ComparisonOperator.Contains OrElse _op = ComparisonOperator.Starts_With Then
+                ' A text search over a foreign key matches the text the key shows (e.g. the supplier's name).
+                If Not String.IsNullOrEmpty(_col.FKDisplay) Then c = "(SELECT fk.[" & _col.FKDisplay & "] FROM [" & _col.FKTable & "] fk WHERE fk.[" & _col.FKColumn & "] = [" & _col.Table.Name & "]." & c & ")"
                 Dim v As String = If(_value, "")
                 ' A leading character class such as "[!a-zA-Z0-9]" (a word separator) stays a pattern.
                 Dim m As Match = Regex.Match(v, "^\[[^\]]+\]")

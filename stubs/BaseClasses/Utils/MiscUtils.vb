@@ -74,12 +74,14 @@ Namespace BaseClasses.Utils
             Return fallback
         End Function
 
+        ' The chosen values, the "All" / "Please Select" item left out; the fallback when no item is selected.
         Public Function GetSelectedValueList(list As ListControl, fallback As ArrayList) As ArrayList
             Dim values As New ArrayList()
+            Dim anySelected As Boolean = False
             For Each item As ListItem In list.Items
-                If item.Selected Then values.Add(item.Value)
+                If item.Selected Then anySelected = True : If Not IsPlaceholder(item.Value) Then values.Add(item.Value)
             Next
-            Return If(values.Count > 0, values, fallback)
+            Return If(anySelected, values, fallback)
         End Function
 
         Public Function SetSelectedValue(list As ListControl, value As String) As Boolean

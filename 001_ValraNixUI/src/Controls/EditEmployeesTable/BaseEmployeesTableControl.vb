@@ -234,14 +234,16 @@ Public Class BaseEmployeesTableControl
       For Each record As EmployeesRecord In EmployeesTable.GetRecords(wc, Nothing, 0, 100)
         For Each col As BaseColumn In SearchColumns()
           Dim resultItem As String = record.Format(col)
-          If resultList.Count < count AndAlso resultItem IsNot Nothing AndAlso resultItem.ToUpper().Contains(prefixText.ToUpper()) AndAlso Not resultList.Contains(resultItem) Then
-            resultList.Add(resultItem)
-            Exit For
-          End If
+          If resultList.Count < count AndAlso resultItem IsNot Nothing AndAlso resultItem.ToUpper().Contains(prefixText.ToUpper()) AndAlso FormatSuggestions(prefixText, resultItem, 50, "AtBeginningOfMatchedString", "WordsStartingWithSearchString", "[^a-zA-Z0-9]", resultList) Then Exit For
         Next
       Next
       resultList.Sort()
       Return CType(resultList.ToArray(GetType(String)), String())
+    End Function
+
+    ' A suggestion as the first commit's employees table control makes it: a value whose word starts with the typed text.
+    Public Overridable Function FormatSuggestions(ByVal prefixText As String, ByVal resultItem As String, ByVal columnLength As Integer, ByVal AutoTypeAheadDisplayFoundText As String, ByVal autoTypeAheadSearch As String, ByVal AutoTypeAheadWordSeparators As String, ByVal resultList As ArrayList) As Boolean
+      Return New ValraNix.UI.Controls.SelectEditEmployees.EmployeesTableControl().FormatSuggestions(prefixText, resultItem, columnLength, AutoTypeAheadDisplayFoundText, autoTypeAheadSearch, AutoTypeAheadWordSeparators, resultList)
     End Function
 
     Protected Overridable Sub Control_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender

@@ -738,7 +738,7 @@ Public Class BaseOrdersTableControl
                     End If
                 End If
 
-                If match2 IsNot Nothing AndAlso Not resultList.Contains(match2)
+                If match2 IsNot Nothing AndAlso Not resultList.Contains("""" & match2 & """")
                     ' Stored with surrounding double quotes.
                     resultList.Add( """" & match2 & """")
                     found = True

@@ -139,17 +139,21 @@ Public Class BaseProductsTableControl
         Return wc
     End Function
 
-    ' Suggestions for the search box (the page method): product names holding the typed text, quoted.
+    ' Suggestions for the search box (the page method): product names with a word starting with the typed text.
     Public Overridable Function GetAutoCompletionList_ProductsSearch(ByVal prefixText As String, ByVal count As Integer) As String()
         Dim wc As New WhereClause()
         wc.iAND(ProductsTable.ProductName, BaseFilter.ComparisonOperator.Contains, prefixText, True, False)
         Dim resultList As New ArrayList()
         For Each rec As ProductsRecord In ProductsTable.GetRecords(wc, Nothing, 0, 100)
-            Dim item As String = """" & rec.Format(ProductsTable.ProductName) & """"
-            If resultList.Count < count AndAlso Not resultList.Contains(item) Then resultList.Add(item)
+            If resultList.Count < count Then FormatSuggestions(prefixText, rec.Format(ProductsTable.ProductName), 50, "AtBeginningOfMatchedString", "WordsStartingWithSearchString", "[^a-zA-Z0-9]", resultList)
         Next
         resultList.Sort()
         Return CType(resultList.ToArray(GetType(String)), String())
+    End Function
+
+    ' A suggestion as the first commit's products record control makes it.
+    Public Overridable Function FormatSuggestions(ByVal prefixText As String, ByVal resultItem As String, ByVal columnLength As Integer, ByVal AutoTypeAheadDisplayFoundText As String, ByVal autoTypeAheadSearch As String, ByVal AutoTypeAheadWordSeparators As String, ByVal resultList As ArrayList) As Boolean
+        Return New ValraNix.UI.Controls.EditProducts.ProductsRecordControl().FormatSuggestions(prefixText, resultItem, columnLength, AutoTypeAheadDisplayFoundText, autoTypeAheadSearch, AutoTypeAheadWordSeparators, resultList)
     End Function
 
     Protected Overridable Sub Control_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
