@@ -19,13 +19,14 @@ rm -f "$SOCK"
 MONO_IOMAP=all TMPDIR="$RUN/tmp-$PORT" nohup fastcgi-mono-server4 --applications=/:"$WEB" --socket=unix:"$SOCK" \
   --logfile="$RUN/mono-$PORT.log" --loglevels=Standard >"$RUN/mono-$PORT.out" 2>&1 &
 echo $! > "$RUN/mono-$PORT.pid"
-sed -e "s|@PORT@|$PORT|g" -e "s|@RUN@|$RUN|g" -e "s|@WEBROOT@|$WEB|g" \
+# nginx's workers run as the user who starts the site (nginx sets a user only when started by root).
+USER_LINE=; [ "$(id -u)" != 0 ] || USER_LINE="user $(id -un) $(id -gn);"
+sed -e "s|@USER@|$USER_LINE|" -e "s|@PORT@|$PORT|g" -e "s|@RUN@|$RUN|g" -e "s|@WEBROOT@|$WEB|g" \
   "$ROOT/scripts/nginx.conf.in" > "$RUN/nginx-$PORT.conf"
 i=0
 while [ ! -S "$SOCK" ]; do
   i=$((i+1)); [ $i -le 100 ] || { echo "fastcgi-mono-server4 did not start; see $RUN/mono-$PORT.out" >&2; exit 1; }
   sleep 0.2
 done
-chmod 666 "$SOCK"
 nginx -p "$RUN" -c "$RUN/nginx-$PORT.conf" -e "$RUN/nginx-$PORT-error.log" || { "$ROOT/scripts/stop.sh"; exit 1; }
 echo "ValraNix is running: http://127.0.0.1:$PORT/"

@@ -62,7 +62,7 @@ Public Class ProductsPageTests
         b.Post(imageButton:=b.NameOf_("ProductsRowCopyButton"))
         Assert.Matches("Products/AddProducts.aspx\?Products=\d+$", b.Url)
         b.Get("Products/ShowProductsTable.aspx")
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("ProductsSearch"), "Konbu"}}, eventTarget:=Content & "ProductsTableControl$ProductsSearchButton$_Button")
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("ProductsSearch"), "Hokkien"}}, eventTarget:=Content & "ProductsTableControl$ProductsSearchButton$_Button")
         Assert.Equal("1", TotalItems(b))
         b.Post(imageButton:=b.NameOf_("ProductsRowDeleteButton"))
         Assert.Equal("0", TotalItems(b))
@@ -93,11 +93,11 @@ Public Class ProductsPageTests
         Assert.Contains("Seaweed and fish", b.Html)
         b.Post(imageButton:=b.NameOf_("CategoriesResetButton"))
         Assert.Contains("Soft drinks, coffees", b.Html)
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoryNameFilter"), "Confections"}}, eventTarget:=Content & "CategoriesFilterButton$_Button")
-        Assert.Contains("Desserts, candies", b.Html)
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoryNameFilter"), "Gift Baskets"}}, eventTarget:=Content & "CategoriesFilterButton$_Button")
+        Assert.Contains("Hampers of our", b.Html)
         b.Post(imageButton:=b.NameOf_("CategoriesDeleteButton"))
         b.Post(imageButton:=b.NameOf_("CategoriesRefreshButton"))
-        Assert.DoesNotContain("Desserts, candies", b.Html)
+        Assert.DoesNotContain("Hampers of our", b.Html)
     End Sub
 
     <Fact> Public Sub ShowCategoriesTableInTableExpandsListsExportsAndDeletes()
@@ -127,11 +127,11 @@ Public Class ProductsPageTests
             b.Html = page : b.Url = url
         Next
 
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoriesSearch"), "Produce"}}, eventTarget:=Content & "CategoriesTableControl$CategoriesSearchButton$_Button")
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoriesSearch"), "Frozen"}}, eventTarget:=Content & "CategoriesTableControl$CategoriesSearchButton$_Button")
         Assert.Equal("1", TotalItems(b))
         b.Post(imageButton:=b.NameOf_("CategoriesRowDeleteButton"))
         Assert.Equal("0", TotalItems(b))
-        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoriesSearch"), "Grains"}}, eventTarget:=Content & "CategoriesTableControl$CategoriesSearchButton$_Button")
+        b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoriesSearch"), "Baking"}}, eventTarget:=Content & "CategoriesTableControl$CategoriesSearchButton$_Button")
         b.Post(New Dictionary(Of String, String) From {{b.NameOf_("CategoriesRecordRowSelection"), "on"}}, imageButton:=b.NameOf_("CategoriesDeleteButton"))
         Assert.Equal("0", TotalItems(b))
     End Sub

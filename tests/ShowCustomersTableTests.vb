@@ -106,8 +106,11 @@ Public Class ShowCustomersTableTests
         If extension = ".pdf" Then Assert.True(b.Body.Length > 2000)
     End Sub
 
-    <Fact> Public Sub DeletesTheSelectedCustomersAndARow()
+    <Fact> Public Sub DeletesTheSelectedCustomersAndARowButNotOneWithOrders()
         Dim b = Open()
+        b.Post(imageButton:=P & "CustomersTableControlRepeater$ctl00$CustomersRowDeleteButton")
+        Assert.Matches("alert\(""[^""]*FOREIGN KEY constraint failed", b.Html)
+        Assert.Equal("ALFKI", Ids(b)(0))
         b.Post(Change("CustomersSearch", "Bodega"), eventTarget:=P & "CustomersSearchButton$_Button")
         Dim listed = Ids(b)
         Assert.True(listed.Length > 3)

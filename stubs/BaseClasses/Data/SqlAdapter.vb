@@ -16,7 +16,7 @@ Namespace BaseClasses.Data.SqlProvider
             Me.ConnectionName = connectionName
         End Sub
 
-        ''' <summary>Opens a connection; |DataDirectory| is the AppDomain's "DataDirectory", else its base directory.</summary>
+        ''' <summary>Opens a connection that enforces the declared references; |DataDirectory| is the AppDomain's "DataDirectory", else its base directory.</summary>
         Friend Function Open() As DbConnection
             Dim cs As ConnectionStringSettings = ConfigurationManager.ConnectionStrings(ConnectionName)
             If cs Is Nothing Then Throw New InvalidOperationException("No connection string named " & ConnectionName & " in the configuration.")
@@ -25,6 +25,10 @@ Namespace BaseClasses.Data.SqlProvider
             Dim conn As DbConnection = DbProviderFactories.GetFactory(If(String.IsNullOrEmpty(cs.ProviderName), "Mono.Data.Sqlite", cs.ProviderName)).CreateConnection()
             conn.ConnectionString = cs.ConnectionString.Replace("|DataDirectory|", dir.TrimEnd("/"c, "\"c) & IO.Path.DirectorySeparatorChar)
             conn.Open()
+            Using cmd As DbCommand = conn.CreateCommand()
+                cmd.CommandText = "PRAGMA foreign_keys = ON"
+                cmd.ExecuteNonQuery()
+            End Using
             Return conn
         End Function
 
