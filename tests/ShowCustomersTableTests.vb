@@ -120,8 +120,11 @@ Public Class ShowCustomersTableTests
         Assert.Contains(content, If(extension = ".pdf", PdfText(b.Body), Text.Encoding.UTF8.GetString(b.Body)))
     End Sub
 
-    <Fact> Public Sub DeletesTheSelectedCustomersAndARowAfterAnExport()
+    <Fact> Public Sub DeletesTheSelectedCustomersAndARowAfterAnExportButNotOneWithOrders()
         Dim b = Open()
+        b.Post(imageButton:=P & "CustomersTableControlRepeater$ctl00$CustomersRowDeleteButton")
+        Assert.Matches("alert\(""[^""]*FOREIGN KEY constraint failed", b.Html)
+        Assert.Equal("ALFKI", Ids(b)(0))
         b.Post(Change("CustomersSearch", "Bodega"), eventTarget:=P & "CustomersSearchButton$_Button")
         Dim listed = Ids(b), form = b.Html
         Assert.True(listed.Length > 3)
