@@ -49,6 +49,32 @@ Public Class EmployeesSuppliersPageTests
         Assert.DoesNotContain("value=""Testperson""", b.Html)
     End Sub
 
+    <Fact> Public Sub EditEmployeesTableKeepsTheNotesOverSaves()
+        Dim b = site.NewBrowser()
+        b.Get("Employees/EditEmployeesTable.aspx")
+        Dim fuller = b.Fields()(Prefix(b, "LastName", "Fuller") & "Notes")
+        b.Post(New Dictionary(Of String, String) From {{Prefix(b, "LastName", "Davolio") & "Notes", "<p>Likes <b>tea</b>.</p>"}}, b.NameOf_("EmployeesSaveButton"))
+        b.Post(imageButton:=b.NameOf_("EmployeesSaveButton"))
+        b.Post(imageButton:=b.NameOf_("EmployeesSaveButton"))
+        NoAlert(b)
+        b.Get("Employees/EditEmployeesTable.aspx")
+        Assert.Equal("<p>Likes <b>tea</b>.</p>", b.Fields()(Prefix(b, "LastName", "Davolio") & "Notes"))
+        Assert.Equal(fuller, b.Fields()(Prefix(b, "LastName", "Fuller") & "Notes"))
+    End Sub
+
+    <Fact> Public Sub AnEmptyLastNameIsRequiredAndNothingIsSaved()
+        Dim b = site.NewBrowser()
+        b.Get("Employees/EditEmployeesTable.aspx")
+        b.Post(imageButton:=b.NameOf_("EmployeesAddButton"))
+        b.Post(New Dictionary(Of String, String) From {{Prefix(b, "LastName", "Davolio") & "Title", "Unsaved"}}, b.NameOf_("EmployeesSaveButton"))
+        Assert.Contains("<li>Last Name is required.</li>", b.Html)
+        b.Get("Employees/SelectEditEmployees.aspx")
+        b.Post(New Dictionary(Of String, String) From {{"ctl00$PageContent$LastName", ""}, {"ctl00$PageContent$Title", "Unsaved"}}, b.NameOf_("EmployeesSaveButton"))
+        Assert.Contains("<li>Last Name is required.</li>", b.Html)
+        b.Get("Employees/ShowEmployeesTable.aspx")
+        Assert.DoesNotContain("Unsaved", b.Html)
+    End Sub
+
     <Fact> Public Sub ShowEmployeesTableListsEmployeesAndDeletesARow()
         Dim b = site.NewBrowser()
         b.Get("Employees/ShowEmployeesTable.aspx")

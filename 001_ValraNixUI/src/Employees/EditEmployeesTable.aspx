@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="ValraNix.UI.EditEmployeesTable" MasterPageFile="../Master Pages/Default.master" Title="Employees" %>
+<%@ Page Language="C#" Inherits="ValraNix.UI.EditEmployeesTable" MasterPageFile="../Master Pages/Default.master" Title="Employees" ValidateRequest="false" %>
 <%@ Register TagPrefix="ValraNix" Namespace="ValraNix.UI.Controls.EditEmployeesTable" Assembly="ValraNix.UI" %>
 <asp:Content ContentPlaceHolderID="PageContent" runat="server">
 <div class="title"><asp:Literal ID="PageTitle" runat="server" Text="Employees" /></div>
@@ -40,8 +40,8 @@
     <tr>
       <td><asp:CheckBox ID="EmployeesRecordRowSelection" runat="server" /></td>
       <td><asp:ImageButton ID="EmployeesRowDeleteButton" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete record" CausesValidation="false" /></td>
-      <td><asp:TextBox ID="LastName" runat="server" Columns="12" /></td>
-      <td><asp:TextBox ID="FirstName" runat="server" Columns="10" /></td>
+      <td><asp:TextBox ID="LastName" runat="server" Columns="12" /><asp:RequiredFieldValidator ID="LastNameRequiredFieldValidator" runat="server" ControlToValidate="LastName" ErrorMessage="Last Name is required." Text="*" /></td>
+      <td><asp:TextBox ID="FirstName" runat="server" Columns="10" /><asp:RequiredFieldValidator ID="FirstNameRequiredFieldValidator" runat="server" ControlToValidate="FirstName" ErrorMessage="First Name is required." Text="*" /></td>
       <td><asp:TextBox ID="Title" runat="server" Columns="16" /></td>
       <td><asp:DropDownList ID="TitleOfCourtesy" runat="server" /></td>
       <td><asp:TextBox ID="BirthDate" runat="server" Columns="10" /></td>

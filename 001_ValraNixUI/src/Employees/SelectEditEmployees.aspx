@@ -23,8 +23,8 @@
   </div>
   <asp:Panel ID="EmployeesRecordControlPanel" runat="server">
   <table class="record">
-    <tr><td><asp:Literal ID="LastNameLabel1" runat="server" Text="Last Name" /></td><td><asp:TextBox ID="LastName" runat="server" Columns="20" /></td></tr>
-    <tr><td><asp:Literal ID="FirstNameLabel" runat="server" Text="First Name" /></td><td><asp:TextBox ID="FirstName" runat="server" Columns="20" /></td></tr>
+    <tr><td><asp:Literal ID="LastNameLabel1" runat="server" Text="Last Name" /></td><td><asp:TextBox ID="LastName" runat="server" Columns="20" /><asp:RequiredFieldValidator ID="LastNameRequiredFieldValidator" runat="server" ControlToValidate="LastName" ErrorMessage="Last Name is required." Text="*" /></td></tr>
+    <tr><td><asp:Literal ID="FirstNameLabel" runat="server" Text="First Name" /></td><td><asp:TextBox ID="FirstName" runat="server" Columns="20" /><asp:RequiredFieldValidator ID="FirstNameRequiredFieldValidator" runat="server" ControlToValidate="FirstName" ErrorMessage="First Name is required." Text="*" /></td></tr>
     <tr><td><asp:Literal ID="TitleLabel" runat="server" Text="Title" /></td><td><asp:TextBox ID="Title" runat="server" Columns="30" /></td></tr>
     <tr><td><asp:Literal ID="TitleOfCourtesyLabel" runat="server" Text="Title Of Courtesy" /></td><td><asp:DropDownList ID="TitleOfCourtesy" runat="server" /></td></tr>
     <tr><td><asp:Literal ID="BirthDateLabel" runat="server" Text="Birth Date" /></td><td><asp:TextBox ID="BirthDate" runat="server" Columns="10" /></td></tr>
@@ -77,8 +77,8 @@
     <tr>
       <td><asp:CheckBox ID="EmployeesRecordRowSelection1" runat="server" /></td>
       <td><asp:ImageButton ID="EmployeesRowDeleteButton" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete" CausesValidation="false" /></td>
-      <td><asp:TextBox ID="LastName1" runat="server" Columns="10" /></td>
-      <td><asp:TextBox ID="FirstName1" runat="server" Columns="8" /></td>
+      <td><asp:TextBox ID="LastName1" runat="server" Columns="10" /><asp:RequiredFieldValidator ID="LastName1RequiredFieldValidator" runat="server" ControlToValidate="LastName1" ErrorMessage="Last Name is required." Text="*" /></td>
+      <td><asp:TextBox ID="FirstName1" runat="server" Columns="8" /><asp:RequiredFieldValidator ID="FirstName1RequiredFieldValidator" runat="server" ControlToValidate="FirstName1" ErrorMessage="First Name is required." Text="*" /></td>
       <td><asp:TextBox ID="Title1" runat="server" Columns="14" /></td>
       <td><asp:DropDownList ID="TitleOfCourtesy1" runat="server" /></td>
       <td><asp:TextBox ID="BirthDate1" runat="server" Columns="9" /></td>

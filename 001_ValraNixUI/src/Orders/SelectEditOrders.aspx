@@ -47,7 +47,7 @@
   <ValraNix:CustomersRecordControl ID="CustomersRecordControl" runat="server">
   <div class="title">Customer</div>
   <asp:Panel ID="CustomersRecordControlPanel" runat="server"><table class="record">
-    <tr><td><asp:Literal ID="CustomerIDLabel1" runat="server" Text="Customer ID" /></td><td><asp:TextBox ID="CustomerID" runat="server" /></td><td><asp:Literal ID="CompanyNameLabel" runat="server" Text="Company Name" /></td><td><asp:TextBox ID="CompanyName" runat="server" /></td></tr>
+    <tr><td><asp:Literal ID="CustomerIDLabel1" runat="server" Text="Customer ID" /></td><td><asp:TextBox ID="CustomerID" runat="server" /><asp:RequiredFieldValidator ID="CustomerIDRequiredFieldValidator" runat="server" ControlToValidate="CustomerID" ErrorMessage="Customer ID is required." Text="*" /></td><td><asp:Literal ID="CompanyNameLabel" runat="server" Text="Company Name" /></td><td><asp:TextBox ID="CompanyName" runat="server" /><asp:RequiredFieldValidator ID="CompanyNameRequiredFieldValidator" runat="server" ControlToValidate="CompanyName" ErrorMessage="Company Name is required." Text="*" /></td></tr>
     <tr><td><asp:Literal ID="ContactNameLabel" runat="server" Text="Contact Name" /></td><td><asp:TextBox ID="ContactName" runat="server" /></td><td><asp:Literal ID="ContactTitleLabel" runat="server" Text="Contact Title" /></td><td><asp:TextBox ID="ContactTitle" runat="server" /></td></tr>
     <tr><td><asp:Literal ID="EmailAddressLabel" runat="server" Text="Email Address" /></td><td><asp:TextBox ID="EmailAddress" runat="server" /></td><td><asp:Literal ID="AddressLabel" runat="server" Text="Address" /></td><td><asp:TextBox ID="Address" runat="server" /></td></tr>
     <tr><td><asp:Literal ID="CityLabel" runat="server" Text="City" /></td><td><asp:TextBox ID="City" runat="server" /></td><td><asp:Literal ID="RegionLabel" runat="server" Text="Region" /></td><td><asp:TextBox ID="Region" runat="server" /></td></tr>
@@ -60,7 +60,7 @@
   <asp:Panel ID="EmployeesRecordControlPanel" runat="server"><table class="record">
     <tr><td><asp:Literal ID="TitleOfCourtesyLabel" runat="server" Text="Title of Courtesy" /></td><td><asp:DropDownList ID="TitleOfCourtesy" runat="server" /></td>
       <td><asp:Literal ID="PhotoLabel" runat="server" Text="Photo" /></td><td><asp:Image ID="PhotoImage" runat="server" /> <asp:FileUpload ID="Photo" runat="server" /></td></tr>
-    <tr><td><asp:Literal ID="LastNameLabel" runat="server" Text="Last Name" /></td><td><asp:TextBox ID="LastName" runat="server" /></td><td><asp:Literal ID="FirstNameLabel" runat="server" Text="First Name" /></td><td><asp:TextBox ID="FirstName" runat="server" /></td></tr>
+    <tr><td><asp:Literal ID="LastNameLabel" runat="server" Text="Last Name" /></td><td><asp:TextBox ID="LastName" runat="server" /><asp:RequiredFieldValidator ID="LastNameRequiredFieldValidator" runat="server" ControlToValidate="LastName" ErrorMessage="Last Name is required." Text="*" /></td><td><asp:Literal ID="FirstNameLabel" runat="server" Text="First Name" /></td><td><asp:TextBox ID="FirstName" runat="server" /><asp:RequiredFieldValidator ID="FirstNameRequiredFieldValidator" runat="server" ControlToValidate="FirstName" ErrorMessage="First Name is required." Text="*" /></td></tr>
     <tr><td><asp:Literal ID="TitleLabel" runat="server" Text="Title" /></td><td><Orders:EmployeeTitle ID="TitleBox" runat="server" /></td><td><asp:Literal ID="BirthDateLabel" runat="server" Text="Birth Date" /></td><td><asp:TextBox ID="BirthDate" runat="server" /></td></tr>
     <tr><td><asp:Literal ID="HireDateLabel" runat="server" Text="Hire Date" /></td><td><asp:TextBox ID="HireDate" runat="server" /></td><td><asp:Literal ID="AddressLabel1" runat="server" Text="Address" /></td><td><asp:TextBox ID="Address1" runat="server" /></td></tr>
     <tr><td><asp:Literal ID="CityLabel1" runat="server" Text="City" /></td><td><asp:TextBox ID="City1" runat="server" /></td><td><asp:Literal ID="RegionLabel1" runat="server" Text="Region" /></td><td><asp:TextBox ID="Region1" runat="server" /></td></tr>
@@ -73,7 +73,7 @@
   <ValraNix:ShippersRecordControl ID="ShippersRecordControl" runat="server">
   <div class="title">Shipper</div>
   <asp:Panel ID="ShippersRecordControlPanel" runat="server"><table class="record">
-    <tr><td><asp:Literal ID="CompanyNameLabel1" runat="server" Text="Company Name" /></td><td><asp:TextBox ID="CompanyName1" runat="server" /></td><td><asp:Literal ID="PhoneLabel1" runat="server" Text="Phone" /></td><td><asp:TextBox ID="Phone1" runat="server" /></td></tr>
+    <tr><td><asp:Literal ID="CompanyNameLabel1" runat="server" Text="Company Name" /></td><td><asp:TextBox ID="CompanyName1" runat="server" /><asp:RequiredFieldValidator ID="CompanyName1RequiredFieldValidator" runat="server" ControlToValidate="CompanyName1" ErrorMessage="Company Name is required." Text="*" /></td><td><asp:Literal ID="PhoneLabel1" runat="server" Text="Phone" /></td><td><asp:TextBox ID="Phone1" runat="server" /></td></tr>
   </table></asp:Panel>
   </ValraNix:ShippersRecordControl>
 </ValraNix:OrdersRecordControl>

@@ -71,6 +71,11 @@ Public Class BaseApplicationPage
     Public Overridable Sub SaveData()
     End Sub
 
+    ' Drawn without indentation: the indent before a text area's text would come back as part of its value.
+    Protected Overrides Function CreateHtmlTextWriter(tw As System.IO.TextWriter) As HtmlTextWriter
+        Return New HtmlTextWriter(tw, "")
+    End Function
+
     Public Sub Authorize(roles As String)
         If String.IsNullOrEmpty(roles) Then Return
         If Not BaseClasses.Utils.SecurityControls.IsUserInRole(Context, roles.Split(";"c)) Then Throw New HttpException(403, "Access denied")

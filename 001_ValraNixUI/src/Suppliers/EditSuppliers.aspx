@@ -9,7 +9,7 @@
   <div class="title"><asp:Literal ID="SuppliersTitle" runat="server" Text="Supplier" /></div>
   <asp:Panel ID="SuppliersRecordControlPanel" runat="server">
   <table class="record">
-    <tr><td><asp:Literal ID="CompanyNameLabel" runat="server" Text="Company Name" /></td><td><asp:TextBox ID="CompanyName" runat="server" Columns="40" /></td>
+    <tr><td><asp:Literal ID="CompanyNameLabel" runat="server" Text="Company Name" /></td><td><asp:TextBox ID="CompanyName" runat="server" Columns="40" /><asp:RequiredFieldValidator ID="CompanyNameRequiredFieldValidator" runat="server" ControlToValidate="CompanyName" ErrorMessage="Company Name is required." Text="*" /></td>
         <td><asp:Literal ID="ContactNameLabel" runat="server" Text="Contact Name" /></td><td><asp:TextBox ID="ContactName" runat="server" Columns="30" /></td></tr>
     <tr><td><asp:Literal ID="ContactTitleLabel" runat="server" Text="Contact Title" /></td><td><asp:TextBox ID="ContactTitle" runat="server" Columns="30" /></td>
         <td><asp:Literal ID="AddressLabel" runat="server" Text="Address" /></td><td><asp:TextBox ID="Address" runat="server" Columns="40" /></td></tr>
@@ -51,7 +51,7 @@
       <td><asp:CheckBox ID="ProductsRecordRowSelection" runat="server" /></td>
       <td><asp:ImageButton ID="ProductsRowEditButton" runat="server" ImageUrl="~/Images/icon_edit.gif" AlternateText="Edit" ToolTip="Edit product" CausesValidation="false" />
         <asp:ImageButton ID="ProductsRowDeleteButton" runat="server" ImageUrl="~/Images/icon_delete.gif" AlternateText="Delete" ToolTip="Delete row" CausesValidation="false" /></td>
-      <td><asp:TextBox ID="ProductName" runat="server" Columns="24" /></td>
+      <td><asp:TextBox ID="ProductName" runat="server" Columns="24" /><asp:RequiredFieldValidator ID="ProductNameRequiredFieldValidator" runat="server" ControlToValidate="ProductName" ErrorMessage="Product Name is required." Text="*" /></td>
       <td><asp:DropDownList ID="CategoryID" runat="server" /></td>
       <td><asp:TextBox ID="QuantityPerUnit" runat="server" Columns="16" /></td>
       <td><asp:TextBox ID="UnitPrice" runat="server" Columns="8" /></td>
