@@ -32,9 +32,10 @@ Namespace FredCK.FCKeditorV2
             End Set
         End Property
 
-        ' The pages call FCKUpdateLinkedField(id) on submit; the textarea needs no copying, so it does nothing.
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
+        ' The pages call FCKUpdateLinkedField(id) on submit, also while the box is hidden (e.g. before a search shows its
+        ' record); the textarea needs no copying, so it does nothing.
+        Protected Overrides Sub OnLoad(e As EventArgs)
+            MyBase.OnLoad(e)
             ScriptManager.RegisterClientScriptBlock(Me, GetType(FCKeditor), "FCKUpdateLinkedField", "function FCKUpdateLinkedField(id) {}", True)
         End Sub
 

@@ -23,17 +23,17 @@
     <tr>
       <th><asp:CheckBox ID="EmployeesToggleAll" runat="server" onclick="toggleAll(this)" /></th>
       <th></th>
-      <th><asp:LinkButton ID="LastNameLabel1" runat="server" Text="Last Name" /></th>
-      <th><asp:LinkButton ID="FirstNameLabel" runat="server" Text="First Name" /></th>
-      <th><asp:LinkButton ID="TitleLabel" runat="server" Text="Title" /></th>
-      <th><asp:LinkButton ID="TitleOfCourtesyLabel" runat="server" Text="Courtesy" /></th>
-      <th><asp:LinkButton ID="BirthDateLabel" runat="server" Text="Birth Date" /></th>
-      <th><asp:LinkButton ID="HireDateLabel" runat="server" Text="Hire Date" /><asp:Literal ID="HireDateLabel1" runat="server" /></th>
-      <th><asp:LinkButton ID="AddressLabel" runat="server" Text="Address" /></th>
+      <th><asp:LinkButton ID="LastNameLabel1" runat="server" CausesValidation="false" Text="Last Name" /></th>
+      <th><asp:LinkButton ID="FirstNameLabel" runat="server" CausesValidation="false" Text="First Name" /></th>
+      <th><asp:LinkButton ID="TitleLabel" runat="server" CausesValidation="false" Text="Title" /></th>
+      <th><asp:LinkButton ID="TitleOfCourtesyLabel" runat="server" CausesValidation="false" Text="Courtesy" /></th>
+      <th><asp:LinkButton ID="BirthDateLabel" runat="server" CausesValidation="false" Text="Birth Date" /></th>
+      <th><asp:LinkButton ID="HireDateLabel" runat="server" CausesValidation="false" Text="Hire Date" /><asp:Literal ID="HireDateLabel1" runat="server" /></th>
+      <th><asp:LinkButton ID="AddressLabel" runat="server" CausesValidation="false" Text="Address" /></th>
       <th><asp:Label ID="ContactLabel" runat="server" Text="Contact" /></th>
       <th><asp:Literal ID="PhotoLabel" runat="server" Text="Photo" /></th>
       <th><asp:Literal ID="NotesLabel" runat="server" Text="Notes" /></th>
-      <th><asp:LinkButton ID="ReportsToLabel1" runat="server" Text="Reports To" /><asp:Literal ID="ReportsToLabel" runat="server" /></th>
+      <th><asp:LinkButton ID="ReportsToLabel1" runat="server" CausesValidation="false" Text="Reports To" /><asp:Literal ID="ReportsToLabel" runat="server" /></th>
     </tr>
     <asp:Repeater ID="EmployeesTableControlRepeater" runat="server"><ItemTemplate>
     <ValraNix:EmployeesTableControlRow ID="EmployeesTableControlRow" runat="server">

@@ -56,20 +56,20 @@
     <tr>
       <th><asp:CheckBox ID="EmployeesToggleAll1" runat="server" onclick="toggleAll(this)" /></th>
       <th></th>
-      <th><asp:LinkButton ID="LastNameLabel3" runat="server" Text="Last Name" /></th>
-      <th><asp:LinkButton ID="FirstNameLabel1" runat="server" Text="First Name" /></th>
-      <th><asp:LinkButton ID="TitleLabel1" runat="server" Text="Title" /></th>
-      <th><asp:LinkButton ID="TitleOfCourtesyLabel1" runat="server" Text="Courtesy" /></th>
-      <th><asp:LinkButton ID="BirthDateLabel1" runat="server" Text="Birth Date" /></th>
-      <th><asp:LinkButton ID="HireDateLabel1" runat="server" Text="Hire Date" /></th>
-      <th><asp:LinkButton ID="AddressLabel1" runat="server" Text="Address" /></th>
-      <th><asp:LinkButton ID="CityLabel1" runat="server" Text="City" /></th>
-      <th><asp:LinkButton ID="RegionLabel1" runat="server" Text="Region" /></th>
-      <th><asp:LinkButton ID="PostalCodeLabel1" runat="server" Text="Postal Code" /></th>
-      <th><asp:LinkButton ID="CountryLabel1" runat="server" Text="Country" /></th>
-      <th><asp:LinkButton ID="HomePhoneLabel1" runat="server" Text="Home Phone" /></th>
-      <th><asp:LinkButton ID="ExtensionLabel1" runat="server" Text="Ext." /></th>
-      <th><asp:LinkButton ID="EmailAddressLabel2" runat="server" Text="Email" /></th>
+      <th><asp:LinkButton ID="LastNameLabel3" runat="server" CausesValidation="false" Text="Last Name" /></th>
+      <th><asp:LinkButton ID="FirstNameLabel1" runat="server" CausesValidation="false" Text="First Name" /></th>
+      <th><asp:LinkButton ID="TitleLabel1" runat="server" CausesValidation="false" Text="Title" /></th>
+      <th><asp:LinkButton ID="TitleOfCourtesyLabel1" runat="server" CausesValidation="false" Text="Courtesy" /></th>
+      <th><asp:LinkButton ID="BirthDateLabel1" runat="server" CausesValidation="false" Text="Birth Date" /></th>
+      <th><asp:LinkButton ID="HireDateLabel1" runat="server" CausesValidation="false" Text="Hire Date" /></th>
+      <th><asp:LinkButton ID="AddressLabel1" runat="server" CausesValidation="false" Text="Address" /></th>
+      <th><asp:LinkButton ID="CityLabel1" runat="server" CausesValidation="false" Text="City" /></th>
+      <th><asp:LinkButton ID="RegionLabel1" runat="server" CausesValidation="false" Text="Region" /></th>
+      <th><asp:LinkButton ID="PostalCodeLabel1" runat="server" CausesValidation="false" Text="Postal Code" /></th>
+      <th><asp:LinkButton ID="CountryLabel1" runat="server" CausesValidation="false" Text="Country" /></th>
+      <th><asp:LinkButton ID="HomePhoneLabel1" runat="server" CausesValidation="false" Text="Home Phone" /></th>
+      <th><asp:LinkButton ID="ExtensionLabel1" runat="server" CausesValidation="false" Text="Ext." /></th>
+      <th><asp:LinkButton ID="EmailAddressLabel2" runat="server" CausesValidation="false" Text="Email" /></th>
       <th><asp:Literal ID="PasswordLabel1" runat="server" Text="Password" /></th><th><asp:Literal ID="PhotoLabel1" runat="server" Text="Photo" /></th><th><asp:Literal ID="NotesLabel1" runat="server" Text="Notes" /></th>
     </tr>
     <asp:Repeater ID="EmployeesTableControlRepeater" runat="server"><ItemTemplate>
@@ -112,22 +112,22 @@
     <tr>
       <th><asp:CheckBox ID="OrdersToggleAll1" runat="server" onclick="toggleAll(this)" /></th>
       <th></th>
-      <th><asp:LinkButton ID="OrderDateLabel1" runat="server" Text="Order Date" /></th>
-      <th><asp:LinkButton ID="CustomerIDLabel3" runat="server" Text="Customer" /></th>
-      <th><asp:LinkButton ID="EmployeeIDLabel1" runat="server" Text="Employee" /></th>
-      <th><asp:LinkButton ID="RequiredDateLabel1" runat="server" Text="Required" /></th>
-      <th><asp:LinkButton ID="ShippedDateLabel1" runat="server" Text="Shipped" /></th>
-      <th><asp:LinkButton ID="ShipViaLabel2" runat="server" Text="Ship Via" /></th>
-      <th><asp:LinkButton ID="FreightLabel1" runat="server" Text="Freight" /></th>
-      <th><asp:LinkButton ID="ShipNameLabel1" runat="server" Text="Ship Name" /></th>
-      <th><asp:LinkButton ID="ShipAddressLabel1" runat="server" Text="Ship Address" /></th>
-      <th><asp:LinkButton ID="ShipCityLabel1" runat="server" Text="City" /></th>
-      <th><asp:LinkButton ID="ShipRegionLabel1" runat="server" Text="Region" /></th>
-      <th><asp:LinkButton ID="ShipPostalCodeLabel1" runat="server" Text="Postal Code" /></th>
-      <th><asp:LinkButton ID="ShipCountryLabel1" runat="server" Text="Country" /></th>
-      <th><asp:LinkButton ID="CreatedOnLabel1" runat="server" Text="Created" /></th>
-      <th><asp:LinkButton ID="UpdatedByLabel1" runat="server" Text="Updated By" /></th>
-      <th><asp:LinkButton ID="UpdatedOnLabel1" runat="server" Text="Updated" /></th>
+      <th><asp:LinkButton ID="OrderDateLabel1" runat="server" CausesValidation="false" Text="Order Date" /></th>
+      <th><asp:LinkButton ID="CustomerIDLabel3" runat="server" CausesValidation="false" Text="Customer" /></th>
+      <th><asp:LinkButton ID="EmployeeIDLabel1" runat="server" CausesValidation="false" Text="Employee" /></th>
+      <th><asp:LinkButton ID="RequiredDateLabel1" runat="server" CausesValidation="false" Text="Required" /></th>
+      <th><asp:LinkButton ID="ShippedDateLabel1" runat="server" CausesValidation="false" Text="Shipped" /></th>
+      <th><asp:LinkButton ID="ShipViaLabel2" runat="server" CausesValidation="false" Text="Ship Via" /></th>
+      <th><asp:LinkButton ID="FreightLabel1" runat="server" CausesValidation="false" Text="Freight" /></th>
+      <th><asp:LinkButton ID="ShipNameLabel1" runat="server" CausesValidation="false" Text="Ship Name" /></th>
+      <th><asp:LinkButton ID="ShipAddressLabel1" runat="server" CausesValidation="false" Text="Ship Address" /></th>
+      <th><asp:LinkButton ID="ShipCityLabel1" runat="server" CausesValidation="false" Text="City" /></th>
+      <th><asp:LinkButton ID="ShipRegionLabel1" runat="server" CausesValidation="false" Text="Region" /></th>
+      <th><asp:LinkButton ID="ShipPostalCodeLabel1" runat="server" CausesValidation="false" Text="Postal Code" /></th>
+      <th><asp:LinkButton ID="ShipCountryLabel1" runat="server" CausesValidation="false" Text="Country" /></th>
+      <th><asp:LinkButton ID="CreatedOnLabel1" runat="server" CausesValidation="false" Text="Created" /></th>
+      <th><asp:LinkButton ID="UpdatedByLabel1" runat="server" CausesValidation="false" Text="Updated By" /></th>
+      <th><asp:LinkButton ID="UpdatedOnLabel1" runat="server" CausesValidation="false" Text="Updated" /></th>
     </tr>
     <asp:Repeater ID="OrdersTableControl1Repeater" runat="server"><ItemTemplate>
     <ValraNix:OrdersTableControl1Row ID="OrdersTableControl1Row" runat="server">

@@ -36,14 +36,14 @@
     <tr>
       <th><asp:CheckBox ID="ProductsToggleAll" runat="server" onclick="toggleAll(this)" /></th>
       <th></th>
-      <th><asp:LinkButton ID="ProductNameLabel1" runat="server" Text="Product Name" /></th>
-      <th><asp:LinkButton ID="CategoryIDLabel1" runat="server" Text="Category" /></th>
-      <th><asp:LinkButton ID="QuantityPerUnitLabel" runat="server" Text="Quantity Per Unit" /></th>
-      <th><asp:LinkButton ID="UnitPriceLabel" runat="server" Text="Unit Price" /></th>
-      <th><asp:LinkButton ID="UnitsInStockLabel" runat="server" Text="In Stock" /></th>
-      <th><asp:LinkButton ID="UnitsOnOrderLabel" runat="server" Text="On Order" /></th>
-      <th><asp:LinkButton ID="ReorderLevelLabel" runat="server" Text="Reorder Level" /></th>
-      <th><asp:LinkButton ID="DiscontinuedLabel" runat="server" Text="Discontinued" /></th>
+      <th><asp:LinkButton ID="ProductNameLabel1" runat="server" CausesValidation="false" Text="Product Name" /></th>
+      <th><asp:LinkButton ID="CategoryIDLabel1" runat="server" CausesValidation="false" Text="Category" /></th>
+      <th><asp:LinkButton ID="QuantityPerUnitLabel" runat="server" CausesValidation="false" Text="Quantity Per Unit" /></th>
+      <th><asp:LinkButton ID="UnitPriceLabel" runat="server" CausesValidation="false" Text="Unit Price" /></th>
+      <th><asp:LinkButton ID="UnitsInStockLabel" runat="server" CausesValidation="false" Text="In Stock" /></th>
+      <th><asp:LinkButton ID="UnitsOnOrderLabel" runat="server" CausesValidation="false" Text="On Order" /></th>
+      <th><asp:LinkButton ID="ReorderLevelLabel" runat="server" CausesValidation="false" Text="Reorder Level" /></th>
+      <th><asp:LinkButton ID="DiscontinuedLabel" runat="server" CausesValidation="false" Text="Discontinued" /></th>
     </tr>
     <asp:Repeater ID="ProductsTableControlRepeater" runat="server"><ItemTemplate>
     <ValraNix:ProductsTableControlRow ID="ProductsTableControlRow" runat="server">
