@@ -564,16 +564,16 @@ End Sub
       Dim addToList as Boolean = False
    
       ' In word-start mode, a match that is not at position 0 counts only when it follows a word
-      ' separator. AutoTypeAheadWordSeparators and prefixText are joined as regex pattern text.
+      ' separator. AutoTypeAheadWordSeparators is regex pattern text; prefixText is matched literally.
       If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And indexOf <> 0 Then
-        Dim re As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Dim re As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If re.IsMatch(resultItem) Then
         	indexOf = re.Match(resultItem).Index
         	found = True
         End If
         
         If not resultItem.Chars(indexOf).ToString = " " Then
-            Dim re1 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)           
+            Dim re1 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)           
             If re1.IsMatch(resultItem) Then
             	indexOf = re1.Match(resultItem).Index    
             	found = True
@@ -587,7 +587,7 @@ End Sub
     
     
         If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-          Dim reFoundText As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+          Dim reFoundText As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
           If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso reFoundText.IsMatch(resultItem) Then
 	        	indexOf = reFoundText.Match(resultItem).Index
 	        	found = True
@@ -617,7 +617,7 @@ End Sub
           If Len(resultItem) <= columnLength Then
             buffFoundText = resultItem 
           ElseIf indexOf +Len(prefixText) = columnLength Then
-            buffFoundText = "..." & resultItem.Substring(indexOf- columnLength, indexOf) 
+            buffFoundText = resultItem.Substring(0, columnLength) & "..."
           ElseIf Len(resultItem)-indexOf < MoFT Then
             buffFoundText = "..." & resultItem.Substring(Len(resultItem)-columnLength, columnLength)                
           ElseIf indexOf <= MoFT Then
@@ -666,7 +666,7 @@ End Sub
 
         Dim reFront As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)                 
         Dim indexOfFront As Integer = -1
-        If reFront.IsMatch(buffFoundText, indexOfSearchText) Then
+        If indexOfSearchText >= 0 AndAlso reFront.IsMatch(buffFoundText, indexOfSearchText) Then
         	indexOfFront = reFront.Match(buffFoundText, indexOfSearchText).Index
         End If
 
@@ -684,7 +684,7 @@ End Sub
         ' kept.
         Dim reBack As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)            
         Dim indexOfBack As Integer = -1
-        If reBack.IsMatch(buffFoundText, indexOfSearchText) Then
+        If indexOfSearchText >= 0 AndAlso reBack.IsMatch(buffFoundText, indexOfSearchText) Then
         	indexOfBack = reBack.Match(buffFoundText, indexOfSearchText).Index
         End If
             
@@ -696,7 +696,7 @@ End Sub
           End If
         End If
             
-        If ((buffFoundText IsNot Nothing) AndAlso (Not resultList.Contains(buffFoundText))) Then 
+        If ((buffFoundText IsNot Nothing) AndAlso (Not resultList.Contains("""" & buffFoundText & """"))) Then 
           ' Entries are added wrapped in double quotes. The function returns True only when an
           ' entry is added.
           resultList.Add("""" & buffFoundText & """")
