@@ -784,7 +784,7 @@ Public Class BaseOrdersRecordControl
       If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not prefixTextIndex = 0 Then
 
         'Matches anything following a word separator
-        Dim specialStartRegEx As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+        Dim specialStartRegEx As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
 
         'Checks for match
         If specialStartRegEx.IsMatch(resultItem) Then
@@ -796,7 +796,7 @@ Public Class BaseOrdersRecordControl
 
         If Not resultItem.Chars(prefixTextIndex).ToString = " " Then
           'Matches anything preceding when the character before the word is a special character
-          Dim specialStartRegEx2 As New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+          Dim specialStartRegEx2 As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
           If (specialStartRegEx2.IsMatch(resultItem)) Then
             prefixTextIndex = specialStartRegEx2.Match(resultItem).Index
             foundCheck = True
@@ -811,7 +811,7 @@ Public Class BaseOrdersRecordControl
         If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
 
           'Checking if search option is anywherenotbeginning
-          Dim anywhereStartWordRegEx As New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+          Dim anywhereStartWordRegEx As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
 
           'Check for match
           If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso anywhereStartWordRegEx.IsMatch(resultItem) Then
@@ -846,7 +846,7 @@ Public Class BaseOrdersRecordControl
           If Len(resultItem) <= columnLength Then
             result = resultItem
           ElseIf (prefixTextIndex + Len(prefixText)) = columnLength Then
-            result = "..." & resultItem.Substring(prefixTextIndex - columnLength, prefixTextIndex)
+            result = resultItem.Substring(0, columnLength) & "..."
           ElseIf Len(resultItem) - prefixTextIndex < Cutoff Then
             result = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
           ElseIf prefixTextIndex <= Cutoff Then
@@ -901,7 +901,7 @@ Public Class BaseOrdersRecordControl
         'Determines the index of the newline character after the match
         Dim newlineAfterRegEx As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
         matchAfterIndex = -1
-        If newlineAfterRegEx.IsMatch(result, prefixTextIndexResult) Then
+        If prefixTextIndexResult >= 0 AndAlso newlineAfterRegEx.IsMatch(result, prefixTextIndexResult) Then
           matchAfterIndex = newlineAfterRegEx.Match(result, prefixTextIndexResult).Index
         End If
 
@@ -922,7 +922,7 @@ Public Class BaseOrdersRecordControl
         ' loses both characters.
         Dim newlineBeforeRegEx As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
         matchBeforeIndex = -1
-        If newlineBeforeRegEx.IsMatch(result, prefixTextIndexResult) Then
+        If prefixTextIndexResult >= 0 AndAlso newlineBeforeRegEx.IsMatch(result, prefixTextIndexResult) Then
           matchBeforeIndex = newlineBeforeRegEx.Match(result, prefixTextIndexResult).Index
         End If
 
