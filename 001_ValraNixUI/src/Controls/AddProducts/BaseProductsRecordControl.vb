@@ -688,14 +688,14 @@ Public Overridable Function FormatSuggestions(ByVal prefixText as String, ByVal 
   If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And position <> 0 Then
     'Only display words starting with search string
              
-    Dim regEx As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex((AutoTypeAheadWordSeparators & prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+    Dim regEx As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex((AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText)), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
     If regEx.IsMatch(resultItem) Then
       position = regEx.Match(resultItem).Index
       startsWithWordsMatched = true
     End If
     
     If Not resultItem(position).ToString() = " " Then
-      Dim regEx2 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(("\\S*" & AutoTypeAheadWordSeparators & prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+      Dim regEx2 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText)), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
       If regEx2.IsMatch(resultItem) Then
         position = regEx2.Match(resultItem).Index
         startsWithWordsMatched = true
@@ -710,7 +710,7 @@ Public Overridable Function FormatSuggestions(ByVal prefixText as String, ByVal 
     If ((StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring"))) Then
       'Calculations for Display at Beginning of Matched String 
       
-      Dim regEx As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(("\\S*" & prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)  
+      Dim regEx As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText)), System.Text.RegularExpressions.RegexOptions.IgnoreCase)  
       If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
         If regEx.IsMatch(resultItem) Then
           position = regEx.Match(resultItem).Index
@@ -755,7 +755,7 @@ Public Overridable Function FormatSuggestions(ByVal prefixText as String, ByVal 
         If position + Len(prefixText) = columnLength Then  
           'prefix text is at the end of the columnLength before truncation
         
-          truncatedResult = "..." + resultItem.Substring(position - columnLength, position)
+          truncatedResult = resultItem.Substring(0, columnLength) + "..."
         
         Else If (Len(resultItem) - position < sectionSize) Then 
           'prefix text occurs at the end of the resultItem
@@ -823,7 +823,7 @@ Public Overridable Function FormatSuggestions(ByVal prefixText as String, ByVal 
     Dim newLine2 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(Chr(40) & Chr(13) & Chr(10) & Chr(124) & Chr(10) & Chr(41), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
     Dim newLine2Position As Integer = -1
     ' Text from the first newLine2 match at or after the prefix onward is dropped.
-    If newLine2.IsMatch(truncatedResult, EOLPosition) Then
+    If EOLPosition >= 0 AndAlso newLine2.IsMatch(truncatedResult, EOLPosition) Then
       newLine2Position = newLine2.Match(truncatedResult, EOLPosition).Index
     End If
     
@@ -840,7 +840,7 @@ Public Overridable Function FormatSuggestions(ByVal prefixText as String, ByVal 
     ' before it and only the text after that match is kept.
     Dim newLine3 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex(Chr(40) & Chr(13) & Chr(10) & Chr(124) & Chr(10) & Chr(41), System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
     Dim newLine3Position As Integer = -1
-    If newLine3.IsMatch(truncatedResult, EOLPosition) Then
+    If EOLPosition >= 0 AndAlso newLine3.IsMatch(truncatedResult, EOLPosition) Then
       newLine3Position = newLine3.Match(truncatedResult, EOLPosition).Index
     End If
     
