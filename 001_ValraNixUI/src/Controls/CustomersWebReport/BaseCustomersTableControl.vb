@@ -291,9 +291,9 @@ Public Class BaseCustomersTableControl
                         ByVal AutoTypeAheadDisplayFoundText As String, ByVal autoTypeAheadSearch As String, _
                         ByVal AutoTypeAheadWordSeparators As String, ByVal resultList As ArrayList) As Boolean
             ' charInx is the case-insensitive position of prefixText under the current culture, or
-            ' -1. Both prefixText and AutoTypeAheadWordSeparators are inserted into regex patterns
-            ' as they are, so the separators must be a valid pattern fragment such as a character
-            ' class.
+            ' -1. prefixText is matched as literal text, while AutoTypeAheadWordSeparators is
+            ' inserted into regex patterns as it is, so the separators must be a valid pattern
+            ' fragment such as a character class.
             Dim charInx As Integer = resultItem.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture).IndexOf(prefixText.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture))
             Dim result As String = ""
             Dim blnCheckSeparator As Boolean = False 'this will be used to check space or _ existence in the string
@@ -305,7 +305,7 @@ Public Class BaseCustomersTableControl
                     And (charInx <> 0)) Then
                 '       we will start the search of current entered word from one char before the index found
                 '       because we can find space_ the and enteredword (if the word is not at the beginning of the line) or just be entered word
-                Dim regSrchCurrentWord As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim regSrchCurrentWord As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 ' charInx moves to the separator just before the word. For "Old_Town Bakery" with
                 ' prefix "town" and separators "[ _]", the match "_Town" gives 3.
                 If (regSrchCurrentWord.IsMatch(resultItem)) Then
@@ -316,7 +316,7 @@ Public Class BaseCustomersTableControl
                 If (resultItem.Chars(charInx).ToString() <> " ") Then
                     ' Widens the match back to the start of the whole non-space token. For
                     ' "Old_Town Bakery", "\S*[ _]town" matches from 0, so charInx becomes 0.
-                    Dim regSrchCtrlCurrentWord As New Regex("\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim regSrchCtrlCurrentWord As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If (regSrchCtrlCurrentWord.IsMatch(resultItem)) Then
                         charInx = regSrchCtrlCurrentWord.Match(resultItem).Index
                         blnCheckSeparator = True
@@ -335,7 +335,7 @@ Public Class BaseCustomersTableControl
                 '*******"\S*" & prefixText this regular expression will extract all symbols after prefix text which are not blank (we will get the part of current word after enetered sub part and all other symbols before first blank)
                 If (StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
                     '****** description: if AutoTypeAheadDisplayFoundText equals to atBeginningofMatchedString display the found string at the beginning of the sting with the text ...
-                    Dim regSrchBeginOfMatched As New Regex("\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim regSrchBeginOfMatched As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     ' In anywhereinstring mode, charInx moves to the start of the token containing
                     ' the prefix. For "Northwind Traders" with prefix "wind", it becomes 0.
                     If ((StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) AndAlso regSrchBeginOfMatched.IsMatch(resultItem)) Then
@@ -371,9 +371,9 @@ Public Class BaseCustomersTableControl
                     If (Len(resultItem) <= columnLength) Then
                         result = resultItem
                     Else If (charInx + Len(prefixText)) = columnLength Then
-                        result = "..." & resultItem.Substring(charInx - columnLength, charInx)
+                        result = resultItem.Substring(0, columnLength) & "..."
                     Else If (Len(resultItem) - charInx) < sampleColumnLength Then
-                        result = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                        result = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                     Else If charInx <= sampleColumnLength Then
                         ' The match lies in the first half of the window, so the item is shown
                         ' from its start.
@@ -426,7 +426,7 @@ Public Class BaseCustomersTableControl
                 Dim begin As Integer = -1
                 ' Cuts the result at the first line break at or after the match, keeping a
                 ' trailing ellipsis if it had one.
-                If (lineBreakRegex.IsMatch(result, charIndx)) Then
+                If charIndx >= 0 AndAlso (lineBreakRegex.IsMatch(result, charIndx)) Then
                     begin = lineBreakRegex.Match(result, charIndx).Index
                 End If
                 If (begin > -1) Then
@@ -444,7 +444,7 @@ Public Class BaseCustomersTableControl
                 ' it. With RightToLeft the scan starts at charIndx and moves left, so it finds the
                 ' last line break before the match.
                 Dim begin2 As Integer = -1
-                If (regex1.IsMatch(result, charIndx)) Then
+                If charIndx >= 0 AndAlso (regex1.IsMatch(result, charIndx)) Then
                     begin2 = regex1.Match(result, charIndx).Index
                 End If
 
@@ -460,7 +460,7 @@ Public Class BaseCustomersTableControl
 
                 If Not result Is Nothing Then
                     ' description: if the searched text is already added to the list don't add it
-                    If Not resultList.Contains(result) Then
+                    If Not resultList.Contains("""" & result & """") Then
                         ' Items are added wrapped in double quotes.
                         resultList.Add("""" & result & """")
                         itemAdded = True
