@@ -449,16 +449,16 @@ Namespace Controls.EditOrders
 
         
         If  (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And (index<>0)  Then
-            ' AutoTypeAheadWordSeparators and prefixText are inserted into the pattern unescaped,
-            ' so both are read as regular-expression syntax.
-            Dim regExp As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            ' AutoTypeAheadWordSeparators is read as regular-expression syntax; prefixText is
+            ' escaped, so it matches literally.
+            Dim regExp As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             If (regExp.IsMatch(resultItem)) Then
                 index = regExp.Match(resultItem).Index
                 foundWordStartingWith = True
             End If
             
             If (resultItem(index).ToString() <> " ") Then
-              Dim regExp2 As New System.Text.RegularExpressions.Regex("\\S*" + AutoTypeAheadWordSeparators + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+              Dim regExp2 As New System.Text.RegularExpressions.Regex("\S*" + AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
               If (regExp2.IsMatch(resultItem)) Then
                   index = regExp2.Match(resultItem).Index
                   foundWordStartingWith = True
@@ -471,7 +471,7 @@ Namespace Controls.EditOrders
 
         If index = 0 Or foundWordStartingWith Or (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring"))  Then
           If (BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
-              Dim expression2 As New Regex("\\S*" + prefixText, RegexOptions.IgnoreCase)
+              Dim expression2 As New Regex("\S*" + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
               If ((BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) AndAlso (expression2.IsMatch(resultItem))) Then
                 index = expression2.Match(resultItem).Index	
                 foundWordStartingWith = True
@@ -502,7 +502,7 @@ Namespace Controls.EditOrders
               If (Len(resultItem) <= columnLength) Then
                   relSearchItem = resultItem
               ElseIf ((index + Len(prefixText)) = columnLength) Then
-                  relSearchItem = "..." + resultItem.Substring(index - columnLength, index)
+                  relSearchItem = resultItem.Substring(0, columnLength) + "..."
               ElseIf ((Len(resultItem) - index) < strSearchStringSize) Then
                   relSearchItem = "..." + resultItem.Substring(Len(resultItem) - columnLength, columnLength)
               Else
@@ -553,7 +553,7 @@ Namespace Controls.EditOrders
           Dim start_AddIndex As Integer = Nothing
           Dim expression As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
           start_AddIndex = -1
-          If expression.IsMatch(relSearchItem, paraIndex) Then
+          If paraIndex >= 0 AndAlso expression.IsMatch(relSearchItem, paraIndex) Then
             start_AddIndex = expression.Match(relSearchItem, paraIndex).Index
           End If
           If start_AddIndex > -1 Then
@@ -573,7 +573,7 @@ Namespace Controls.EditOrders
           Dim expression1 As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
           
           start_subIndex = -1
-          If expression1.IsMatch(relSearchItem, paraIndex) Then
+          If paraIndex >= 0 AndAlso expression1.IsMatch(relSearchItem, paraIndex) Then
             start_subIndex = expression1.Match(relSearchItem, paraIndex).Index
           End If
           If start_subIndex > -1 Then
@@ -589,7 +589,7 @@ Namespace Controls.EditOrders
           'End of skipping to new paragraph
 
           If Not relSearchItem Is Nothing Then
-            If Not resultList.Contains(relSearchItem) Then
+            If Not resultList.Contains("""" & relSearchItem & """") Then
               ' Entries are stored wrapped in double quotes.
               resultList.Add("""" & relSearchItem & """")
               addedToResult = True
