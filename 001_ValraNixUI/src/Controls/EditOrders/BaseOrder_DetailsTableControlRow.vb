@@ -636,9 +636,6 @@ Public Class BaseOrder_DetailsTableControlRow
                 Me.DataSource = Me.GetRecord()
             
                 
-                ' Discount text is rewritten before the extended price reads it.
-                Me.SetDiscount()
-            
                 Me.SetExtendedPrice()
             
         
@@ -671,8 +668,6 @@ Public Class BaseOrder_DetailsTableControlRow
                 Me.DataSource = Me.GetRecord()
             
                 
-                Me.SetDiscount()
-            
                 Me.SetExtendedPrice()
             
         
