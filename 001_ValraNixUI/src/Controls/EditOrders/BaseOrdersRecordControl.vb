@@ -734,17 +734,16 @@ Public Class BaseOrdersRecordControl
             
             ' Find the first word that starts with the prefix.
             If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not index = 0 Then
-                ' AutoTypeAheadWordSeparators and prefixText are joined into a regular expression
-                ' as given, so both are pattern text. Any regex metacharacter in the typed prefix
-                ' acts as pattern syntax, not as a literal character.
-                Dim separatorRegex As Regex = New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                ' AutoTypeAheadWordSeparators is used as pattern text, while the typed prefix is
+                ' escaped so that each of its characters matches literally.
+                Dim separatorRegex As Regex = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If separatorRegex.IsMatch(resultItem) Then
                     index = separatorRegex.Match(resultItem).Index
                     isFound = True
                 End If
                 ' If the separator is not a space, look for the word that contains it.
                 If resultItem(index).ToString() <> " " Then
-                    Dim wordRegex As Regex = New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim wordRegex As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If wordRegex.IsMatch(resultItem) Then
                         index = wordRegex.Match(resultItem).Index
                         isFound = True
@@ -758,7 +757,7 @@ Public Class BaseOrdersRecordControl
             If index = 0 Or isFound Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
                     ' Show the suggestion from the beginning of the matched word.
-                    Dim anywhereRegex As Regex = New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim anywhereRegex As Regex = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso anywhereRegex.IsMatch(resultItem) Then
                         index = anywhereRegex.Match(resultItem).Index
                         isFound = True
@@ -789,7 +788,7 @@ Public Class BaseOrdersRecordControl
                     If Len(resultItem) <= columnLength Then
                         itemToAdd = resultItem
                     ElseIf index + Len(prefixText) = columnLength Then
-                        itemToAdd = "..." & resultItem.Substring(index - columnLength, index)
+                        itemToAdd = resultItem.Substring(0, columnLength) & "..."
                     ElseIf Len(resultItem) - index < halfColumnLength Then
                         itemToAdd = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                     ElseIf index <= halfColumnLength Then
@@ -840,7 +839,7 @@ Public Class BaseOrdersRecordControl
                 ' The search starts at the match, so only a break after the typed text shortens
                 ' the end. A trailing "..." is kept so the display still shows that the text was
                 ' cut.
-                If newLineAfterRegex.IsMatch(itemToAdd, matchIndex) Then
+                If matchIndex >= 0 AndAlso newLineAfterRegex.IsMatch(itemToAdd, matchIndex) Then
                     newLineAfterIndex = newLineAfterRegex.Match(itemToAdd, matchIndex).Index
                 End If
                 If newLineAfterIndex > -1 Then
@@ -857,7 +856,7 @@ Public Class BaseOrdersRecordControl
                 ' RightToLeft searches leftwards from the match and finds the nearest break before
                 ' it. The text after that break is kept, so "line one" + CRLF + "beta here"
                 ' becomes "beta here".
-                If newLineBeforeRegex.IsMatch(itemToAdd, matchIndex) Then
+                If matchIndex >= 0 AndAlso newLineBeforeRegex.IsMatch(itemToAdd, matchIndex) Then
                     newLineBeforeIndex = newLineBeforeRegex.Match(itemToAdd, matchIndex).Index
                 End If
                 If newLineBeforeIndex > -1 Then
