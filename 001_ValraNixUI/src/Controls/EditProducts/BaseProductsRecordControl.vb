@@ -831,7 +831,7 @@ Public Class BaseProductsRecordControl
         Dim matched As Boolean = False
         Dim match As Boolean = False
         If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And startCharPosition <> 0 Then
-            Dim delimiterRegExp As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+            Dim delimiterRegExp As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
             Dim secondaryStartCharPosition As Int32 = startCharPosition
             'Find the starting index of the word containing prefixText.
             If (delimiterRegExp.IsMatch(resultItem)) Then
@@ -840,7 +840,7 @@ Public Class BaseProductsRecordControl
             End If
 
             If Not resultItem.Chars(startCharPosition).ToString().Equals(" ") Then
-                Dim startWordRegExp As New Regex("\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim startWordRegExp As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If (startWordRegExp.IsMatch(resultItem)) Then
                     startCharPosition = startWordRegExp.Match(resultItem).Index
                     match = True
@@ -854,7 +854,7 @@ Public Class BaseProductsRecordControl
         If startCharPosition = 0 Or match Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
             If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
                 'Find the starting index of the word containing prefixText.
-                Dim regExp As New Regex("\S*" & prefixText, RegexOptions.IgnoreCase)
+                Dim regExp As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                     If (regExp.IsMatch(resultItem)) Then
                         startCharPosition = regExp.Match(resultItem).Index
@@ -885,9 +885,9 @@ Public Class BaseProductsRecordControl
                 If Len(resultItem) <= columnLength Then
                     format = resultItem
                 ElseIf startCharPosition + Len(prefixText) = columnLength Then
-                    format = "..." & resultItem.Substring(startCharPosition - columnLength, startCharPosition)
+                    format = resultItem.Substring(0, columnLength) & "..."
                 ElseIf Len(resultItem) - startCharPosition < halfValue Then
-                    format = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                    format = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                 ElseIf startCharPosition <= halfValue Then
                     format = resultItem.Substring(0, columnLength) & "..."
                 Else
@@ -932,7 +932,7 @@ Public Class BaseProductsRecordControl
             Dim searchIndex As Int32 = format.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
             Dim endlineRegExp As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
             Dim endIndex As Int32 = -1
-            If endlineRegExp.IsMatch(format, searchIndex) Then
+            If searchIndex >= 0 AndAlso endlineRegExp.IsMatch(format, searchIndex) Then
                 endIndex = endlineRegExp.Match(format, searchIndex).Index
             End If
 
@@ -946,7 +946,7 @@ Public Class BaseProductsRecordControl
 
             Dim startlineRegExp As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             Dim startIndex As Int32 = -1
-            If startlineRegExp.IsMatch(format, searchIndex) Then
+            If searchIndex >= 0 AndAlso startlineRegExp.IsMatch(format, searchIndex) Then
                 startIndex = startlineRegExp.Match(format, searchIndex).Index
             End If
 
