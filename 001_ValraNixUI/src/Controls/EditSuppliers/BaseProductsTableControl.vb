@@ -483,7 +483,7 @@ Public Class BaseProductsTableControl
             If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And firstIndexOfWord <> 0 Then
                 ' For the word-start mode, the match is searched again just after a word
                 ' separator, so the position points at a word start rather than at a mid-word hit.
-                Dim regex As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim regex As New Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), RegexOptions.IgnoreCase)
 
                 If (regex.IsMatch(resultItem)) Then
                     firstIndexOfWord = regex.Match(resultItem).Index
@@ -492,7 +492,7 @@ Public Class BaseProductsTableControl
 
                 ' Have to eliminate the cases which fall in the category of the logic because of the regular expression
                 If Not resultItem(firstIndexOfWord).ToString = " " Then
-                    Dim regex1 As New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim regex1 As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If (regex1.IsMatch(resultItem)) Then
                         firstIndexOfWord = regex1.Match(resultItem).Index
                         recreateRegex = True
@@ -504,7 +504,7 @@ Public Class BaseProductsTableControl
             ' Following are some of the cases that the result item needs to be evaluated further to get the desired result item to be returned from this function.
             If firstIndexOfWord = 0 Or recreateRegex Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                 If (StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
-                    Dim regex1 As New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim regex1 As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso regex1.IsMatch(resultItem)) Then
                         firstIndexOfWord = regex1.Match(resultItem).Index
                         recreateRegex = True
@@ -525,9 +525,9 @@ Public Class BaseProductsTableControl
                         End If
                     End If
                 ElseIf (StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("inmiddleofmatchedstring")) Then
-                    ' Math.Round uses banker's rounding, so a width of 25 gives 12 (from 12.5) and
+                    ' Halves are rounded away from zero, so a width of 25 gives 13 (from 12.5) and
                     ' a width of 27 gives 14 (from 13.5).
-                    Dim half As Integer = CInt(Math.Round(CDbl(columnLength / 2)))
+                    Dim half As Integer = CInt(Math.Round(CDbl(columnLength / 2), MidpointRounding.AwayFromZero))
 
                     ' Get the sub-string from the whole string.
                     If Len(resultItem) <= columnLength Then
@@ -537,7 +537,7 @@ Public Class BaseProductsTableControl
                         ' near the end, otherwise the head or a centred slice, with ellipses
                         ' marking the cut sides.
                         If (firstIndexOfWord + Len(prefixText)) = columnLength Then
-                            autoFillString = "..." & resultItem.Substring(firstIndexOfWord - columnLength, firstIndexOfWord)
+                            autoFillString = resultItem.Substring(0, columnLength) & "..."
                         ElseIf (Len(resultItem) - firstIndexOfWord) < half Then
                             autoFillString = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                         Else
@@ -589,7 +589,7 @@ Public Class BaseProductsTableControl
                 ' "..." if there was one.
                 Dim regex2 As New Regex("(" + vbCr + vbLf + "|" + vbLf + ")", RegexOptions.IgnoreCase)
                 Dim newLineBeforeSearchTextindex As Integer = -1
-                If regex2.IsMatch(autoFillString, firstIndexOfNewLine) Then
+                If firstIndexOfNewLine >= 0 AndAlso regex2.IsMatch(autoFillString, firstIndexOfNewLine) Then
                     newLineBeforeSearchTextindex = regex2.Match(autoFillString, firstIndexOfNewLine).Index
                 End If
                 If newLineBeforeSearchTextindex > -1 Then
@@ -603,7 +603,7 @@ Public Class BaseProductsTableControl
                 ' break before the prefix. Everything up to and including it is dropped.
                 Dim regex3 As New Regex("(" + vbCr + vbLf + "|" + vbLf + ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 Dim newLineAfterSearchTextindex As Integer = -1
-                If regex3.IsMatch(autoFillString, firstIndexOfNewLine) Then
+                If firstIndexOfNewLine >= 0 AndAlso regex3.IsMatch(autoFillString, firstIndexOfNewLine) Then
                     newLineAfterSearchTextindex = regex3.Match(autoFillString, firstIndexOfNewLine).Index
                 End If
                 If newLineAfterSearchTextindex > -1 Then
@@ -615,7 +615,7 @@ Public Class BaseProductsTableControl
                 End If
 
                 ' Finally adds the item to the arraylist containing the results.
-                If autoFillString IsNot Nothing AndAlso Not resultList.Contains(autoFillString) Then
+                If autoFillString IsNot Nothing AndAlso Not resultList.Contains("""" & autoFillString & """") Then
                     ' Entries are stored wrapped in double quotes.
                     resultList.Add("""" & autoFillString & """")
                     added = True
