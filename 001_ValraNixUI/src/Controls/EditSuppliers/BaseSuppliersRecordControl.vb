@@ -493,15 +493,15 @@ Namespace Controls.EditSuppliers
             ' In word-start mode, a match that is not at position 0 only counts if it follows one
             ' of the word separators.
             If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not index = 0 Then
-                ' The separators and the prefix are joined into one pattern, so both are read as
-                ' regular-expression text, not literal characters.
-                Dim separatorRegex As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                ' The separators and the prefix are joined into one pattern. The separators are read
+                ' as regular-expression text and the prefix as literal characters.
+                Dim separatorRegex As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If separatorRegex.IsMatch(resultItem) Then
                     index = separatorRegex.Match(resultItem).Index
                     isFound = True
                 End If
                 If resultItem(index).ToString() <> " " Then
-                    Dim wordRegex As New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim wordRegex As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If wordRegex.IsMatch(resultItem) Then
                         index = wordRegex.Match(resultItem).Index
                         isFound = True
@@ -513,7 +513,7 @@ Namespace Controls.EditSuppliers
             ' on to be formatted.
             If index = 0 Or isFound Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                    Dim beginningRegex As New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim beginningRegex As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso beginningRegex.IsMatch(resultItem) Then
                         index = beginningRegex.Match(resultItem).Index
                         isFound = True
@@ -548,7 +548,7 @@ Namespace Controls.EditSuppliers
                         ' plus characters 15 to 34 plus "...". Within 10 of the end it shows the
                         ' last 20 characters. At index 10 or less it shows the first 20.
                         If index + Len(prefixText) = columnLength Then
-                            itemToAdd = "..." & resultItem.Substring(index - columnLength, index)
+                            itemToAdd = resultItem.Substring(0, columnLength) & "..."
                         ElseIf Len(resultItem) - index < subStringBeginIndex Then
                             itemToAdd = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                         ElseIf index <= subStringBeginIndex Then
@@ -593,7 +593,7 @@ Namespace Controls.EditSuppliers
                 Dim prefixIndex As Integer = itemToAdd.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim nextLineRegex As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
                 Dim newLineIndexAfterPrefix As Integer = -1
-                If nextLineRegex.IsMatch(itemToAdd, prefixIndex) Then
+                If prefixIndex >= 0 AndAlso nextLineRegex.IsMatch(itemToAdd, prefixIndex) Then
                     newLineIndexAfterPrefix = nextLineRegex.Match(itemToAdd, prefixIndex).Index
                 End If
                 If newLineIndexAfterPrefix > -1 Then
@@ -608,7 +608,7 @@ Namespace Controls.EditSuppliers
                 ' break just before it.
                 Dim previousLineRegex As New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 Dim newLineIndexBeforePrefix As Integer = -1
-                If previousLineRegex.IsMatch(itemToAdd, prefixIndex) Then
+                If prefixIndex >= 0 AndAlso previousLineRegex.IsMatch(itemToAdd, prefixIndex) Then
                     newLineIndexBeforePrefix = previousLineRegex.Match(itemToAdd, prefixIndex).Index
                 End If
                 If newLineIndexBeforePrefix > -1 Then
