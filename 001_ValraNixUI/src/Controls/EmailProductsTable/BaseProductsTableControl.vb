@@ -335,16 +335,16 @@ End Sub
 			Dim resultAdded As Boolean = False
 			
 		    If Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And index <> 0 Then
-		        ' The separators string and prefixText are joined unescaped into the pattern, so
-		        ' characters in either act as regex syntax. A match moves index to where the
+		        ' The separators string is joined into the pattern as regex syntax, and prefixText
+		        ' is escaped so it matches literally. A match moves index to where the
 		        ' separator begins.
-		        Dim r As Regex = New Regex((AutoTypeAheadWordSeparators & prefixText), RegexOptions.IgnoreCase)
+		        Dim r As Regex = New Regex((AutoTypeAheadWordSeparators & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
 		        If (r.IsMatch(resultItem)) Then
 		            index = r.Match(resultItem).Index
 		            preferFirstLetterOnWord = True
 		        End If
 		        If Not resultItem.Chars(index).ToString() = " " Then 
-		            Dim r2 As Regex = New Regex(("\\S*" & AutoTypeAheadWordSeparators & prefixText), RegexOptions.IgnoreCase)
+		            Dim r2 As Regex = New Regex(("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
 		            If (r2.IsMatch(resultItem)) Then
 		                index = r2.Match(resultItem).Index
 		                preferFirstLetterOnWord = True
@@ -359,7 +359,7 @@ End Sub
 				If Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
 	
 					' Shows the text from the beginning of matched string.
-					Dim beginMatchLocation As Regex = New Regex(("\\S*" & prefixText), RegexOptions.IgnoreCase)
+					Dim beginMatchLocation As Regex = New Regex(("\S*" & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
 					If Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
 						If (beginMatchLocation.IsMatch(resultItem)) Then
 							index = beginMatchLocation.Match(resultItem).Index
@@ -392,7 +392,7 @@ End Sub
 						formattedResultItem = resultItem
 					Else
 						If (index + Len(prefixText)) = columnLength Then
-							formattedResultItem = "..." & resultItem.Substring(index - columnLength, index)
+							formattedResultItem = resultItem.Substring(0, columnLength) & "..."
 						Else
 							If (Len(resultItem) - index) < partialColumnLength Then
 								formattedResultItem = "..." & resultItem.Substring((Len(resultItem) - columnLength), columnLength)			
@@ -440,7 +440,7 @@ End Sub
 				' is kept if there was one.
 				Dim searchText As Regex = New Regex("(\r\n|\n)", RegexOptions.IgnoreCase)
 				Dim formattedIndexStart As Integer = -1
-				If (searchText.IsMatch(formattedResultItem, formattedIndex)) Then
+				If formattedIndex >= 0 AndAlso (searchText.IsMatch(formattedResultItem, formattedIndex)) Then
 					formattedIndexStart = searchText.Match(formattedResultItem, formattedIndex).Index
 				End If
 				If formattedIndexStart > -1 Then
@@ -455,7 +455,7 @@ End Sub
 				' line that holds the match.
 				Dim searchTextFromRight As Regex = New Regex("(\r\n|\n)", (RegexOptions.IgnoreCase Or RegexOptions.RightToLeft))
 				Dim formattedIndexEnd As Integer = -1
-				If (searchTextFromRight.IsMatch(formattedResultItem, formattedIndex)) Then
+				If formattedIndex >= 0 AndAlso (searchTextFromRight.IsMatch(formattedResultItem, formattedIndex)) Then
 					formattedIndexEnd = searchTextFromRight.Match(formattedResultItem, formattedIndex).Index
 				End If
 				If formattedIndexEnd > -1 Then
@@ -466,7 +466,7 @@ End Sub
 					End If
 				End If
 
-				If Not formattedResultItem Is Nothing AndAlso Not resultList.Contains(formattedResultItem) Then
+				If Not formattedResultItem Is Nothing AndAlso Not resultList.Contains(ControlChars.Quote + formattedResultItem + ControlChars.Quote) Then
 					' Items are added wrapped in double quotes. Only an added item makes the
 					' function return True.
 					resultList.Add(ControlChars.Quote + formattedResultItem + ControlChars.Quote)        
