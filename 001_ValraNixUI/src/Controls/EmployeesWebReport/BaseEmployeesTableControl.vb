@@ -394,14 +394,14 @@ Public Class BaseEmployeesTableControl
             ' `And` does not short-circuit, so both sides are always evaluated. This branch runs
             ' only in the words-starting mode when the match is not at position 0.
             If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And matchIndex <> 0 Then
-                Dim wordSeparators As String = AutoTypeAheadWordSeparators + prefixText
+                Dim wordSeparators As String = AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText)
                 Dim WholeWordsMatch As New System.Text.RegularExpressions.Regex(wordSeparators, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If WholeWordsMatch.IsMatch(resultItem) Then
                     matchIndex = WholeWordsMatch.Match(resultItem).Index
                     bWholeWordsMatchFound = True
                 End If
                 If resultItem.Chars(matchIndex).ToString() <> " " Then
-                    wordSeparators = "\\S*" + AutoTypeAheadWordSeparators + prefixText
+                    wordSeparators = "\S*" + AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText)
                     Dim wholeMatch As New System.Text.RegularExpressions.Regex(wordSeparators, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If wholeMatch.IsMatch(resultItem) Then
                         matchIndex = wholeMatch.Match(resultItem).Index
@@ -414,7 +414,7 @@ Public Class BaseEmployeesTableControl
             ' and the total stays within columnLength.
             If matchIndex = 0 Or bWholeWordsMatchFound = True Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                    Dim lastIndex As New System.Text.RegularExpressions.Regex("\\S*" + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim lastIndex As New System.Text.RegularExpressions.Regex("\S*" + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If lastIndex.IsMatch(resultItem) Then
                             matchIndex = lastIndex.Match(resultItem).Index
@@ -448,7 +448,7 @@ Public Class BaseEmployeesTableControl
                         findResult = resultItem
                     Else
                         If matchIndex + Len(prefixText) = columnLength Then
-                            findResult = "..." & resultItem.Substring((matchIndex - columnLength), matchIndex)
+                            findResult = resultItem.Substring(0, columnLength) & "..."
                         ElseIf (Len(resultItem) - matchIndex) < colIndx Then
                             ' When the match lies within the last colIndx characters, the last
                             ' columnLength characters are shown.
@@ -506,7 +506,7 @@ Public Class BaseEmployeesTableControl
                 Dim beginsIndex As Integer = -1
                 ' Drops everything from the first line break after the match. A trailing "..." is
                 ' kept.
-                If newLineBeginsRegex.IsMatch(findResult, findResultIndex) Then
+                If findResultIndex >= 0 AndAlso newLineBeginsRegex.IsMatch(findResult, findResultIndex) Then
                     beginsIndex = newLineBeginsRegex.Match(findResult, findResultIndex).Index
                 End If
                 If beginsIndex > -1 Then
@@ -522,7 +522,7 @@ Public Class BaseEmployeesTableControl
                 Dim newLineEndsRegex As New System.Text.RegularExpressions.Regex("(" + ControlChars.Cr + ControlChars.Lf + "|" + ControlChars.Lf + ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
 
                 Dim endsIndex As Integer = -1
-                If newLineEndsRegex.IsMatch(findResult, findResultIndex) Then
+                If findResultIndex >= 0 AndAlso newLineEndsRegex.IsMatch(findResult, findResultIndex) Then
                     endsIndex = newLineEndsRegex.Match(findResult, findResultIndex).Index
                 End If
 
@@ -535,7 +535,7 @@ Public Class BaseEmployeesTableControl
                 End If
 
                 If Not findResult Is Nothing Then
-                    If Not resultList.Contains(findResult) Then
+                    If Not resultList.Contains("""" + findResult + """") Then
                         resultList.Add(("""" + findResult + """"))
                         result = True
                     End If
