@@ -806,10 +806,10 @@ Public Class BaseCustomersRecordControl
 
             ' Handle "Words Beginning with Search String" case.
             ' check if any part of the resultItem matches AutoTypeAheadWordSeparators followed by prefixText
-            Dim rg As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim rg As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
-            ' prefixText and AutoTypeAheadWordSeparators are joined into a regex pattern as they
-            ' are, so any regex syntax in either of them acts as pattern syntax.
+            ' AutoTypeAheadWordSeparators is joined into a regex pattern as it is, so any regex
+            ' syntax in it acts as pattern syntax; prefixText is matched literally.
             If rg.IsMatch(resultItem) Then
                 indexOfMatchedString = (rg.Match(resultItem).Index)
                 regularExpressionMatched = True
@@ -820,7 +820,7 @@ Public Class BaseCustomersRecordControl
                 ' indexOfMatchedString should point to either "" or the WordSeparator char.
                 ' check if the word containing the matched string is preceded with other word separator
                 ' Include all word separators that appear before the matched word.
-                Dim rg2 As New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim rg2 As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If rg2.IsMatch(resultItem) Then
                     indexOfMatchedString = (rg2.Match(resultItem).Index)
                     regularExpressionMatched = True
@@ -836,7 +836,7 @@ Public Class BaseCustomersRecordControl
                 ' found phrase will be displayed at the beginning
 
                 ' beginning of the string has to be the beginning of the matched string
-                Dim rg5 As New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim rg5 As New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
                 ' Count the number of characters from the begining of 
                 ' of the match to the end of the string
@@ -884,7 +884,7 @@ Public Class BaseCustomersRecordControl
                     ' Length of Text to be displayed is more than column length
                     If ((indexOfMatchedString) + Len(prefixText) = columnLength) Then
                         ' Phrase found at the end
-                        formattedText = "..." & resultItem.Substring(indexOfMatchedString - columnLength, indexOfMatchedString)
+                        formattedText = resultItem.Substring(0, columnLength) & "..."
                         foundPhraseInMiddleOfText = True
                     ElseIf (Len(resultItem) - indexOfMatchedString) < columnLengthBy2 Then
                         ' Phrase found within column length from the last word
@@ -967,7 +967,7 @@ Public Class BaseCustomersRecordControl
             Dim indexOfLineBreakAfterPhrase As Integer = -1 ' contains the index of the first line break after the prefix
             ' The cut below keeps text only up to the first line break after the phrase, so the
             ' phrase's index stays valid for the backward search that follows.
-            If (rgLineBreak1.IsMatch(formattedText, indexOfSearchPhrase)) Then
+            If indexOfSearchPhrase >= 0 AndAlso (rgLineBreak1.IsMatch(formattedText, indexOfSearchPhrase)) Then
                 indexOfLineBreakAfterPhrase = (rgLineBreak1.Match(formattedText, indexOfSearchPhrase).Index)
             End If
 
@@ -982,7 +982,7 @@ Public Class BaseCustomersRecordControl
             End If
 
             Dim indexOfLineBreakBeforePhrase As Integer = -1 ' contains the index of the last line break before the prefix
-            If (rgLineBreak2.IsMatch(formattedText, indexOfSearchPhrase)) Then
+            If indexOfSearchPhrase >= 0 AndAlso (rgLineBreak2.IsMatch(formattedText, indexOfSearchPhrase)) Then
                 indexOfLineBreakBeforePhrase = (rgLineBreak2.Match(formattedText, indexOfSearchPhrase).Index)
             End If
 
