@@ -438,15 +438,15 @@ Public Class BaseOrdersTableControl
             Dim EOL As Boolean = False
         ' search for word boundary
         If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And FoundTextStart <> 0 Then
-            ' AutoTypeAheadWordSeparators and prefixText are joined into the pattern as they
-            ' stand, so both are read as regular expression syntax.
-            Dim where1 As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+            ' AutoTypeAheadWordSeparators is joined into the pattern as it stands and read as
+            ' regular expression syntax; prefixText is escaped so it matches literally.
+            Dim where1 As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
             If where1.IsMatch(resultItem) Then
                 FoundTextStart = where1.Match(resultItem).Index
                 startFromWordBeginning = True
             End If
             If resultItem(FoundTextStart).ToString() <> " " Then
-                Dim where2 As New Regex("\\" & "S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim where2 As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If where2.IsMatch(resultItem) Then
                     FoundTextStart = where2.Match(resultItem).Index
                     startFromWordBeginning = True
@@ -459,7 +459,7 @@ Public Class BaseOrdersTableControl
         If FoundTextStart = 0 Or startFromWordBeginning Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
             If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
                     ' starting from beginning of found text
-                    Dim reg As New Regex("\\" & "S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim reg As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If reg.IsMatch(resultItem) Then
                             FoundTextStart = reg.Match(resultItem).Index
@@ -493,9 +493,9 @@ Public Class BaseOrdersTableControl
                     If Microsoft.VisualBasic.Len(resultItem) <= columnLength Then
                         textDisplayed = resultItem
                     ElseIf FoundTextStart + Microsoft.VisualBasic.Len(prefixText) = columnLength Then
-                        textDisplayed = "..." + resultItem.Substring(FoundTextStart - columnLength, FoundTextStart)
+                        textDisplayed = resultItem.Substring(0, columnLength) & "..."
                     ElseIf (Microsoft.VisualBasic.Len(resultItem) - FoundTextStart) < textCentered Then
-                        textDisplayed = "..." & resultItem.Substring(Microsoft.VisualBasic.Len(resultItem) - columnLength, Microsoft.VisualBasic.Len(resultItem))
+                        textDisplayed = "..." & resultItem.Substring(Microsoft.VisualBasic.Len(resultItem) - columnLength, columnLength)
                     ElseIf FoundTextStart <= textCentered Then
                         textDisplayed = resultItem.Substring(0, columnLength) & "..."
                     Else
@@ -542,7 +542,7 @@ Public Class BaseOrdersTableControl
             indexOfFirstRegExChar = -1
             ' prefixTextLocation stays valid after this cut, because only text after it is
             ' removed.
-            If whereEOL.IsMatch(textDisplayed, prefixTextLocation) Then
+            If prefixTextLocation >= 0 AndAlso whereEOL.IsMatch(textDisplayed, prefixTextLocation) Then
                 indexOfFirstRegExChar = whereEOL.Match(textDisplayed, prefixTextLocation).Index
             End If
             If indexOfFirstRegExChar > -1 Then
@@ -554,7 +554,7 @@ Public Class BaseOrdersTableControl
             End If
             Dim whereBeginningEOL As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             Dim indexOfFirstRegExCharFromBeginning As Integer = -1
-            If whereBeginningEOL.IsMatch(textDisplayed, prefixTextLocation) Then
+            If prefixTextLocation >= 0 AndAlso whereBeginningEOL.IsMatch(textDisplayed, prefixTextLocation) Then
                 indexOfFirstRegExCharFromBeginning = whereBeginningEOL.Match(textDisplayed, prefixTextLocation).Index
             End If
             If indexOfFirstRegExCharFromBeginning > -1 Then
@@ -566,7 +566,7 @@ Public Class BaseOrdersTableControl
             End If
             ' done eliminating double new lines
 
-            If textDisplayed IsNot Nothing AndAlso Not resultList.Contains(textDisplayed) Then
+            If textDisplayed IsNot Nothing AndAlso Not resultList.Contains("""" & textDisplayed & """") Then
                     ' Each entry is added wrapped in double quotes. True is returned only when an
                     ' entry was added.
                     resultList.Add("""" & textDisplayed & """")
