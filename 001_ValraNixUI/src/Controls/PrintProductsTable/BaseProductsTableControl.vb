@@ -349,17 +349,17 @@ Public Class BaseProductsTableControl
 		
 		
         If (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And matchIndex <> 0) Then
-            ' AutoTypeAheadWordSeparators and prefixText are joined into the pattern as they are,
-            ' so characters such as "." or "(" in either act as regex syntax, not literal text.
-            Dim expression1 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex((AutoTypeAheadWordSeparators & prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            ' AutoTypeAheadWordSeparators is joined into the pattern as it is, so characters such as
+            ' "." or "(" in it act as regex syntax; prefixText is matched as literal text.
+            Dim expression1 As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex((AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText)), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             If ( expression1.IsMatch(resultItem)) Then
                 matchIndex = expression1.Match(resultItem).Index
                 setDisplayWords = True
             End If
         
             If (resultItem.Chars(matchIndex).ToString() <> " ") Then
-                Dim expression2 As System.Text.RegularExpressions.Regex = new System.Text.RegularExpressions.Regex(("\\S*" _ 
-                            + (AutoTypeAheadWordSeparators + prefixText)), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim expression2 As System.Text.RegularExpressions.Regex = new System.Text.RegularExpressions.Regex(("\S*" _ 
+                            + (AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText))), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If (expression2.IsMatch(resultItem)) Then
                     matchIndex = expression2.Match(resultItem).Index
                     setDisplayWords = True
@@ -371,7 +371,7 @@ Public Class BaseProductsTableControl
 		If (matchIndex = 0 OR setDisplayWords OR BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
             If (BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
                 Dim pattern1 As System.Text.RegularExpressions.Regex = 
-                            New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                            New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If(BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso pattern1.IsMatch(resultItem)) then
                     matchIndex = pattern1.Match(resultItem).Index
                     setDisplayWords = True                    
@@ -405,11 +405,10 @@ Public Class BaseProductsTableControl
                     item = resultItem
                 Else
                     If matchIndex + Len(prefixText) = columnLength Then
-                        item = "..." + resultItem.Substring(matchIndex - columnLength, _
-                                matchIndex)
+                        item = resultItem.Substring(0, columnLength) + "..."
                     Elseif ((Len(resultItem) - matchIndex) < centerColumn) Then
                         item = "..." + resultItem.Substring(Len(resultItem) - columnLength, _
-                                Len(resultItem))
+                                columnLength)
                     Elseif (matchIndex <= centerColumn) Then
                         item = resultItem.Substring(0, columnLength) + "..."
                     Else
@@ -461,7 +460,7 @@ Public Class BaseProductsTableControl
             Dim newlineStartsAt As Integer = -1
             ' Anything from the first line break after the found text onward is dropped, and a
             ' trailing "..." is kept if the item had one.
-            If findNewlineStartingFromText.IsMatch(item, findTextIndex) Then
+            If findTextIndex >= 0 AndAlso findNewlineStartingFromText.IsMatch(item, findTextIndex) Then
 				newlineStartsAt = findNewlineStartingFromText.Match(item, findTextIndex).Index
             End If
             If newlineStartsAt > -1 Then
@@ -481,7 +480,7 @@ Public Class BaseProductsTableControl
             Dim newlineEndsAt As Integer =-1
             ' The RightToLeft search finds the last line break before the found text, and
             ' everything up to and including that break is dropped.
-            If findNewlineEndingAtRegEx.IsMatch(item, findTextIndex) Then
+            If findTextIndex >= 0 AndAlso findNewlineEndingAtRegEx.IsMatch(item, findTextIndex) Then
                 newlineEndsAt = findNewlineEndingAtRegEx.Match(item, findTextIndex).Index
             End If
             If (newlineEndsAt > -1) Then
@@ -492,7 +491,7 @@ Public Class BaseProductsTableControl
                 End If
             End If
 
-            If item IsNot Nothing AndAlso Not resultList.Contains(item) Then
+            If item IsNot Nothing AndAlso Not resultList.Contains("""" & item & """") Then
                 ' Items are stored wrapped in double quotes. The function returns True only when
                 ' it adds an item.
                 resultList.Add("""" & item & """")
