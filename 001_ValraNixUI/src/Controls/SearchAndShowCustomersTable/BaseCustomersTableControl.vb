@@ -660,9 +660,9 @@ Public Class BaseCustomersTableControl
 
                 End If
 
-                If searchText.EndsWith("...") Then
+                If tmpsearchText.EndsWith("...") Then
 
-                    tmpsearchText = searchText.Substring(0, searchText.Length - 3)
+                    tmpsearchText = tmpsearchText.Substring(0, tmpsearchText.Length - 3)
 
                 End If
 
@@ -842,7 +842,7 @@ Public Class BaseCustomersTableControl
             '2.Increment the index by one and check if the matched string is present at the beginning. 
             If(StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And  resIdx <> 0) Then
                 ' Get the index in resultItem when searched string matches starting with separator.
-                Dim rgxWordsStartingWithString As Regex  = New Regex(AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
+                Dim rgxWordsStartingWithString As Regex  = New Regex(AutoTypeAheadWordSeparators + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If(rgxWordsStartingWithString.IsMatch(resultItem)) Then
                     resIdx =  rgxWordsStartingWithString.Match(resultItem).Index
                     isKeywordFound = True
@@ -850,7 +850,7 @@ Public Class BaseCustomersTableControl
         
                 If(resultItem.Chars(resIdx).ToString() <> " ")Then
                         ' Get the index in resultItem when searched string matches starting just after a valid separator.
-                        Dim rgxWordsStartingWithString1  = New Regex("\\S*" + AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
+                        Dim rgxWordsStartingWithString1  = New Regex("\S*" + AutoTypeAheadWordSeparators + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                         If(rgxWordsStartingWithString1.IsMatch(resultItem)) Then
                             resIdx = rgxWordsStartingWithString1.Match(resultItem).Index
                             isKeywordFound = True
@@ -884,7 +884,7 @@ Public Class BaseCustomersTableControl
                 'This will not be displayed as suggestion, if no match is found or equivalent string extracted is empty or already available in the suggestion list or found string display option selected is 'InmiddeOfMatchedString' and 
                 'prefixtext is found at the end of the resultitem.
                 If(StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
-                    Dim rgxAnyWhereInString As Regex = New Regex("\\S*" + prefixText, RegexOptions.IgnoreCase)
+                    Dim rgxAnyWhereInString As Regex = New Regex("\S*" + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If(StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
                         If(rgxAnyWhereInString.IsMatch(resultItem)) Then   
                             resIdx =  rgxAnyWhereInString.Match(resultItem).Index
@@ -919,9 +919,9 @@ Public Class BaseCustomersTableControl
                     If(Microsoft.VisualBasic.Len(resultItem) <= columnLength) Then
                         res = resultItem
                     ElseIf(resIdx + Microsoft.VisualBasic.Len(prefixText)=columnLength) Then
-                        res = "..." + resultItem.Substring(resIdx - columnLength, resIdx)
+                        res = resultItem.Substring(0, columnLength) + "..."
                     ElseIf(Microsoft.VisualBasic.Len(resultItem)-resIdx < midChrIdx) Then
-                        res = "..." + resultItem.Substring(Microsoft.VisualBasic.Len(resultItem) - columnLength, Microsoft.VisualBasic.Len(resultItem))
+                        res = "..." + resultItem.Substring(Microsoft.VisualBasic.Len(resultItem) - columnLength, columnLength)
                     ElseIf(resIdx <= midChrIdx) Then
                         res = resultItem.Substring(0, columnLength) + "..."
                     Else
@@ -963,7 +963,7 @@ Public Class BaseCustomersTableControl
                 Dim resEndIdx as integer = -1
                 ' This cuts at the first line break at or after the prefix. A trailing "..." is
                 ' kept when the text had one.
-                If(rgx1.IsMatch(res, resPrefixIdx ))
+                If(resPrefixIdx >= 0 AndAlso rgx1.IsMatch(res, resPrefixIdx ))
                     resEndIdx = rgx1.Match(res, resPrefixIdx ).Index
                 End If
                 If(resEndIdx > -1)
@@ -977,7 +977,7 @@ Public Class BaseCustomersTableControl
                 ' break before it. Everything up to and including that break is dropped.
                 Dim rgx as Regex = new Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 Dim strtIdx as integer = -1
-                If(rgx.IsMatch(res, resPrefixIdx))
+                If(resPrefixIdx >= 0 AndAlso rgx.IsMatch(res, resPrefixIdx))
                     strtIdx = rgx.Match(res, resPrefixIdx).Index
                 End If
                 If strtIdx > -1  Then
