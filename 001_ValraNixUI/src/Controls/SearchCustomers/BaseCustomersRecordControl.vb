@@ -371,24 +371,22 @@ Public Class BaseCustomersRecordControl
   Public Overridable Sub SetEmailAddress()
 
     If Not DataSource Is Nothing AndAlso DataSource.IsCreated Then
-      Dim emailValue As String = System.Web.HttpUtility.HtmlEncode(DataSource.Format(CustomersTable.EmailAddress))
-      Dim formattedValue As String = "<a href='mailto:" & emailValue & "'>" & emailValue & "</a>"
+      Dim emailValue As String = DataSource.Format(CustomersTable.EmailAddress)
+      Dim formattedValue As String = "<a href='mailto:" & System.Web.HttpUtility.HtmlEncode(emailValue) & "'>" & System.Web.HttpUtility.HtmlEncode(emailValue) & "</a>"
       If Not formattedValue Is Nothing Then
         Dim tableWidth As Integer = 100
-        ' The length is measured on the whole anchor markup: 22 characters plus twice the encoded
-        ' address. Example: a 30-character address gives 82 and is wrapped in a table. A
-        ' 40-character one gives 102, is capped at 100 and is HTML-encoded.
-        Dim length As Integer = Len(formattedValue)
+        ' The length is measured on the bare address. Example: a 40-character address is
+        ' wrapped in a table as a mailto link.
+        Dim length As Integer = Len(emailValue)
         If length > 100 Then
           length = 100
-          formattedValue = System.Web.HttpUtility.HtmlEncode(formattedValue)
         End If
-        If Len(formattedValue) >= tableWidth Then
+        If Len(emailValue) >= tableWidth Then
           ' At 100 characters or more, the text becomes a rollover link whose popup fetches the
           ' full EmailAddress through the GetRecordFieldValue page method. Only the first length
           ' characters are shown. The record id is URL-encoded because it sits inside script
           ' string literals.
-          formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\""" & System.Web.HttpUtility.UrlEncode(DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, length))
+          formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\""" & System.Web.HttpUtility.UrlEncode(DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(emailValue.Substring(0, length))
           If length = 100 Then
             formattedValue = formattedValue & "...</a>"
           Else
@@ -860,8 +858,8 @@ Public Class BaseCustomersRecordControl
       If searchText.StartsWith("...") Then
         tokenVar_CustomersSearch = searchText.Substring(3, searchText.Length - 3)
       End If
-      If searchText.EndsWith("...") Then
-        tokenVar_CustomersSearch = searchText.Substring(0, searchText.Length - 3)
+      If tokenVar_CustomersSearch.EndsWith("...") Then
+        tokenVar_CustomersSearch = tokenVar_CustomersSearch.Substring(0, tokenVar_CustomersSearch.Length - 3)
       End If
       tokenVar_CustomersSearch = tokenVar_CustomersSearch.Trim
       If BaseClasses.Utils.MiscUtils.IsValueSelected(tokenVar_CustomersSearch) Then
@@ -998,13 +996,13 @@ Public Class BaseCustomersRecordControl
     ' word. Example: "Rue Berlin" with prefix "ber" matches " Ber" at index 3, so the suggestion
     ' is "... Berlin". In "Kaberg" the prefix sits inside a word, so nothing is added.
     If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not i = 0 Then
-      Dim regExpPattern As Regex = New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+      Dim regExpPattern As Regex = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
       If regExpPattern.IsMatch(resultItem) Then
         i = regExpPattern.Match(resultItem).Index
         addItem = True
       End If
       If Not resultItem(i).ToString = " " Then
-        Dim regExpPattern2 As Regex = New Regex("\\S*" + AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+        Dim regExpPattern2 As Regex = New Regex("\S*" + AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
         If regExpPattern2.IsMatch(resultItem) Then
           i = regExpPattern2.Match(resultItem).Index
           addItem = True
@@ -1015,7 +1013,7 @@ Public Class BaseCustomersRecordControl
     ' Or evaluates all three operands, and none of them has side effects.
     If i = 0 Or addItem = True Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
       If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-        Dim regExpPattern As Regex = New Regex("\\S*" + prefixText, RegexOptions.IgnoreCase)
+        Dim regExpPattern As Regex = New Regex("\S*" + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
         If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
           If regExpPattern.IsMatch(resultItem) Then
             i = regExpPattern.Match(resultItem).Index
@@ -1045,9 +1043,9 @@ Public Class BaseCustomersRecordControl
         If Len(resultItem) <= columnLength Then
           subResultItem = resultItem
         ElseIf i + Len(prefixText) = columnLength Then
-          subResultItem = "..." & resultItem.Substring(i - columnLength, i) 
+          subResultItem = resultItem.Substring(0, columnLength) & "..." 
         ElseIf Len(resultItem) - i < sublen Then
-          subResultItem = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem)) 
+          subResultItem = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength) 
         ElseIf i <= sublen Then
           subResultItem = resultItem.Substring(0, columnLength) & "..." 
         Else
@@ -1084,7 +1082,7 @@ Public Class BaseCustomersRecordControl
       Dim index As Integer = subResultItem.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
       Dim regExpPattern1 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
       start = -1 
-      If regExpPattern1.IsMatch(subResultItem, index) Then
+      If index >= 0 AndAlso regExpPattern1.IsMatch(subResultItem, index) Then
         start = regExpPattern1.Match(subResultItem, index).Index
       End If 
       If start > -1 Then 
@@ -1096,7 +1094,7 @@ Public Class BaseCustomersRecordControl
       End If 
       Dim regExpPattern2 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", CType (RegexOptions.RightToLeft , RegexOptions) Or CType (RegexOptions.IgnoreCase , RegexOptions))
       ending = -1 
-      If regExpPattern2.IsMatch(subResultItem, index) Then
+      If index >= 0 AndAlso regExpPattern2.IsMatch(subResultItem, index) Then
         ending = regExpPattern2.Match(subResultItem, index).Index
       End If 
       If ending > -1 Then 
