@@ -1075,8 +1075,8 @@ Public Class BaseEmployeesRecordControl
                     searchTextLocal = searchText.Substring(3, searchText.Length - 3)
                 End If
                 
-                If (searchText.EndsWith("...")) Then
-                    searchTextLocal = searchText.Substring(0, searchText.Length - 3)
+                If (searchTextLocal.EndsWith("...")) Then
+                    searchTextLocal = searchTextLocal.Substring(0, searchTextLocal.Length - 3)
                 End If
                     
                 searchTextLocal = searchTextLocal.Trim()
@@ -1247,14 +1247,14 @@ Public Class BaseEmployeesRecordControl
             addReturn = False
             
             If Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And startIndex <> 0 Then
-                Dim resultAfterSeparator As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim resultAfterSeparator As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If resultAfterSeparator.IsMatch(resultItem) Then
                     startIndex = resultAfterSeparator.Match(resultItem).Index
                     movedStartIndex = True
                 End If
                 
                 If Not resultItem(startIndex).ToString() = " " Then
-                    Dim resultAfterSeparatorWithBackSearch As New System.Text.RegularExpressions.Regex("\\S*" + AutoTypeAheadWordSeparators + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim resultAfterSeparatorWithBackSearch As New System.Text.RegularExpressions.Regex("\S*" + AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If resultAfterSeparatorWithBackSearch.IsMatch(resultItem) Then
                         startIndex = resultAfterSeparatorWithBackSearch.Match(resultItem).Index
                         movedStartIndex = True
@@ -1267,7 +1267,7 @@ Public Class BaseEmployeesRecordControl
                 If Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
                     
                     
-                    Dim resultAfterSearchText As New System.Text.RegularExpressions.Regex("\\S*" + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim resultAfterSearchText As New System.Text.RegularExpressions.Regex("\S*" + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso resultAfterSearchText.IsMatch(resultItem)
                         startIndex = resultAfterSearchText.Match(resultItem).Index
                         movedStartIndex = True
@@ -1293,9 +1293,9 @@ Public Class BaseEmployeesRecordControl
                         returnResult = resultItem
                     Else
                         If (startIndex + Len(prefixText)) = columnLength Then
-                            returnResult = "..." + resultItem.Substring(startIndex - columnLength, startIndex)
+                            returnResult = resultItem.Substring(0, columnLength) & "..."
                         ElseIf (Len(resultItem) - startIndex) < MidPoint Then
-                            returnResult = "..." + resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                            returnResult = "..." + resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                         ElseIf startIndex <= MidPoint Then
                             returnResult = resultItem.Substring(0, columnLength) & "..."
                         Else
@@ -1339,7 +1339,7 @@ Public Class BaseEmployeesRecordControl
                 Dim res As Integer = returnResult.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim cWSR As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 Dim lbReturn As Integer = -1
-                If cWSR.IsMatch(returnResult, res) Then
+                If res >= 0 AndAlso cWSR.IsMatch(returnResult, res) Then
                     lbReturn = cWSR.Match(returnResult, res).Index
                 End If
                 If (lbReturn > -1) Then
@@ -1352,7 +1352,7 @@ Public Class BaseEmployeesRecordControl
 							
                 Dim rcWSR As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
                 Dim rbReturn As Integer = -1
-                If rcWSR.IsMatch(returnResult, res) Then
+                If res >= 0 AndAlso rcWSR.IsMatch(returnResult, res) Then
                     rbReturn = rcWSR.Match(returnResult, res).Index
                 End If
                     
