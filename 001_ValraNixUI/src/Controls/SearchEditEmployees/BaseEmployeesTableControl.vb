@@ -444,16 +444,16 @@ Public Class BaseEmployeesTableControl
             Dim itemAddedToResult As Boolean = False
             ' In WordsStartingWithSearchString mode, an item that does not start with the prefix
             ' is accepted only where a separator is followed by the prefix.
-            ' AutoTypeAheadWordSeparators and prefixText are joined into a regular expression
-            ' pattern, not matched as literal text.
+            ' AutoTypeAheadWordSeparators is regular expression pattern text; prefixText is
+            ' matched as literal text.
             If ((StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And (lastIndex <> 0)) Then
-                Dim re As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim re As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If re.IsMatch(resultItem) Then
                     lastIndex = re.Match(resultItem).Index
                     resultItemFound = True
                 End If
                 If Not resultItem.Chars(lastIndex).ToString() = " " Then
-                    Dim re1 As New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim re1 As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If re1.IsMatch(resultItem) Then
                         lastIndex = re1.Match(resultItem).Index
                         resultItemFound = True
@@ -464,7 +464,7 @@ Public Class BaseEmployeesTableControl
             ' if the mode is AnywhereInString.
             If (lastIndex = 0 Or resultItemFound Or (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring"))) Then
                 If (StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
-                    Dim re2 As New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim re2 As New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If ((StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) AndAlso re2.IsMatch(resultItem)) Then
                         lastIndex = re2.Match(resultItem).Index
                         resultItemFound = True
@@ -494,7 +494,7 @@ Public Class BaseEmployeesTableControl
                         resultItemSub = resultItem
                     Else
                         If (lastIndex + Len(prefixText)) = columnLength Then
-                            resultItemSub = "..." + resultItem.Substring((lastIndex - columnLength), lastIndex)
+                            resultItemSub = resultItem.Substring(0, columnLength) + "..."
                         Else
                             ' The match is centred where possible. With columnLength 20 and a
                             ' 60-character item matched at 30, the result is "..." plus the
@@ -553,7 +553,7 @@ Public Class BaseEmployeesTableControl
                 ' shown, and a trailing "..." is kept.
                 Dim lineBreakRegEx1 As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 lineBreakIndex = -1
-                If lineBreakRegEx1.IsMatch(resultItemSub, searchStringLastIndex) Then
+                If searchStringLastIndex >= 0 AndAlso lineBreakRegEx1.IsMatch(resultItemSub, searchStringLastIndex) Then
                     lineBreakIndex = lineBreakRegEx1.Match(resultItemSub, searchStringLastIndex).Index
                 End If
                 If lineBreakIndex > -1 Then
@@ -569,7 +569,7 @@ Public Class BaseEmployeesTableControl
                 ' characters of a CRLF.
                 Dim lineBreakRegEx2 As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.RightToLeft)
                 lineBreakIndex = -1
-                If lineBreakRegEx2.IsMatch(resultItemSub, searchStringLastIndex) Then
+                If searchStringLastIndex >= 0 AndAlso lineBreakRegEx2.IsMatch(resultItemSub, searchStringLastIndex) Then
                     lineBreakIndex = lineBreakRegEx2.Match(resultItemSub, searchStringLastIndex).Index
                 End If
                 If lineBreakIndex > -1 Then
@@ -581,7 +581,7 @@ Public Class BaseEmployeesTableControl
                 End If
 
 
-                If (resultItemSub IsNot Nothing) AndAlso (Not resultList.Contains(resultItemSub)) Then
+                If (resultItemSub IsNot Nothing) AndAlso (Not resultList.Contains("""" & resultItemSub & """")) Then
                     ' Entries are stored wrapped in double quotes. The function returns True only
                     ' when an entry was added.
                     resultList.Add("""" & resultItemSub & """")
