@@ -450,7 +450,7 @@ Public Class BaseOrdersTableControl1
             If (InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And
                         Not (foundAt = 0) Then
                 'the resultItem did not begin with the prefixString or startWithSep is true
-                Dim wordStartRegex As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim wordStartRegex As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If wordStartRegex.IsMatch(resultItem) Then
                     foundAt = wordStartRegex.Match(resultItem).Index
                     startsWithSep = True
@@ -458,7 +458,7 @@ Public Class BaseOrdersTableControl1
 
                 'the resultItem did not begin with the prefixString or startWithSep is true
                 If Not (resultItem.Chars(foundAt).ToString = " ") Then
-                    Dim wordAndStartRegex As New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim wordAndStartRegex As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If wordAndStartRegex.IsMatch(resultItem) Then
                         foundAt = wordAndStartRegex.Match(resultItem).Index
                         startsWithSep = True
@@ -475,7 +475,7 @@ Public Class BaseOrdersTableControl1
 
                 If InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
 
-                    Dim allCharsOfWordRegex As New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim allCharsOfWordRegex As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
 
                     If InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If allCharsOfWordRegex.IsMatch(resultItem) Then
@@ -506,9 +506,9 @@ Public Class BaseOrdersTableControl1
                     If Len(resultItem) <= columnLength Then
                         selectedValue = resultItem
                     ElseIf foundAt + Len(prefixText) = columnLength Then
-                        selectedValue = "..." & resultItem.Substring(foundAt - columnLength, foundAt)
+                        selectedValue = resultItem.Substring(0, columnLength) & "..."
                     ElseIf Len(resultItem) - foundAt < mid Then
-                        selectedValue = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                        selectedValue = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                     ElseIf foundAt <= mid Then
                         selectedValue = resultItem.Substring(0, columnLength) & "..."
                     Else
@@ -551,7 +551,7 @@ Public Class BaseOrdersTableControl1
                 ' multi-line value shows only the matching line.
                 Dim eolRegex As New Regex("(\r\n|\n)", RegexOptions.IgnoreCase)
                 newLineString = -1
-                If eolRegex.IsMatch(selectedValue, prefixPosition) Then
+                If prefixPosition >= 0 AndAlso eolRegex.IsMatch(selectedValue, prefixPosition) Then
                     newLineString = eolRegex.Match(selectedValue, prefixPosition).Index
                 End If
                 If newLineString > -1 Then
@@ -570,7 +570,7 @@ Public Class BaseOrdersTableControl1
                 ' finds the last line break before the prefix, and the text up to and including
                 ' that break is removed.
                 newLine = -1
-                If lastNewLineRegex.IsMatch(selectedValue, prefixPosition) Then
+                If prefixPosition >= 0 AndAlso lastNewLineRegex.IsMatch(selectedValue, prefixPosition) Then
                     newLine = lastNewLineRegex.Match(selectedValue, prefixPosition).Index
                 End If
                 If newLine > -1 Then
@@ -582,7 +582,7 @@ Public Class BaseOrdersTableControl1
                 End If
 
                 If (Not selectedValue Is Nothing) _
-                    AndAlso Not (resultList.Contains(selectedValue)) Then
+                    AndAlso Not (resultList.Contains("""" & selectedValue & """")) Then
                     ' Each entry is wrapped in double quotes to form a JSON string for the web
                     ' method result.
                     resultList.Add("""" & selectedValue & """")
