@@ -328,8 +328,8 @@ Public Class BaseCategoriesRecordControl
             ' otherwise we need to display a link with the text value as a hover popup
             Dim formattedVal As String = DataSource.Format(CategoriesTable.Description)
 
-            ' i is the length, capped at 100. Only text longer than 100 characters is HTML-encoded
-            ' before it is cut. Text of 100 characters or more becomes a link that shows the full
+            ' i is the length, capped at 100. The text is cut first and HTML-encoded where it is
+            ' shown. Text of 100 characters or more becomes a link that shows the full
             ' value in a hover popup after 500 ms, and the visible text is the first 100
             ' characters plus "...". A value of exactly 100 characters also gets the link and the
             ' trailing "...".
@@ -339,7 +339,6 @@ Public Class BaseCategoriesRecordControl
                 i = Len(formattedVal)
                 If i > 100 Then
                     i = 100
-                    formattedVal = HttpUtility.HtmlEncode(formattedVal)
                 End If
                 If Len(formattedVal) >= COLUMN_WIDTH_LIMIT Then
                     ' The record ID sits inside a script string that is itself passed as a string
@@ -724,8 +723,8 @@ Public Class BaseCategoriesRecordControl
     ''' <summary>
     ''' Builds one autocomplete suggestion and adds it to resultList unless the same text is already
     ''' there; returns True only when it was added. resultItem must contain prefixText ignoring
-    ''' case, as the only caller checks, or index starts at -1. prefixText is placed into regular
-    ''' expressions unescaped, so characters such as ( or * in it act as pattern syntax.
+    ''' case, as the only caller checks, or index starts at -1. prefixText is escaped before it is
+    ''' placed into regular expressions, so characters such as ( or * in it match literally.
     ''' </summary>
     Public Overridable Function FormatSuggestions(ByVal prefixText As String, ByVal resultItem As String, ByVal columnLength As Integer, ByVal AutoTypeAheadDisplayFoundText As String, ByVal autoTypeAheadSearch As String, ByVal AutoTypeAheadWordSeparators As String, ByVal resultList As System.Collections.ArrayList) As Boolean
         Dim index As Integer = resultItem.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture).IndexOf(prefixText.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture))
@@ -735,14 +734,14 @@ Public Class BaseCategoriesRecordControl
 
         'If AutoTypeAheadSearch is set to "WordsStartingWithSearchString" then check if any other words begin with the SearchText 
         If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not (index = 0) Then
-            Dim AutoTypeAheadRegExExp As Regex = New Regex(AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
+            Dim AutoTypeAheadRegExExp As Regex = New Regex(AutoTypeAheadWordSeparators + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
             If AutoTypeAheadRegExExp.IsMatch(resultItem) Then
                 index = AutoTypeAheadRegExExp.Match(resultItem).Index
                 anotherOccuranceFound = True
             End If
             'if the searchtext is found in the middle of a word then find the next occurance
             If Not (resultItem(index).ToString() = " ") Then
-                Dim regex1 As Regex = New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim regex1 As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If regex1.IsMatch(resultItem) Then
                     index = regex1.Match(resultItem).Index
                     anotherOccuranceFound = True
@@ -752,7 +751,7 @@ Public Class BaseCategoriesRecordControl
 
         If (index = 0) Or anotherOccuranceFound Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
             If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                Dim regex1 As Regex = New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                Dim regex1 As Regex = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso regex1.IsMatch(resultItem) Then
                     index = regex1.Match(resultItem).Index
                     anotherOccuranceFound = True
@@ -780,9 +779,9 @@ Public Class BaseCategoriesRecordControl
                 If Len(resultItem) <= columnLength Then
                     matchVal = resultItem
                 ElseIf (index + Len(prefixText)) = columnLength Then
-                    matchVal = "..." + resultItem.Substring(index - columnLength, index)
+                    matchVal = resultItem.Substring(0, columnLength) + "..."
                 ElseIf Len(resultItem) - index < l Then
-                    matchVal = "..." + resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                    matchVal = "..." + resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                 ElseIf index <= l Then
                     matchVal = resultItem.Substring(0, columnLength) + "..."
                 Else
@@ -819,7 +818,7 @@ Public Class BaseCategoriesRecordControl
             Dim index1 As Integer = matchVal.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
             Dim newloc As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
             Dim loc1 As Integer = -1
-            If newloc.IsMatch(matchVal, index1) Then
+            If index1 >= 0 AndAlso newloc.IsMatch(matchVal, index1) Then
                 loc1 = newloc.Match(matchVal, index1).Index
             End If
             If loc1 > -1 Then
@@ -832,7 +831,7 @@ Public Class BaseCategoriesRecordControl
 
             Dim revLoc As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             Dim revLoc1 As Integer = -1
-            If revLoc.IsMatch(matchVal, index1) Then
+            If index1 >= 0 AndAlso revLoc.IsMatch(matchVal, index1) Then
                 revLoc1 = revLoc.Match(matchVal, index1).Index
             End If
             If revLoc1 > -1 Then
