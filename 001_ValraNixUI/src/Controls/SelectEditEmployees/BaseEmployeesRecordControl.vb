@@ -980,8 +980,8 @@ Public Class BaseEmployeesRecordControl
                 If searchText.StartsWith("...") Then
                     tmpSearchText = searchText.Substring(3, searchText.Length - 3)
                 End If
-                If searchText.EndsWith("...") Then
-                    tmpSearchText = searchText.Substring(0, searchText.Length - 3)
+                If tmpSearchText.EndsWith("...") Then
+                    tmpSearchText = tmpSearchText.Substring(0, tmpSearchText.Length - 3)
                 End If
                 tmpSearchText = tmpSearchText.Trim()
                 If Utils.MiscUtils.IsValueSelected(tmpSearchText) Then
@@ -1155,7 +1155,7 @@ Public Class BaseEmployeesRecordControl
                     startFound = True
                 End If
                 If Not (resultItem(i).ToString() = " ") Then
-                    Dim regexWords As Regex = New Regex("\\S*" + AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+                    Dim regexWords As Regex = New Regex("\S*" + AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If regexWords.IsMatch(resultItem) Then
                         i = regexWords.Match(resultItem).Index
                         startFound = True
@@ -1164,7 +1164,7 @@ Public Class BaseEmployeesRecordControl
             End If
             If ((i = 0 Or startFound) Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
                 If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                    Dim startRegex As Regex = New Regex("\\S*" + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+                    Dim startRegex As Regex = New Regex("\S*" + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If startRegex.IsMatch(resultItem) Then
                             i = startRegex.Match(resultItem).Index
@@ -1195,10 +1195,10 @@ Public Class BaseEmployeesRecordControl
                         result = resultItem
                     Else
                         If (i + Len(prefixText)) = columnLength Then
-                            result = "..." & resultItem.Substring(i - columnLength, i)
+                            result = resultItem.Substring(0, columnLength) & "..."
                         Else
                             If Len(resultItem) - i < (colLengthByTwo) Then
-                                result = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                                result = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                             Else
                                 If (i <= colLengthByTwo) Then
                                     result = resultItem.Substring(0, columnLength) & "..."
@@ -1240,7 +1240,7 @@ Public Class BaseEmployeesRecordControl
                 Dim j As Integer = result.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim str1 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
                 Dim br1len As Integer = -1
-                If str1.IsMatch(result, j) Then
+                If j > -1 AndAlso str1.IsMatch(result, j) Then
                     br1len = str1.Match(result, j).Index
                 End If
                 If Not br1len = -1 Then
@@ -1255,7 +1255,7 @@ Public Class BaseEmployeesRecordControl
                 ' For "x" & vbLf & "ab cd" and the prefix "ab", the result is "ab cd".
                 Dim str2 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 Dim br2len As Integer = -1
-                If str2.IsMatch(result, j) Then
+                If j > -1 AndAlso str2.IsMatch(result, j) Then
                     br2len = str2.Match(result, j).Index
                 End If
                 If Not br2len = -1 Then
