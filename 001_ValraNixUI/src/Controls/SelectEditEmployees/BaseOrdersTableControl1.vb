@@ -532,7 +532,7 @@ Public Class BaseOrdersTableControl1
             ' In the word-start mode, a match that is not at position 0 is looked for again after
             ' one of the word separators.
             If (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And (indexInMatchedString <> 0) Then
-                        Dim wordStartWithSearchString = New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase )
+                        Dim wordStartWithSearchString = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase )
                         'Match for words (starting with search string) in the result
                         If (wordStartWithSearchString.IsMatch(resultItem)) Then
                               indexInMatchedString = wordStartWithSearchString.Match(resultItem).Index 
@@ -541,7 +541,7 @@ Public Class BaseOrdersTableControl1
                         ' If the found position is not a space, the pattern built below is tried
                         ' as well. Its match position replaces the earlier one.
                         If (resultItem.Chars(indexInMatchedString).ToString() <> " ")Then
-                              Dim wordEndingWithSearchString = New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText ,RegexOptions.IgnoreCase )
+                              Dim wordEndingWithSearchString = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText) ,RegexOptions.IgnoreCase )
                               If (wordEndingWithSearchString.IsMatch(resultItem)) Then
                                     indexInMatchedString = wordEndingWithSearchString.Match(resultItem).Index
                                     optionWordStartWithSearchFound = True
@@ -553,7 +553,7 @@ Public Class BaseOrdersTableControl1
             ' match was found, or when the mode allows a match anywhere.
             If (indexInMatchedString = 0) Or (optionWordStartWithSearchFound) Or (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
                     If (BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
-                         Dim wordPrecedingSearchString = New Regex("\\S*" & prefixText ,RegexOptions.IgnoreCase )
+                         Dim wordPrecedingSearchString = New Regex("\S*" & Regex.Escape(prefixText) ,RegexOptions.IgnoreCase )
                          If (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) AndAlso (wordPrecedingSearchString.IsMatch(resultItem)) Then
                               indexInMatchedString = wordPrecedingSearchString.Match(resultItem).Index
                               optionWordStartWithSearchFound = True
@@ -584,7 +584,7 @@ Public Class BaseOrdersTableControl1
                          If (Len(resultItem)  <= columnLength) Then
                               ItemToAdd = resultItem
                          Elseif (indexInMatchedString + Len(prefixText) = columnLength) Then
-                              ItemToAdd = "..." & resultItem.Substring(indexInMatchedString - columnLength, indexInMatchedString)
+                              ItemToAdd = resultItem.Substring(0, columnLength) & "..."
                          Elseif (Len(resultItem)  - indexInMatchedString < halfColLength ) Then
                               ItemToAdd = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)        
                          Elseif (indexInMatchedString <= halfColLength ) Then             
@@ -635,7 +635,7 @@ Public Class BaseOrdersTableControl1
                     ' vbCrLf comes before vbLf in the pattern, so a CRLF is matched as one break.
                     Dim lineBreakAfterSearchString As New Regex ("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)        
                     Dim firstLineBreakIndex As Integer = -1 
-                    If (lineBreakAfterSearchString.IsMatch(ItemToAdd, indexOfCRLF))  Then
+                    If (indexOfCRLF > -1 AndAlso lineBreakAfterSearchString.IsMatch(ItemToAdd, indexOfCRLF))  Then
                               firstLineBreakIndex = lineBreakAfterSearchString.Match(ItemToAdd, indexOfCRLF).Index
                     End If
                     ' Text after the first line break that follows the match is dropped, so the
@@ -652,7 +652,7 @@ Public Class BaseOrdersTableControl1
                     ' line break before the match.
                     Dim lineBreakBeforeSearchString As New Regex ("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)     
                     Dim firstLineBreakRightIndex  As Integer = -1 
-               If (lineBreakBeforeSearchString.IsMatch(ItemToAdd, indexOfCRLF))  Then
+               If (indexOfCRLF > -1 AndAlso lineBreakBeforeSearchString.IsMatch(ItemToAdd, indexOfCRLF))  Then
                               firstLineBreakRightIndex = lineBreakBeforeSearchString.Match(itemToAdd, indexOfCRLF).Index
                     End If
                     ' Text up to and including that line break is dropped. A leading "..." is
@@ -665,7 +665,7 @@ Public Class BaseOrdersTableControl1
                          End If
                     End If
                     
-                    If Not (ItemToAdd Is Nothing)  AndAlso Not (resultList.Contains(ItemToAdd)) Then
+                    If Not (ItemToAdd Is Nothing)  AndAlso Not (resultList.Contains("""" & ItemToAdd & """")) Then
                          ' The item is stored wrapped in double quotes. The function returns True
                          ' only when an item was added.
                          resultList.Add("""" & ItemToAdd & """" )
