@@ -634,14 +634,14 @@ Public Class BaseCustomersRecordControl
             ' AutoTypeAheadWordSeparators is placed in front of the prefix as a regular-expression
             ' fragment, so it must be written in regex syntax.
             If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And position <> 0 Then
-                Dim firstSeparatorRegex as New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim firstSeparatorRegex as New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 
                 If firstSeparatorRegex.IsMatch(resultItem) Then
                     position = firstSeparatorRegex.Match(resultItem).Index
                     searchStringFound = True
                 End If
                 If resultItem(position).ToString <> " " Then
-                    Dim secondSeparatorRegex As New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim secondSeparatorRegex As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If secondSeparatorRegex.IsMatch(resultItem) Then
                         position = secondSeparatorRegex.Match(resultItem).Index
                         searchStringFound = True
@@ -654,7 +654,7 @@ Public Class BaseCustomersRecordControl
             If position = 0 Or searchStringFound Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
         
             If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                Dim startRegExp As New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim startRegExp As New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso startRegExp.IsMatch(resultItem) Then
                     position = startRegExp.Match(resultItem).Index
                     searchStringFound = True
@@ -688,7 +688,7 @@ Public Class BaseCustomersRecordControl
                             result = resultItem
                  Else
                         If position + Len(prefixText) = columnLength Then
-                           result = "..." & resultItem.Substring(position - columnLength, position)
+                           result = resultItem.Substring(0, columnLength) & "..."
                         ElseIf (Len(resultItem) - position) < lenthMinusPositionSelection Then
                             result = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                         ElseIf position <= lenthMinusPositionSelection Then
@@ -736,7 +736,7 @@ Public Class BaseCustomersRecordControl
             ' break.
             Dim regexForEndline As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             Dim fromEndLine As Integer = -1
-            If regexForEndline.IsMatch(result, positionOfPrefix) Then
+            If positionOfPrefix > -1 AndAlso regexForEndline.IsMatch(result, positionOfPrefix) Then
                  fromEndLine =  regexForEndline.Match(result, positionOfPrefix).Index 
                  
             End If
@@ -752,7 +752,7 @@ Public Class BaseCustomersRecordControl
             ' the break itself is not kept.
             Dim regexForStartline As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
             Dim fromStartLine As Integer = -1
-            If regexForStartline.IsMatch(result, positionOfPrefix) Then
+            If positionOfPrefix > -1 AndAlso regexForStartline.IsMatch(result, positionOfPrefix) Then
                 fromStartLine =  regexForStartline.Match(result, positionOfPrefix).Index
             End If
             If fromStartLine > -1 Then
