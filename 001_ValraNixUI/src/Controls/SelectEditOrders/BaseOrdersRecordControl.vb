@@ -1347,8 +1347,8 @@ Public Class BaseOrdersRecordControl
                     searchValue = searchText.Substring(3, searchText.Length-3)
                 End If
 
-                If searchText.EndsWith("...") Then
-                    searchValue = searchText.Substring(0, searchText.Length-3)
+                If searchValue.EndsWith("...") Then
+                    searchValue = searchValue.Substring(0, searchValue.Length-3)
                 End If
                 ' Trim extra whitespace from searchValue.
                 searchValue = searchValue.Trim
@@ -1539,7 +1539,7 @@ Public Class BaseOrdersRecordControl
                 ' separator class followed by the typed text, so the index found points at the
                 ' separator character, not at the text. Example: for "12 Main St" and "main",
                 ' IndexOf gives 3, and this pattern matches " Main" at 2.
-                Dim regexObj As New Regex(AutoTypeAheadWordSeparators & prefixText, Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim regexObj As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If regexObj.IsMatch(resultItem) Then
                     stringMatch = regexObj.Match(resultItem)
                     indexOfPrefix = stringMatch.Index
@@ -1549,7 +1549,7 @@ Public Class BaseOrdersRecordControl
                 ' separator match, the plain IndexOf position. Only a non-space character there
                 ' leads to the second pattern.
                 If resultItem.ToCharArray(indexOfPrefix,1)(0).ToString <> " " then
-                    Dim regexObj1 As New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim regexObj1 As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If regexObj1.IsMatch(resultItem) Then
                         stringMatch = regexObj1.Match(resultItem)
                         indexOfPrefix = stringMatch.Index
@@ -1574,7 +1574,7 @@ Public Class BaseOrdersRecordControl
                     ' GetAutoCompletionList_OrdersSearch always passes AtBeginningOfMatchedString
                     ' and WordsStartingWithSearchString. So the anywhere-in-string adjustment here
                     ' and the two display branches below are reached only through other callers.
-                    Dim regexObj1 As New Regex("\\S*" & prefixText, Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim regexObj1 As New Regex("\S*" & Regex.Escape(prefixText), Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso regexObj1.IsMatch(resultItem) Then
                         stringMatch = regexObj1.Match(resultItem)
                         indexOfPrefix = stringMatch.Index
@@ -1606,9 +1606,9 @@ Public Class BaseOrdersRecordControl
                     If (Len(resultItem) <= columnLength)
                         formattedString = resultItem
                     ElseIf (indexOfPrefix + Len(prefixText)) = columnLength 
-                        formattedString = "..." & resultItem.Substring((indexOfPrefix - columnLength), (indexOfPrefix))
+                        formattedString = resultItem.Substring(0, columnLength) & "..."
                     ElseIf (Len(resultItem) - indexOfPrefix) < leftMatchLength
-                        formattedString = "..." & resultItem.Substring((Len(resultItem) - columnLength), Len(resultItem))
+                        formattedString = "..." & resultItem.Substring((Len(resultItem) - columnLength), columnLength)
                     ElseIf indexOfPrefix <= leftMatchLength 
                         formattedString = resultItem.Substring(0, columnLength) & "..."
                     Else
@@ -1656,14 +1656,14 @@ Public Class BaseOrdersRecordControl
 
                 ' The line-break trimming below needs the typed text to still be inside
                 ' formattedString. If the truncation above cut it off, IndexOf returns -1, and
-                ' Regex.IsMatch does not accept -1 as a start position.
+                ' the trimming is skipped.
                 Dim indexOfPrefix1 As Integer = formattedString.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim regexObj2 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
                 Dim indexOfBreakLine1 As Integer = -1
                 ' Cutting at the first line break after the match keeps a multi-line value to the
                 ' matched line. A trailing "..." that was there is put back.
-                If regexObj2.IsMatch(formattedString, indexOfPrefix1) Then
+                If indexOfPrefix1 > -1 AndAlso regexObj2.IsMatch(formattedString, indexOfPrefix1) Then
                     stringMatch = regexObj2.Match(formattedString, indexOfPrefix1)
                     indexOfBreakLine1 = stringMatch.Index
                 End If
@@ -1682,7 +1682,7 @@ Public Class BaseOrdersRecordControl
                 Dim regexObj3 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase or System.Text.RegularExpressions.RegexOptions.RightToLeft)
 
                 Dim indexOfBreakLine2 As Integer = -1
-                If regexObj3.IsMatch(formattedString, indexOfPrefix1) Then
+                If indexOfPrefix1 > -1 AndAlso regexObj3.IsMatch(formattedString, indexOfPrefix1) Then
                     stringMatch = regexObj3.Match(formattedString, indexOfPrefix1)
                     indexOfBreakLine2 = stringMatch.Index
                 End If
