@@ -717,13 +717,13 @@ Public Class BaseEmployeesRecordControl
       ' Since Searching on WordsStartingWithSearchString, we will have to change the txtfoundIndex
       ' and set it to the location where the matched string starts at the beginning of a word.
       If InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")   And txtfoundIndex <> 0 Then
-         Dim re As Regex = New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+         Dim re As Regex = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
          If re.IsMatch(resultItem) Then
             txtfoundIndex = re.Match(resultItem).Index
             wordSearchStartString = True  ' tag to indicate we did a search for words starting with search string.
          End If
          If resultItem.Chars(txtfoundIndex) <> " " Then  
-            Dim re1 As Regex = New Regex("\\" & "S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+            Dim re1 As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
             If re1.IsMatch(resultItem) Then
                txtfoundIndex = re1.Match(resultItem).Index
                wordSearchStartString = True
@@ -736,7 +736,7 @@ Public Class BaseEmployeesRecordControl
       ' display to the user the characters in such a way that the matched string is at the beginning of the column display.This is the default setting
       If (txtfoundIndex = 0 Or wordSearchStartString = True) Or (InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then 
          If InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-            Dim variableWhiteSpaceRegex As Regex = New Regex("\\" & "S*" & prefixText, RegexOptions.IgnoreCase)
+            Dim variableWhiteSpaceRegex As Regex = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
             If InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                If variableWhiteSpaceRegex.IsMatch(resultItem) Then
                   txtfoundIndex = variableWhiteSpaceRegex.Match(resultItem).Index
@@ -769,7 +769,7 @@ Public Class BaseEmployeesRecordControl
                strText = resultItem
             Else
                If txtfoundIndex + Len(prefixText) = columnLength Then
-                     strText = "..." & resultItem.Substring(txtfoundIndex - columnLength, txtfoundIndex) 
+                     strText = resultItem.Substring(0, columnLength) & "..."
                ElseIf Len(resultItem) - txtfoundIndex < charactersDisplayedBeforeMatchedString Then
                   strText = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                Else
@@ -827,7 +827,7 @@ Public Class BaseEmployeesRecordControl
          Dim firstNewLineIndex As Integer= -1
          ' The search starts at the match, so only a line break after the prefix shortens the
          ' text. A break before the match is left for the backward search below.
-         If firstNewLine.IsMatch(strText, foundIndex) Then
+         If foundIndex > -1 AndAlso firstNewLine.IsMatch(strText, foundIndex) Then
             firstNewLineIndex = firstNewLine.Match(strText, foundIndex).Index
          End If
          
@@ -846,7 +846,7 @@ Public Class BaseEmployeesRecordControl
          ' the last line break before the prefix.
          Dim lastNewLine As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
          Dim lastNewLineIndex As Integer= -1
-         If lastNewLine.IsMatch(strText, foundIndex) Then
+         If foundIndex > -1 AndAlso lastNewLine.IsMatch(strText, foundIndex) Then
             lastNewLineIndex = lastNewLine.Match(strText, foundIndex).Index
          End If
          
