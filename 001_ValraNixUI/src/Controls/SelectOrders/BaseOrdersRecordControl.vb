@@ -459,6 +459,7 @@ Public Class BaseOrdersRecordControl
   Public Overridable Sub SetCustomerID()
       If Me.DataSource IsNot Nothing AndAlso Me.DataSource.CustomerIDSpecified Then
       Dim formattedValue As String = Me.DataSource.Format(OrdersTable.CustomerID)
+      formattedValue = System.Web.HttpUtility.HtmlEncode(formattedValue)
                                     
       CustomerID.Text = formattedValue
     Else
@@ -1152,8 +1153,8 @@ Public Class BaseOrdersRecordControl
       If searchText.StartsWith("...") Then
          strOrdersSearchText = searchText.Substring(3, searchText.Length - 3)
       End If
-      If searchText.EndsWith("...") Then
-         strOrdersSearchText = searchText.Substring(0, searchText.Length - 3)
+      If strOrdersSearchText.EndsWith("...") Then
+         strOrdersSearchText = strOrdersSearchText.Substring(0, strOrdersSearchText.Length - 3)
       End If
       strOrdersSearchText = strOrdersSearchText.Trim()
     
@@ -1286,13 +1287,13 @@ Public Class BaseOrdersRecordControl
     Dim foundTextDisplayed As boolean = false
     ' Check if autotypeahead search parameter is set to words starting with search string and beginning of found index is 0 then look for the prefix text starting with word separators
     If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And indexBegin <> 0 Then
-      Dim objRegExPattern = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+      Dim objRegExPattern = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
       If objRegExPattern.IsMatch(resultItem)
         indexBegin = objRegExPattern.Match(resultItem).Index
         foundSuggestion = true
       End If
       If Not resultItem.Chars(indexBegin).ToString() = " " Then
-        Dim objRegExPattern2 = New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Dim objRegExPattern2 = New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If objRegExPattern2.IsMatch(resultItem)
 
           indexBegin = objRegExPattern2.Match(resultItem).Index
@@ -1306,7 +1307,7 @@ Public Class BaseOrdersRecordControl
       
     If indexBegin = 0 Or foundSuggestion Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") then
       If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-        Dim pattern2 = New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Dim pattern2 = New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
       If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
           If pattern2.IsMatch(resultItem) Then
             indexBegin = pattern2.Match(resultItem).Index
@@ -1337,9 +1338,9 @@ Public Class BaseOrdersRecordControl
         If Len(resultItem) <= columnLength Then
           resultToDisplay = resultItem
         Else If (indexBegin + Len(prefixText)) = columnLength  Then
-          resultToDisplay = "..." & resultItem.Substring(indexBegin - columnLength, indexBegin)
+          resultToDisplay = resultItem.Substring(0, columnLength) & "..."
         Else If (Len(resultItem) - indexBegin) < subStringLength Then
-          resultToDisplay = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+          resultToDisplay = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
         Else If indexBegin <= subStringLength Then
           resultToDisplay = resultItem.Substring(0, columnLength) & "..."
         Else
@@ -1378,7 +1379,7 @@ Public Class BaseOrdersRecordControl
       indexBegin2 = resultToDisplay.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
       Dim objRegExPattern4 = New System.Text.RegularExpressions.Regex("(" & vbNewLine  & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
       indexBegin3 = -1
-      If objRegExPattern4.IsMatch(resultToDisplay, indexBegin2)
+      If indexBegin2 > -1 AndAlso objRegExPattern4.IsMatch(resultToDisplay, indexBegin2)
         indexBegin3 = objRegExPattern4.Match(resultToDisplay, indexBegin2).Index
       End If
       If indexBegin3 > -1 then
@@ -1392,7 +1393,7 @@ Public Class BaseOrdersRecordControl
 
       Dim objRegExPattern5 = New System.Text.RegularExpressions.Regex("(" & vbNewLine  & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
       indexBegin4 = -1
-      If objRegExPattern5.IsMatch(resultToDisplay, indexBegin2)
+      If indexBegin2 > -1 AndAlso objRegExPattern5.IsMatch(resultToDisplay, indexBegin2)
         indexBegin4 = objRegExPattern5.Match(resultToDisplay, indexBegin2).Index
       End If
       If indexBegin4 > -1 Then
