@@ -829,8 +829,8 @@ Public Class BaseProductsRecordControl
                 If searchText.StartsWith("...") Then
                     searchString = searchText.Substring(3, searchText.Length - 3)
                 End If
-                If searchText.EndsWith("...") Then
-                    searchString = searchText.Substring(0, searchText.Length - 3)
+                If searchString.EndsWith("...") Then
+                    searchString = searchString.Substring(0, searchString.Length - 3)
                 End If
                 searchString = searchString.Trim()
             
@@ -979,7 +979,7 @@ Public Class BaseProductsRecordControl
 
         'this section will handle it if WordsStartingWithSearchString is specified.
         If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And firstIndex <> 0 Then
-            Dim re2 As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim re2 As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             If re2.IsMatch(resultItem) Then
                 firstIndex = re2.Match(resultItem).Index
                 foundMatch = True
@@ -988,7 +988,7 @@ Public Class BaseProductsRecordControl
             If resultItem(firstIndex).ToString <> " " Then
                 'this means that it did not match the separator, but might be found to match the "<start of search word>"
                 'SEARCHWORD will match any word that starts with SEARCHWORD
-                Dim re3 As New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim re3 As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If (re3.IsMatch(resultItem)) Then
                     firstIndex = re3.Match(resultItem).Index
                     foundMatch = True
@@ -1001,7 +1001,7 @@ Public Class BaseProductsRecordControl
         ' returned.
         If firstIndex = 0 Or foundMatch = True Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
             If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                Dim re4 As New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim re4 As New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso re4.IsMatch(resultItem)) Then
                     firstIndex = re4.Match(resultItem).Index
                     foundMatch = True
@@ -1034,11 +1034,11 @@ Public Class BaseProductsRecordControl
                     'if the length of the resultString is less than the limit, then there is nothing to do
                     finalFormatting = resultItem
                 ElseIf firstIndex + Len(prefixText) = columnLength Then
-                    'if the index falls at the end of the column, do the special case of "..." + str
-                    finalFormatting = "..." & resultItem.Substring(firstIndex - columnLength, firstIndex)
+                    'if the index falls at the end of the column, do the special case of str + "..."
+                    finalFormatting = resultItem.Substring(0, columnLength) & "..."
                 ElseIf Len(resultItem) - firstIndex < remainder Then
                         'if there is not enough left to support the window.. do the ending of string special case "..." + str1 + "..."
-                        finalFormatting = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                        finalFormatting = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                 ElseIf firstIndex <= remainder Then
                         'if the index falls in the beginning of the column, do the special case of str + "..."
                         finalFormatting = resultItem.Substring(0, columnLength) & "..."
@@ -1086,7 +1086,7 @@ Public Class BaseProductsRecordControl
             ' remove line breaks after the prefixText
             re1 = New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             cutIndex1 = -1
-            If (re1.IsMatch(finalFormatting, secondIndex)) Then
+            If (secondIndex > -1 AndAlso re1.IsMatch(finalFormatting, secondIndex)) Then
                 cutIndex1 = re1.Match(finalFormatting, secondIndex).Index
             End If
 
@@ -1100,7 +1100,7 @@ Public Class BaseProductsRecordControl
             ' remove line breaks before the prefixText
             re5 = New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
             cutIndex2 = -1
-            If (re5.IsMatch(finalFormatting, secondIndex)) Then
+            If (secondIndex > -1 AndAlso re5.IsMatch(finalFormatting, secondIndex)) Then
                 cutIndex2 = re5.Match(finalFormatting, secondIndex).Index
             End If
 
