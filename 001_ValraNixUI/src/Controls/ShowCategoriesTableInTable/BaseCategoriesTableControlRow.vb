@@ -148,7 +148,7 @@ Public Class BaseCategoriesTableControlRow
     
             Me.Article.OnClientClick = "window.open(" & _
                 "'../Shared/ExportFieldValue.aspx?Table=" & Me.Page.Encrypt("Categories") & "&Field=" & _
-                Me.Page.Encrypt("Article") & "&Record=" & Me.Page.Encrypt(HttpUtility.UrlEncode(DataSource.GetID.ToString())) & "&Filename=" & DataSource.ArticlePath() & _
+                Me.Page.Encrypt("Article") & "&Record=" & Me.Page.Encrypt(HttpUtility.UrlEncode(DataSource.GetID.ToString())) & "&Filename=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(DataSource.ArticlePath())) & _
                 "','','left=100,top=50,width=400,height=300,resizable,scrollbars=1');return false;"
             Me.Article.Visible = True
         Else
@@ -184,20 +184,19 @@ Public Class BaseCategoriesTableControlRow
         
                 Dim lastindex As Integer = 100
                 Dim currentlen As Integer = Len(formattedValue)
-                ' Only text longer than 100 characters is encoded here. A shorter value stays raw
+                ' Text longer than 100 characters is only marked for cutting here. Every value stays raw
                 ' until it reaches the branch that encodes or displays it.
                 If currentlen > 100 Then
             
                     currentlen = 100
-                    formattedValue = HttpUtility.HtmlEncode(formattedValue)
                     
                 End If
         
                 If Len(formattedValue) >= lastindex Then
           
-                    ' The 100-character cut is taken from the text after it has been HTML-encoded,
-                    ' so entities such as &amp; count toward the 100. For example, a 150-character
-                    ' description shows its first 100 encoded characters, then "...", with a hover
+                    ' The 100-character cut is taken from the raw text, which is HTML-encoded after
+                    ' the cut. For example, a 150-character description shows its first 100
+                    ' characters, then "...", with a hover
                     ' popup for the full text. A description of exactly 100 characters shows in
                     ' full inside the popup link, with no ellipsis, wrapped in a table.
                     formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CategoriesTable, ValraNix.Business\"",\""" & System.Web.HttpUtility.UrlEncode(DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""Description\"", \""Description\"", \""Description\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, currentlen))
