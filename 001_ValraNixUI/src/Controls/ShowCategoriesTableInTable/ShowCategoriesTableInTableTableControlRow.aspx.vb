@@ -534,7 +534,7 @@ Public Class BaseCategoriesTableControl
                 isFound = True
             End If
             If resultItem.Chars(index).ToString() <> " " Then
-                Dim regex As Regex = New Regex("\\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+                Dim regex As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If regex.IsMatch(resultItem) Then
                     index = regex.Match(resultItem).Index
                     isFound = True
@@ -544,7 +544,7 @@ Public Class BaseCategoriesTableControl
 
         If index = 0 Or isFound Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
             If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                Dim regex1 As Regex = New Regex("\\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+                Dim regex1 As Regex = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso regex1.IsMatch(resultItem) Then
                     index = regex1.Match(resultItem).Index
                     isFound = True
@@ -573,9 +573,9 @@ Public Class BaseCategoriesTableControl
                 If Len(resultItem) <= columnLength Then
                     itemToAdd = resultItem
                 ElseIf index + Len(prefixText) = columnLength Then
-                    itemToAdd = "..." & resultItem.Substring(index - columnLength, index)
+                    itemToAdd = resultItem.Substring(0, columnLength) & "..."
                 ElseIf Len(resultItem) - index < middleIndex Then
-                    itemToAdd = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                    itemToAdd = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                 ElseIf index <= middleIndex Then
                     itemToAdd = resultItem.Substring(0, columnLength) & "..."
                 Else
@@ -614,7 +614,7 @@ Public Class BaseCategoriesTableControl
             Dim indexofMatchedString As Integer = itemToAdd.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
             Dim regex2 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
             Dim startIndex As Integer = -1
-            If regex2.IsMatch(itemToAdd, indexofMatchedString) Then
+            If indexofMatchedString > -1 AndAlso regex2.IsMatch(itemToAdd, indexofMatchedString) Then
                 startIndex = regex2.Match(itemToAdd, indexofMatchedString).Index
             End If
             If startIndex > -1 Then
@@ -627,7 +627,7 @@ Public Class BaseCategoriesTableControl
 
             Dim regex3 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             Dim endIndex As Integer = -1
-            If regex3.IsMatch(itemToAdd, indexofMatchedString) Then
+            If indexofMatchedString > -1 AndAlso regex3.IsMatch(itemToAdd, indexofMatchedString) Then
                 endIndex = regex3.Match(itemToAdd, indexofMatchedString).Index
             End If
             If endIndex > -1 Then
