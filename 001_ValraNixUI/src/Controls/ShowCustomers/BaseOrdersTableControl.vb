@@ -2048,13 +2048,13 @@ Public Class BaseOrdersTableControl
         ' AutoTypeAheadWordSeparators. That value is inserted into the regular expression as it
         ' stands.
         If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And foundTextPos <> 0) Then
-            Dim regExpr As New Regex(AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
+            Dim regExpr As New Regex(AutoTypeAheadWordSeparators + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
             If regExpr.IsMatch(resultItem) Then 
                 foundTextPos = regExpr.Match(resultItem).Index
                 FirstCharSeparator = True
             End If            
             If Not (resultItem.Chars(foundTextPos).ToString() = " ") Then 
-                Dim regExpr1 As New Regex("\\S*" + AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
+                Dim regExpr1 As New Regex("\S*" + AutoTypeAheadWordSeparators + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If regExpr1.IsMatch(resultItem) Then 
                         foundTextPos = regExpr1.Match(resultItem).Index
                         FirstCharSeparator = True
@@ -2067,7 +2067,7 @@ Public Class BaseOrdersTableControl
         If (foundTextPos = 0) Or (FirstCharSeparator Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
             If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")  Then
 
-                Dim regExpr As New Regex("\\S*" + prefixText, RegexOptions.IgnoreCase)                
+                Dim regExpr As New Regex("\S*" + Regex.Escape(prefixText), RegexOptions.IgnoreCase)                
                 If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then                    
                     If (regExpr.IsMatch(resultItem)) Then 
                         foundTextPos = regExpr.Match(resultItem).Index
@@ -2097,7 +2097,7 @@ Public Class BaseOrdersTableControl
                 If Len(resultItem) <= columnLength Then
                     result = resultItem
                 ElseIf foundTextPos + Len(prefixText) = columnLength Then
-                    result = "..." + resultItem.Substring(foundTextPos - columnLength, foundTextPos) 
+                    result = resultItem.Substring(0, columnLength) + "..." 
                 ElseIf (Len(resultItem) - foundTextPos) < halfColumn Then
                     result = "..." + resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                 ElseIf foundTextPos <= halfColumn Then
@@ -2140,7 +2140,7 @@ Public Class BaseOrdersTableControl
             Dim NewLinePosition_ToLeft As Integer = -1
             ' Text from the first line break after the match onward is cut off. A trailing "..."
             ' is kept if the result had one.
-            If ln.IsMatch(result, foundTextPositionInString) Then 
+            If foundTextPositionInString > -1 AndAlso ln.IsMatch(result, foundTextPositionInString) Then 
                 NewLinePosition_ToLeft = ln.Match(result, foundTextPositionInString).Index
             End If             
             If NewLinePosition_ToLeft > -1 Then
@@ -2156,7 +2156,7 @@ Public Class BaseOrdersTableControl
             Dim ln_ToRight As New Regex("(" + Chr(13) + Chr(10) + "|" + Chr(10) + ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
 
             Dim NewLinePosition_ToRight As Integer = -1
-            If (ln_ToRight.IsMatch(result, foundTextPositionInString)) Then 
+            If (foundTextPositionInString > -1 AndAlso ln_ToRight.IsMatch(result, foundTextPositionInString)) Then 
                 NewLinePosition_ToRight = ln_ToRight.Match(result, foundTextPositionInString).Index
             End If            
             If NewLinePosition_ToRight > -1 Then
@@ -2168,7 +2168,7 @@ Public Class BaseOrdersTableControl
             End If
 
             ' The result is added wrapped in double quotes.
-            If (result IsNot Nothing) AndAlso Not resultList.Contains(result) Then
+            If (result IsNot Nothing) AndAlso Not resultList.Contains("""" & result & """") Then
                 resultList.Add("""" & result & """")
                 Retval = True
             End If
