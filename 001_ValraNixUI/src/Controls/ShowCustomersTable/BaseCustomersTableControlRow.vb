@@ -337,23 +337,18 @@ Public Class BaseCustomersTableControlRow
                     emailValue = ""
                 End If
                 Dim encodedEmail As String = HttpUtility.HtmlEncode(emailValue)
-                ' The 100-character limit applies to the built anchor markup, not to the bare
-                ' address. The markup adds 22 characters around two copies of the encoded address,
-                ' so an encoded address of 39 characters already gives 22 + 78 = 100.
-                Dim formattedValue As String = "<a href='mailto:" + encodedEmail + "'>" + encodedEmail + "</a>"
+                ' The 100-character limit applies to the bare address, not to the built anchor
+                ' markup, which is only added once the length has been decided.
+                Dim formattedValue As String = emailValue
                 
                 If formattedValue IsNot Nothing Then
                     Dim maxLength As Integer = 100
                     Dim formattedValueLength As Integer
                     formattedValueLength = formattedValue.Length
                     
-                    ' Only values over the limit are HTML-encoded a second time here. At exactly
-                    ' 100 characters the length is still capped at 100, but the markup stays
-                    ' unencoded.
+                    ' Only values over the limit have their shown length capped at 100.
                     If formattedValueLength > maxLength Then
                         formattedValueLength = maxLength
-                        
-                        formattedValue = HttpUtility.HtmlEncode(formattedValue)
                         
                     End If
                     
@@ -364,7 +359,7 @@ Public Class BaseCustomersTableControlRow
                         ' The record key is URL-encoded and has its backslashes escaped because it
                         ' is embedded in a quoted script string, which is itself inside the quoted
                         ' string passed to delayRolloverPopup.
-                        formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\""" + HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") + "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'" + ">" + NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, formattedValueLength))
+                        formattedValue = "<a href='mailto:" + encodedEmail + "' onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\""" + HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") + "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'" + ">" + NetUtils.EncodeStringForHtmlDisplay(emailValue.Substring(0, formattedValueLength))
                         If         formattedValueLength = maxLength Then
                             formattedValue += "..." + "</a>"
                         Else
@@ -380,7 +375,7 @@ Public Class BaseCustomersTableControlRow
                             formattedValue += "..."
                         Else
                             
-                             formattedValue = "<table border=""0"" cellpadding=""0"" cellspacing=""0""><tr><td>" + formattedValue + "</td></tr></table>"
+                             formattedValue = "<table border=""0"" cellpadding=""0"" cellspacing=""0""><tr><td><a href='mailto:" + encodedEmail + "'>" + encodedEmail + "</a></td></tr></table>"
                             
                         End If
                     End If
