@@ -358,22 +358,21 @@ Public Class BaseEmployeesTableControlRow
     Public Overridable Sub SetEmailAddress()
       If DataSource IsNot Nothing AndAlso Me.DataSource.IsCreated Then
         ' Convert the value to a string
-        Dim email As String = HttpUtility.HtmlEncode(Me.EvaluateFormula("EmailAddress", Me.DataSource))
-        Dim value As String = "<a href='mailto:" & email & "'>" & email & "</a>"
+        Dim email As String = Me.EvaluateFormula("EmailAddress", Me.DataSource)
+        Dim value As String = "<a href='mailto:" & HttpUtility.HtmlEncode(email) & "'>" & HttpUtility.HtmlEncode(email) & "</a>"
 
         If value IsNot Nothing Then
           Dim maxSize As Integer = 100
-          Dim endIndex As Integer = value.Length
+          Dim endIndex As Integer = email.Length
           If endIndex > 100 Then
             endIndex = 100
-            value = HttpUtility.HtmlEncode(value)
           End If
-          If value.Length >= maxSize Then
+          If email.Length >= maxSize Then
             value = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' " & _
       "onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & _
       "ValraNix.Business.EmployeesTable, ValraNix.Business" & "\"",\""" & System.Web.HttpUtility.UrlEncode(Me.DataSource.GetID.ToString).Replace("\", "\\\\") & _
               "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" &
-             NetUtils.EncodeStringForHtmlDisplay(value.Substring(0, endIndex))
+             NetUtils.EncodeStringForHtmlDisplay(email.Substring(0, endIndex))
             If endIndex = 100 Then
               value += "...</a>"
             Else
@@ -443,7 +442,6 @@ Public Class BaseEmployeesTableControlRow
           Dim endIndex As Integer = value.Length
           If endIndex > 100 Then
             endIndex = 100
-            value = HttpUtility.HtmlEncode(value)
           End If
           If value.Length >= maxSize Then
             ' Display link
@@ -463,7 +461,7 @@ Public Class BaseEmployeesTableControlRow
               value = NetUtils.EncodeStringForHtmlDisplay(value.Substring(0, endIndex))
               value += "..."
             Else
-              value = "<table border=""0"" cellpadding=""0"" cellspacing=""0""><tr><td>" & value & "</td></tr></table>"
+              value = "<table border=""0"" cellpadding=""0"" cellspacing=""0""><tr><td>" & HttpUtility.HtmlEncode(value) & "</td></tr></table>"
             End If
           End If
         End If
