@@ -767,7 +767,7 @@ Public Class BaseOrdersRecordControl
                 ' AutoTypeAheadWordSeparators is pattern text placed directly before the prefix. A
                 ' match therefore means the prefix begins a word that follows one of those
                 ' separators.
-                regularExpression = New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                regularExpression = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If regularExpression.IsMatch(resultItem) Then
                     ' The match index points at the separator, not at the prefix itself.
                     prefixLocation = regularExpression.Match(resultItem).Index
@@ -775,7 +775,7 @@ Public Class BaseOrdersRecordControl
                 End If
                 'Display Partial words at the beginning of the string if the phrase is found in the middle of the word
                 If (resultItem(prefixLocation).ToString() <> " ") Then
-                    Dim w As Regex = New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim w As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If w.IsMatch(resultItem) Then
                         prefixLocation = w.Match(resultItem).Index
                         foundByWordsStartingWithSearchString = True
@@ -791,7 +791,7 @@ Public Class BaseOrdersRecordControl
                 If (StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
 
 
-                    Dim regularExpr As Regex = New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim regularExpr As Regex = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     'Display Partial words at the beginning of the string if the phrase is found in the middle of the word
                     If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso regularExpr.IsMatch(resultItem)) Then
                         prefixLocation = regularExpr.Match(resultItem).Index
@@ -832,7 +832,7 @@ Public Class BaseOrdersRecordControl
                     If (Len(resultItem) <= columnLength) Then
                         resultText = resultItem
                     ElseIf ((prefixLocation + Len(prefixText)) = columnLength) Then
-                        resultText = "..." & resultItem.Substring(prefixLocation - columnLength, prefixLocation)
+                        resultText = resultItem.Substring(0, columnLength) & "..."
                     ElseIf ((Len(resultItem) - prefixLocation) < (prefixInMiddle)) Then
                         resultText = "..." & resultItem.Substring((Len(resultItem) - columnLength), columnLength)
                     ElseIf (prefixLocation <= prefixInMiddle) Then
@@ -882,7 +882,7 @@ Public Class BaseOrdersRecordControl
                 Dim prefixLocation1 As Integer = resultText.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim r1 As Regex = New Regex("(" & vbCrLf & "|" & ControlChars.Lf & ")", RegexOptions.IgnoreCase)
                 Dim locationOfEscapeChar As Integer = -1
-                If (r1.IsMatch(resultText, prefixLocation1)) Then
+                If (prefixLocation1 > -1 AndAlso r1.IsMatch(resultText, prefixLocation1)) Then
                     locationOfEscapeChar = r1.Match(resultText, prefixLocation1).Index
                 End If
 
@@ -899,7 +899,7 @@ Public Class BaseOrdersRecordControl
                 ' nearest before the match. The text before that break is then dropped.
                 Dim r As Regex = New Regex("(" & vbCrLf & "|" & ControlChars.Lf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 Dim locationOfStartEscapeChar As Integer = -1
-                If (r.IsMatch(resultText, prefixLocation1)) Then
+                If (prefixLocation1 > -1 AndAlso r.IsMatch(resultText, prefixLocation1)) Then
                     locationOfStartEscapeChar = r.Match(resultText, prefixLocation1).Index
                 End If
                 If (locationOfStartEscapeChar > -1) Then
