@@ -476,7 +476,7 @@ Public Class BaseOrder_DetailsTableControl
             ' Try finding prefix at beginning of column name
             If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") _
                    And Not matchIndex = 0) Then
-               Dim startsWithRegex As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+               Dim startsWithRegex As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                If (startsWithRegex.IsMatch(resultItem)) Then
                   matchIndex = startsWithRegex.Match(resultItem).Index
                   foundWordsStartingWithPrefix = True
@@ -490,7 +490,7 @@ Public Class BaseOrder_DetailsTableControl
                ' Look for any word boundaries, e.g., space, hyphen, quote, open parenthesis, 
                ' closing parenthesis, etc, in addition to capital letters that start a 'word' (e.g., this finds
                ' 'Form' in 'KevinForm,' 'code' in 'KEVIN_CODE'
-                 Dim capsRegex As New System.Text.RegularExpressions.Regex("\\S*" + AutoTypeAheadWordSeparators + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                 Dim capsRegex As New System.Text.RegularExpressions.Regex("\S*" + AutoTypeAheadWordSeparators + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                   If (capsRegex.IsMatch(resultItem)) Then
                      matchIndex = capsRegex.Match(resultItem).Index
                      foundWordsStartingWithPrefix = True
@@ -502,7 +502,7 @@ Public Class BaseOrder_DetailsTableControl
                    Or foundWordsStartingWithPrefix _
                    Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
                If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                   Dim matchAnywhereRegex As New System.Text.RegularExpressions.Regex("\\S*" + prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                   Dim matchAnywhereRegex As New System.Text.RegularExpressions.Regex("\S*" + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                   If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") _
                          AndAlso matchAnywhereRegex.IsMatch(resultItem)) Then
                      matchIndex = matcHAnywhereRegex.Match(resultItem).Index
@@ -544,7 +544,7 @@ Public Class BaseOrder_DetailsTableControl
                   Else
                      ' If the match is at almost at the end of the string, display as much as possible
                      If matchIndex + Len(prefixText) = columnLength Then
-                        resultItemText = "..." + resultItem.Substring(matchIndex - columnLength, matchIndex)
+                        resultItemText = resultItem.Substring(0, columnLength) + "..."
                      ElseIf Len(resultItem) - matchIndex < halfColumnLength Then
                         resultItemText = "..." + resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                      ElseIf matchIndex <= halfColumnLength Then
@@ -608,7 +608,7 @@ Public Class BaseOrder_DetailsTableControl
                Dim newlineRegex As New Regex("(\r\n|\n)", RegexOptions.IgnoreCase)
                Dim newLineEndPosition As Integer = -1 
          
-               If newlineRegex.IsMatch(resultItemText, indexOfResultInResultItem)
+               If indexOfResultInResultItem > -1 AndAlso newlineRegex.IsMatch(resultItemText, indexOfResultInResultItem)
                   newLineEndPosition = newlineRegex.Match(resultItemText, indexOfResultInResultItem).Index
                End If
                ' If a newline is found, then display only the portion of result 
@@ -616,7 +616,7 @@ Public Class BaseOrder_DetailsTableControl
                If newLineEndPosition > -1
                   ' If we had added '...' at the beginning of the string, then add it to the end of 
                   ' the string too because it is now cut off in the middle.
-                  If resultItemText.EndsWith("...") Then
+                  If resultItemText.StartsWith("...") Then
                      ' Add three dots and the start index is 0.
                      resultItemText = resultItemText.Substring(0, newLineEndPosition) + "..."
                   Else 
@@ -628,7 +628,7 @@ Public Class BaseOrder_DetailsTableControl
                ' Search from the end for a newline so we can cut off at that point
                Dim newLineStartPosition As Integer = -1
                Dim reverseNewlineRegex As New Regex("(\r\n|\n)", RegexOptions.IgnoreCase OR RegexOptions.RightToLeft) 
-               If reverseNewlineRegex.IsMatch(resultItemText, indexOfResultInResultItem)
+               If indexOfResultInResultItem > -1 AndAlso reverseNewlineRegex.IsMatch(resultItemText, indexOfResultInResultItem)
                   newLineStartPosition = reverseNewlineRegex.Match(resultItemText, indexOfResultInResultItem).Index
                End If
                If newLineStartPosition > -1
@@ -643,7 +643,7 @@ Public Class BaseOrder_DetailsTableControl
                ' Do not add the result if it has already been added, e.g., if the
                ' matching text is repeated multiple times in the search column,
                ' only put the value into the resultList once.
-               If (Not resultItemText Is Nothing AndAlso Not resultList.Contains(resultItemText)) Then
+               If (Not resultItemText Is Nothing AndAlso Not resultList.Contains("""" + resultItemText + """")) Then
                   ' Put quotes around the result item text to prevent
                   ' javascript errors when the text contains apostrophes
                   resultList.Add("""" + resultItemText + """")
