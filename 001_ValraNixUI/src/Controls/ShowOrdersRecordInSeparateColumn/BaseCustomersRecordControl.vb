@@ -463,6 +463,7 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
 					 AndAlso Not IsNothing(masterRecord.GetRecord()) _
 					  AndAlso Not IsNothing(CType(masterRecord.GetRecord(), OrdersRecord).CustomerID) Then
 				wc.iAND(CustomersTable.CustomerID, BaseFilter.ComparisonOperator.EqualsTo, CType(masterRecord.GetRecord(), OrdersRecord).CustomerID.ToString())
+				pKey.AddElement(CustomersTable.CustomerID.InternalName, CType(masterRecord.GetRecord(), OrdersRecord).CustomerID.ToString())
 			Else
           wc.RunQuery = False
           Return wc
@@ -533,14 +534,14 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
     ' In word-start mode, a match inside the item counts only when a word separator comes before
     ' it. That separator position then becomes the match location.
     If ((BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And (matchLocation <> 0)) Then
-            Dim spaceString As Regex = New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)						      
+            Dim spaceString As Regex = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)						      
             If spaceString.IsMatch(resultItem) Then
                 matchLocation = spaceString.Match(resultItem).Index				
 								isResultHasPrefixAtWordStart = True
             End If			
             If resultItem(matchLocation).ToString = " " Then
             Else
-								Dim spaceString3 As Regex = New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)						      
+								Dim spaceString3 As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)						      
                 If spaceString3.IsMatch(resultItem) Then
                      matchLocation = spaceString3.Match(resultItem).Index				
 								isResultHasPrefixAtWordStart = True
@@ -556,7 +557,7 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
     ' mode accepts matches anywhere. Any other item is not added, and the function returns False.
     If matchLocation = 0 Or isResultHasPrefixAtWordStart = True Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
             If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then				
-                spaceString4 = New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                spaceString4 = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso spaceString4.IsMatch(resultItem) Then
                     matchLocation = spaceString4.Match(resultItem).Index
                     isResultHasPrefixAtWordStart = True
@@ -587,7 +588,7 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
                     tempString = resultItem
                 Else
                     If matchLocation + Len(prefixText) = columnLength Then
-                        tempString = "..." & resultItem.Substring(matchLocation - columnLength, matchLocation)
+                        tempString = resultItem.Substring(0, columnLength) & "..."
                     Else
                         If Len(resultItem) - matchLocation < x6 Then
                             tempString = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
@@ -636,7 +637,7 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
             ' one was there.
             newLineString = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
             x1 = -1
-            If newLineString.IsMatch(tempString, x2) Then
+            If x2 > -1 AndAlso newLineString.IsMatch(tempString, x2) Then
                 x1 = newLineString.Match(tempString, x2).Index
             End If
             If x1 > -1 Then
@@ -650,7 +651,7 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
             ' including it is dropped, and a leading "..." marker is put back.
             spaceString2 = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             x3 = -1
-            If spaceString2.IsMatch(tempString, x2) Then
+            If x2 > -1 AndAlso spaceString2.IsMatch(tempString, x2) Then
                 x3 = spaceString2.Match(tempString, x2).Index
             End If
             
