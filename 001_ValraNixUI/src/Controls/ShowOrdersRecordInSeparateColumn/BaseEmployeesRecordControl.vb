@@ -314,10 +314,9 @@ Public Class BaseEmployeesRecordControl
               len = formattedValue.Length
               If len > 100 Then
                 len = 100
-                formattedValue = HttpUtility.HtmlEncode(formattedValue)
               End If
               If formattedValue.Length >= maxLength Then
-                ' Over 100 characters, the note is cut to its first 100 characters of encoded text
+                ' Over 100 characters, the note is cut to its first 100 characters, encoded for display,
                 ' and shown as a link ending in "...". Hovering for 500 ms loads the full Notes
                 ' field through PageMethods.GetRecordFieldValue. A note of exactly 100 characters
                 ' also gets the link and popup, without "...", wrapped in a one-cell table.
@@ -626,6 +625,7 @@ Public Class BaseEmployeesRecordControl
               ' The employee shown is the one whose EmployeeID is on the parent order row's
               ' record.
               wc.iAND(EmployeesTable.EmployeeID, BaseFilter.ComparisonOperator.EqualsTo, CType(parentFactory.GetRecord, OrdersRecord).EmployeeID.ToString) 
+              jfk.AddElement(EmployeesTable.EmployeeID.InternalName, CType(parentFactory.GetRecord, OrdersRecord).EmployeeID.ToString)
           Else
             ' Without a parent row, record or EmployeeID, RunQuery is False and LoadData shows the
             ' hidden empty record.
@@ -680,7 +680,7 @@ Public Class BaseEmployeesRecordControl
             'Check to see if match is in this string
             If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not matchPosition = 0 Then
                 'If not, try to match with a space and the search string if choosing words starting with search string...
-                Dim newRegEx As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim newRegEx As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If newRegEx.IsMatch(resultItem) Then
                     matchPosition = newRegEx.Match(resultItem).Index
                     showWhenNearMatch = True
@@ -688,7 +688,7 @@ Public Class BaseEmployeesRecordControl
                 
                 'Check to see if the string begins with a word instead of spaces...
                 If Not resultItem.Chars(matchPosition).ToString = " " Then
-                    Dim beginningOfStringRegex As New System.Text.RegularExpressions.Regex("\\" & "S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim beginningOfStringRegex As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If beginningOfStringRegex.IsMatch(resultItem) Then
                         matchPosition = beginningOfStringRegex.Match(resultItem).Index
                         showWhenNearMatch = True
@@ -702,7 +702,7 @@ Public Class BaseEmployeesRecordControl
                 Dim beginningOfStringToMatchRegEx As System.Text.RegularExpressions.Regex
                 If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
                     'Keeps the match at the beginning of the returned string
-                    beginningOfStringToMatchRegEx = New Regex("\\" & "S*" & formattedPrefixText, RegexOptions.IgnoreCase)
+                    beginningOfStringToMatchRegEx = New Regex("\S*" & Regex.Escape(formattedPrefixText), RegexOptions.IgnoreCase)
                     
                     If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If beginningOfStringToMatchRegEx.IsMatch(resultItem) Then
@@ -737,7 +737,7 @@ Public Class BaseEmployeesRecordControl
                     If Not Len(resultItem) > columnLength Then
                         finalResult = resultItem 'whole string will fit
                     ElseIf matchPosition + Len(formattedPrefixText) = columnLength Then
-                        finalResult = "..." & resultItem.Substring((matchPosition - (columnLength)), (matchPosition))
+                        finalResult = resultItem.Substring(0, columnLength) & "..."
                     Else
                         If Not (Len(resultItem) - matchPosition) < half_columnLength Then
                             If matchPosition <= half_columnLength Then
@@ -750,7 +750,7 @@ Public Class BaseEmployeesRecordControl
                                 finalResult = "..." & resultItem.Substring((matchPosition - half_columnLength), columnLength) & "..."
                             End If
                         Else
-                            finalResult = "..." & resultItem.Substring(len(resultItem) - columnLength, Len(resultItem))
+                            finalResult = "..." & resultItem.Substring(len(resultItem) - columnLength, columnLength)
                         End If
                     End If
                 ElseIf BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atendofmatchedstring") Then
@@ -792,7 +792,7 @@ Public Class BaseEmployeesRecordControl
                 'Return no line breaks to the JavaScript
                 Dim newIndex1 As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase) 'find line break after matched, if there is one
                 Dim newI1 As Integer = -1
-                If newIndex1.IsMatch(finalResult, endOfMatch) Then
+                If endOfMatch > -1 AndAlso newIndex1.IsMatch(finalResult, endOfMatch) Then
                     newI1 = newIndex1.Match(finalResult, endOfMatch).Index
                 End If
                 If newI1 > -1 Then 'line break found, qualifies as a cut-off-able event for the string
@@ -805,7 +805,7 @@ Public Class BaseEmployeesRecordControl
                 
                 Dim newIndex2 As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft) 'find line break before matched, if there is one
                 Dim newI2 As Integer = -1
-                If newIndex2.IsMatch(finalResult, endOfMatch) Then
+                If endOfMatch > -1 AndAlso newIndex2.IsMatch(finalResult, endOfMatch) Then
                     newI2 = newIndex2.Match(finalResult, endOfMatch).Index
                 End If
                 If newI2 > -1 Then 'line break found, qualifies as a cut-off-able event for the string
