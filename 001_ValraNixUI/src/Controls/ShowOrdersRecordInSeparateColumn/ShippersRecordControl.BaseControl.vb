@@ -562,6 +562,7 @@ Public Class BaseShippersRecordControl
 
        
       wc.iAND(ShippersTable.ShipperID, BaseFilter.ComparisonOperator.EqualsTo, orderControl.GetRecord().ShipVia.ToString())
+      filterValue.AddElement(ShippersTable.ShipperID.InternalName, orderControl.GetRecord().ShipVia.ToString())
       
     Else
       
@@ -637,13 +638,13 @@ Public Class BaseShippersRecordControl
     ' In word-start mode with no match at position 0, the search looks for the text after a word
     ' separator.
     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And index <> 0 Then
-      Dim myRegex1 As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+      Dim myRegex1 As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
       If myRegex1.IsMatch(resultItem) Then
         index = myRegex1.Match(resultItem).Index
         flag = True
       End If
       If resultItem.Chars(index).ToString() <> " " Then
-        Dim myRegex2 As New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+        Dim myRegex2 As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
         If myRegex2.IsMatch(resultItem) Then
           index = myRegex2.Match(resultItem).Index
           flag = True
@@ -655,7 +656,7 @@ Public Class BaseShippersRecordControl
     ' Otherwise False is returned and nothing is added.
     If index = 0 Or flag = True Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
       If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-        Dim myRegex3 As New System.Text.RegularExpressions.Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+        Dim myRegex3 As New System.Text.RegularExpressions.Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
         If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
           If myRegex3.IsMatch(resultItem) Then
             index = myRegex3.Match(resultItem).Index
@@ -684,9 +685,9 @@ Public Class BaseShippersRecordControl
         If Len(resultItem) <= columnLength Then
           resultText = resultItem
         ElseIf index + Len(prefixText) = columnLength Then
-          resultText = "..." & resultItem.Substring(index - columnLength, index)
+          resultText = resultItem.Substring(0, columnLength) & "..."
         ElseIf Len(resultItem) - index < Offset Then
-          resultText = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+          resultText = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
         ElseIf index <= Offset Then
           resultText = resultItem.Substring(0, columnLength) & "..."
         Else
@@ -731,7 +732,7 @@ Public Class BaseShippersRecordControl
       Dim lineBreakRegex As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
       OriginalIndex = -1
       ' This cuts at the first line break after the match and keeps any trailing "...".
-      If lineBreakRegex.IsMatch(resultText, Index1) Then
+      If Index1 > -1 AndAlso lineBreakRegex.IsMatch(resultText, Index1) Then
         OriginalIndex = lineBreakRegex.Match(resultText, Index1).Index
       End If
 
@@ -747,7 +748,7 @@ Public Class BaseShippersRecordControl
       ' length skips 2 characters for CRLF and 1 for LF.
       Dim lineBreakRegex1 As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
       OriginalIndex = -1
-      If lineBreakRegex1.IsMatch(resultText, Index1) Then
+      If Index1 > -1 AndAlso lineBreakRegex1.IsMatch(resultText, Index1) Then
         OriginalIndex = lineBreakRegex1.Match(resultText, Index1).Index
       End If
 
