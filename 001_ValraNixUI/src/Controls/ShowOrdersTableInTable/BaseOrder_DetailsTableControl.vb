@@ -299,6 +299,7 @@ Public Class BaseOrder_DetailsTableControl
             If Not IsNothing(OrdersTableControlRow1) AndAlso Not IsNothing(OrdersTableControlRow1.GetRecord()) AndAlso Not IsNothing(CType(OrdersTableControlRow1.GetRecord(),BaseOrdersRecord).OrderID) Then
                 ' Restricts lines to the OrderID of the enclosing OrdersTableControlRow.
                 wc.iAND(Order_DetailsTable.OrderID, BaseFilter.ComparisonOperator.EQUAL_TO, CType(OrdersTableControlRow1.GetRecord(),BaseOrdersRecord).OrderID.ToString())
+                searchCriteria.AddElement(Order_DetailsTable.OrderID.InternalName, CType(OrdersTableControlRow1.GetRecord(),BaseOrdersRecord).OrderID.ToString())
             Else 
                 ' Without a parent row or its OrderID, the query is marked not to run and LoadData
                 ' shows an empty table.
@@ -342,10 +343,9 @@ Public Class BaseOrder_DetailsTableControl
             '  word separators to figure out if any of the words in the resultItem begin with the search string. 
             ' If a match is found, then we set the position to this match and proceed like we had an anywhere search.
             If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not pos = 0 Then 
-                ' Separators and prefixText are joined into one regex pattern, so both are read as
-                ' regex syntax. The match index points at the separator before the word, not at
-                ' the word.
-                Dim autoTypeRegexPattern = new System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                ' Separators are read as regex syntax, while prefixText is escaped to match literally.
+                ' The match index points at the separator before the word, not at the word.
+                Dim autoTypeRegexPattern = new System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If autoTypeRegexPattern.IsMatch(resultItem) Then
                     pos = autoTypeRegexPattern.Match(resultItem).Index
                     foundAndSkipped = True ' This ensures that things are executed in exactly the same way as if the whole string was searched.
@@ -353,7 +353,7 @@ Public Class BaseOrder_DetailsTableControl
                 ' If the beginning of the first word does not match the prefixText, then check if the first word contains special characters. 
                 ' If it does, then check if it matches regardless of these special characters.
                 If Not resultItem(pos).ToString = " " Then
-                    Dim autoTypeRegexPattern_withoutSpecialCharacters = new System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators &  prefixText, RegexOptions.IgnoreCase)
+                    Dim autoTypeRegexPattern_withoutSpecialCharacters = new System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators &  System.Text.RegularExpressions.Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If autoTypeRegexPattern_withoutSpecialCharacters.IsMatch(resultItem) Then
                         pos = autoTypeRegexPattern_withoutSpecialCharacters.Match(resultItem).Index
                         foundAndSkipped = True ' This ensures that things are executed in exactly the same way as if the whole string was searched.
@@ -366,7 +366,7 @@ Public Class BaseOrder_DetailsTableControl
             If pos = 0 Or foundAndSkipped Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then 
                 ' Append "..." at begin or end if required - depending on where the search string was found in the resultItem.
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                    Dim autoTypeRegexPattern_withoutSpecialCharacters = new System.Text.RegularExpressions.Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim autoTypeRegexPattern_withoutSpecialCharacters = new System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If autoTypeRegexPattern_withoutSpecialCharacters.IsMatch(resultItem) Then
                             pos = autoTypeRegexPattern_withoutSpecialCharacters.Match(resultItem).Index
@@ -399,7 +399,7 @@ Public Class BaseOrder_DetailsTableControl
                         result = resultItem
                     Else ' Next, see if we have a near match for width of column as is
                         If pos + Len(prefixText) = ColumnLength Then
-                            result = "..." & resultItem.Substring(pos - ColumnLength, pos)
+                            result = resultItem.Substring(0, ColumnLength) & "..."
                         Else
                             ' matched search text so close to end of string that there is less than half columnLength left?
                             If Len(resultItem) - pos < length Then
@@ -458,7 +458,7 @@ Public Class BaseOrder_DetailsTableControl
                 ' line is shown, keeping a trailing "..." if there was one.
                 Dim regex = new System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
                 Dim crIndex = -1
-                If regex.IsMatch(result, tmpPos)
+                If tmpPos > -1 AndAlso regex.IsMatch(result, tmpPos)
                     crIndex = regex.Match(result, tmpPos).Index
                 End If
 
@@ -474,7 +474,7 @@ Public Class BaseOrder_DetailsTableControl
                 ' Text up to and including that break is dropped.
                 Dim regex1 = new System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 Dim crIndex1 = -1
-                If regex1.IsMatch(result, tmpPos)
+                If tmpPos > -1 AndAlso regex1.IsMatch(result, tmpPos)
                     crIndex1 = regex1.Match(result, tmpPos).Index
                 End If
 
@@ -486,7 +486,7 @@ Public Class BaseOrder_DetailsTableControl
                     End If
                 End If
 
-                If Not result Is Nothing AndAlso Not resultList.Contains(result) Then
+                If Not result Is Nothing AndAlso Not resultList.Contains("""" & result & """") Then
                     ' Stored wrapped in double quotes. The function returns True only when an
                     ' entry is added here.
                     resultList.Add("""" & result & """")
