@@ -484,9 +484,9 @@ Public Class BaseProductsTableControl
             '''         so that the word separators decide where a word begins.
             ''' 
             Dim WordStartMatchString As System.Text.RegularExpressions.Regex
-            ' AutoTypeAheadWordSeparators and prefixText are joined into a regex pattern without
-            ' escaping, so regex characters in either act as pattern syntax.
-            WordStartMatchString = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            ' AutoTypeAheadWordSeparators is used as regex pattern syntax, while prefixText is
+            ' escaped so that its characters match literally.
+            WordStartMatchString = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             If WordStartMatchString.IsMatch(resultItem) Then
                 startIndex = WordStartMatchString.Match(resultItem).Index
                 foundMatch = True
@@ -494,7 +494,7 @@ Public Class BaseProductsTableControl
             ' this substring shouldn't be necessary, but will leave just in case
             If Not resultItem.Chars(startIndex).ToString = " " Then
                 Dim WordPartialMatchString As System.Text.RegularExpressions.Regex
-                WordPartialMatchString = New System.Text.RegularExpressions.Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                WordPartialMatchString = New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If WordPartialMatchString.IsMatch(resultItem) Then
                     startIndex = WordPartialMatchString.Match(resultItem).Index
                     foundMatch = True
@@ -520,7 +520,7 @@ Public Class BaseProductsTableControl
             ''' 
             If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
                 Dim startAtPartialWordMatch As System.Text.RegularExpressions.Regex
-                startAtPartialWordMatch = New System.Text.RegularExpressions.Regex("\\S*" & prefixText, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                startAtPartialWordMatch = New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso startAtPartialWordMatch.IsMatch(resultItem) Then
                     startIndex = startAtPartialWordMatch.Match(resultItem).Index
                     foundMatch = True
@@ -550,9 +550,9 @@ Public Class BaseProductsTableControl
                     displayString = resultItem
                 Else
                     If (startIndex + Len(prefixText)) = columnLength Then
-                        displayString = "..." & resultItem.Substring(startIndex - columnLength, startIndex)
+                        displayString = resultItem.Substring(0, columnLength) & "..."
                     ElseIf Len(resultItem) - startIndex < midpoint Then 'show the end
-                        displayString = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                        displayString = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                     ElseIf startIndex <= midpoint Then
                         displayString = resultItem.Substring(0, columnLength) & "..."
                     Else 'startIndex is more than midpoint
@@ -599,7 +599,7 @@ Public Class BaseProductsTableControl
             Dim newLineSearchExp As System.Text.RegularExpressions.Regex
             newLineSearchExp = New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             firstLineIndex = -1
-            If (newLineSearchExp.IsMatch(displayString, midStartIndex)) Then
+            If (midStartIndex > -1 AndAlso newLineSearchExp.IsMatch(displayString, midStartIndex)) Then
                 firstLineIndex = newLineSearchExp.Match(displayString, midStartIndex).Index
             End If
             If (firstLineIndex > -1) Then
@@ -612,7 +612,7 @@ Public Class BaseProductsTableControl
             Dim newLineSearchExpBeginning As System.Text.RegularExpressions.Regex
             newLineSearchExpBeginning = New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
             lastLineIndex = -1
-            If (newLineSearchExpBeginning.IsMatch(displayString, midStartIndex)) Then
+            If (midStartIndex > -1 AndAlso newLineSearchExpBeginning.IsMatch(displayString, midStartIndex)) Then
                 lastLineIndex = newLineSearchExpBeginning.Match(displayString, midStartIndex).Index
             End If
             If (lastLineIndex > -1) Then
@@ -626,7 +626,7 @@ Public Class BaseProductsTableControl
             ''' Only add the result (displayString), if it was found to actually be a valid element (not null) and
             ''' it is not equal to a displayString already in the list.
             '''
-            If displayString IsNot Nothing AndAlso Not resultList.Contains(displayString) Then
+            If displayString IsNot Nothing AndAlso Not resultList.Contains("""" & displayString & """") Then
                 ' Entries are stored wrapped in double quotes, e.g. Chai tea becomes "Chai tea".
                 resultList.Add("""" & displayString & """")
                 addElement = True
