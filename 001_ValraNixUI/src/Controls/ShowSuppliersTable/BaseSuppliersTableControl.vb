@@ -601,8 +601,8 @@ Public Class BaseSuppliersTableControl
             If searchText.StartsWith("...") Then
                 sval = searchText.Substring(3, searchText.Length - 3)
             End If
-            If searchText.EndsWith("...") Then
-                sval = searchText.Substring(0, searchText.Length - 3)
+            If sval.EndsWith("...") Then
+                sval = sval.Substring(0, sval.Length - 3)
             End If
             ' Surrounding spaces are dropped; text made only of spaces adds no search condition.
             sval = sval.Trim
@@ -724,7 +724,7 @@ Public Class BaseSuppliersTableControl
             ' separator character directly before the prefix, and the index becomes the
             ' separator's, one before the word. For "Supervisor-Enterprise Systems" and "Sys" the
             ' match is " Sys" at 21, the space before "Systems".
-            Dim regEx As New Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+            Dim regEx As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
 
             If (regEx.IsMatch(resultItem)) Then
                     
@@ -743,7 +743,7 @@ Public Class BaseSuppliersTableControl
         
                
             If (resultItem(index).ToString() <> " ") Then
-                Dim nonSpacesBeforeWordSeparatorRegEx As New Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim nonSpacesBeforeWordSeparatorRegEx As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
 
 
                 If (nonSpacesBeforeWordSeparatorRegEx.IsMatch(resultItem)) Then
@@ -765,7 +765,7 @@ Public Class BaseSuppliersTableControl
             If (StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
 
                 ' '\\S*" & prefixText(this resulted in indexes for both "somevalue" and "somevalue2" as the search text is "somevalue"
-                Dim nonSpacesBeforePrefixText As New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                Dim nonSpacesBeforePrefixText As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
 
                 ' If anywhere in string option is selected  find the index of the prefix text in middle words 
                 ' For example if city name is "San Francisco" and user enters "fran" as the prefix text, code below would find Francisco
@@ -804,12 +804,12 @@ Public Class BaseSuppliersTableControl
                     stringToShow = resultItem
                 ElseIf (index + Len(prefixText) = columnLength) Then
                     ' If the search string is at the end of the display window, show maximum number of characters concluding with search string
-                    ' Adding 3 in the end to show "..." to indicate there is other information in the string before search string
-                    stringToShow = "..." & resultItem.Substring(index - columnLength, index)
+                    ' Adding 3 in the end to show "..." to indicate there is other information in the string after search string
+                    stringToShow = resultItem.Substring(0, columnLength) & "..."
                 ElseIf (Len(resultItem) - index) < maxCharsAfterOrBeforePrefixText Then
                     ' If search string in is in the end show maximum number of Characters from end
                     ' Adding 3 in the start to show "..." to indicate there is other information in the string before prefix text
-                    stringToShow = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                    stringToShow = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                 
                 ElseIf (index <= maxCharsAfterOrBeforePrefixText) Then
                     stringToShow = resultItem.Substring(0, columnLength) & "..."
@@ -869,7 +869,7 @@ Public Class BaseSuppliersTableControl
 
             ' The forward search from the prefix position finds the first CRLF or LF after it. A
             ' trailing "..." is kept if the window already ended with one.
-            If (carriageReturnRegEx.IsMatch(stringToShow, carriageReturnChar)) Then
+            If (carriageReturnChar > -1 AndAlso carriageReturnRegEx.IsMatch(stringToShow, carriageReturnChar)) Then
                 firstIndex = carriageReturnRegEx.Match(stringToShow, carriageReturnChar).Index
             End If 
 
@@ -888,7 +888,7 @@ Public Class BaseSuppliersTableControl
             Dim SearchCarriageReturnRegEx As New Regex("(" & ControlChars.CrLf & "|" & ControlChars.Lf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             Dim lastIndex As Integer = -1
 
-            If (SearchCarriageReturnRegEx.IsMatch(stringToShow, carriageReturnChar)) Then            
+            If (carriageReturnChar > -1 AndAlso SearchCarriageReturnRegEx.IsMatch(stringToShow, carriageReturnChar)) Then            
                 lastIndex = SearchCarriageReturnRegEx.Match(stringToShow, carriageReturnChar).Index
             End If
  
@@ -905,7 +905,7 @@ Public Class BaseSuppliersTableControl
  
                 
             ' If found text is already added to the list then dont add it again, string may get repeated if same string is found multiple time in the text
-            If (stringToShow IsNot Nothing AndAlso Not resultList.Contains(stringToShow)) Then
+            If (stringToShow IsNot Nothing AndAlso Not resultList.Contains("""" & stringToShow & """")) Then
                 ' Add column that caused the match to the results. This way the user can see why this
                 ' particular row is being displayed
                 resultList.Add("""" & stringToShow & """")
