@@ -190,7 +190,7 @@ Public Class EmailProductsTable
 
     
     Public Shared Function GetImage_Base(tableName As String, recordID As String, columnName As String, title As String, persist As Boolean, popupWindowHeight As Integer, popupWindowWidth As Integer, popupWindowScrollBar As Boolean) As Object()
-      Dim data As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+      Dim data As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & HttpUtility.HtmlAttributeEncode(recordID) & """/>"
       Return New Object() {title, data, persist, popupWindowWidth, popupWindowHeight, popupWindowScrollBar, Nothing}
     End Function
 
