@@ -165,7 +165,7 @@ Partial Public Class PrintCustomers
                 ByVal popupWindowHeight As Integer, _
                 ByVal popupWindowWidth As Integer, ByVal popupWindowScrollBar As Boolean) As Object()
 
-        Dim fieldValue As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+        Dim fieldValue As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & HttpUtility.HtmlAttributeEncode(recordID) & """/>"
 
         Return (New Object() {title, _
                         fieldValue, _
