@@ -172,7 +172,7 @@ Public Partial Class SearchAndShowCustomersTable
             ByVal popupWindowScrollBar As Boolean) As Object()
         Dim content As String
         Dim values As Object()
-        content = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+        content = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & HttpUtility.HtmlAttributeEncode(recordID) & """/>"
 
         ReDim values(6)
         values(0) = title
