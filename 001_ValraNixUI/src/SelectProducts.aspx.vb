@@ -202,7 +202,7 @@ Public Class SelectProducts
                                                ByVal popupWindowWidth As Integer, _
                                                ByVal popupWindowScrollBar As Boolean) As Object()
 
-        Dim value As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" + tableName + "&Field=" + columnName + "&Record=" + recordID + """/>"
+        Dim value As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" + System.Web.HttpUtility.HtmlAttributeEncode(tableName) + "&Field=" + System.Web.HttpUtility.HtmlAttributeEncode(columnName) + "&Record=" + System.Web.HttpUtility.HtmlAttributeEncode(recordID) + """/>"
 
         Dim result() As Object = {title, value, persist, popupWindowWidth, popupWindowHeight, popupWindowScrollBar, Nothing}
 
