@@ -203,7 +203,7 @@ Public Class ShowOrdersTableInTable
         End Function
         
         Public Shared Function GetImage_Base(ByVal tableName AS String, ByVal recordID As String, ByVal columnName As String, ByVal title As String, ByVal persist as Boolean, ByVal popupWindowHeight As System.Int32, ByVal popupWindowWidth As System.Int32, ByVal popupWindowScrollBar As Boolean) As Object()
-            Dim fieldValue as String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+            Dim fieldValue as String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & System.Web.HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & System.Web.HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & System.Web.HttpUtility.HtmlAttributeEncode(recordID) & """/>"
             Return New Object(6) {title, fieldValue, persist, popupWindowWidth, popupWindowHeight, popupWindowScrollBar, Nothing}
         End Function
         
