@@ -734,12 +734,14 @@ Public Class BaseOrdersTable
 	''' Test for the existence of a record in the Orders table by a composite primary key.
 	''' </summary>
 	Public Shared Overloads Function DoesRecordExist(kv As KeyValue) As Boolean
-			' Existence is decided only by whether GetRecord throws. Any exception, including
-			' a connection or SQL failure, yields False. A Nothing result without an exception
-			' yields True.
+			' Existence is decided only by whether GetRecord throws. A database error from a
+			' connection or SQL failure is passed on to the caller. Any other exception yields
+			' False. A Nothing result without an exception yields True.
 			Dim ret As Boolean = True
 			Try
 				GetRecord(kv, False)
+			Catch ex As System.Data.Common.DbException
+				Throw
 			Catch ex As Exception
 				ret = False
 			End Try
