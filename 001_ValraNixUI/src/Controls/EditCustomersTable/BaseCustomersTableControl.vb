@@ -352,8 +352,8 @@ Public Class BaseCustomersTableControl
               If searchText.StartsWith("...") Then
                   formatedSearchString = searchText.Substring(3, searchText.Length - 3)
               End If
-              If searchText.EndsWith("...") Then
-                  formatedSearchString = searchText.Substring(0, searchText.Length - 3)
+              If formatedSearchString.EndsWith("...") Then
+                  formatedSearchString = formatedSearchString.Substring(0, formatedSearchString.Length - 3)
               End If
               formatedSearchString = formatedSearchString.Trim()
 
@@ -491,13 +491,13 @@ Public Class BaseCustomersTableControl
 
       If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And Not (indexOfSearchkey = 0) Then
 
-        Dim regex_StartsWith As Regex = new Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+        Dim regex_StartsWith As Regex = new Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
         If regex_StartsWith.IsMatch(resultItem) Then
           indexOfSearchkey = regex_StartsWith.Match(resultItem).Index
           StartsWith = True
         End If
         If resultItem.Chars(indexOfSearchkey).ToString() <> " " Then
-          Dim regex_StartsWith_WithSearchText As Regex = new Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+          Dim regex_StartsWith_WithSearchText As Regex = new Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
           If regex_StartsWith_WithSearchText.IsMatch(resultItem) Then
             indexOfSearchkey = regex_StartsWith_WithSearchText.Match(resultItem).Index
             StartsWith = True
@@ -510,7 +510,7 @@ Public Class BaseCustomersTableControl
 
         If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
 
-          Dim regex_BeginsWith As Regex = new Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+          Dim regex_BeginsWith As Regex = new Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
           If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) AndAlso regex_BeginsWith.IsMatch(resultItem) Then
             indexOfSearchkey = regex_BeginsWith.Match(resultItem).Index
             StartsWith = True
@@ -535,10 +535,10 @@ Public Class BaseCustomersTableControl
             suggestion = resultItem
           Else
             If indexOfSearchkey + Len(prefixText) = columnLength
-              suggestion = "..." & resultItem.Substring(indexOfSearchkey - columnLength, indexOfSearchkey)
+              suggestion = resultItem.Substring(0, columnLength) & "..."
             Else
               If Len(resultItem) - indexOfSearchkey < searchKeyLengthToDisplay Then
-                suggestion = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                suggestion = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
               Else
                 If indexOfSearchkey <= searchKeyLengthToDisplay
                   suggestion = resultItem.Substring(0, columnLength) & "..."
@@ -578,7 +578,7 @@ Public Class BaseCustomersTableControl
         Dim StartIndexOfPrefixText As Integer = suggestion.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
         Dim regex_NewLineForward As Regex = new Regex("(\r\n|\n)", RegexOptions.IgnoreCase)
         Dim positionOfNewLine_ForwardSearch As Integer = -1
-        If regex_NewLineForward.IsMatch(suggestion, StartIndexOfPrefixText) Then
+        If StartIndexOfPrefixText >= 0 AndAlso regex_NewLineForward.IsMatch(suggestion, StartIndexOfPrefixText) Then
           positionOfNewLine_ForwardSearch = regex_NewLineForward.Match(suggestion, StartIndexOfPrefixText).Index
         End If
 
@@ -592,7 +592,7 @@ Public Class BaseCustomersTableControl
 
         Dim regex_NewLineBackWard As Regex = new Regex("(\r\n|\n)", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
         Dim positionOfNewLine_BackwardSearch As Integer = -1
-        If regex_NewLineBackWard.IsMatch(suggestion, StartIndexOfPrefixText) Then
+        If StartIndexOfPrefixText >= 0 AndAlso regex_NewLineBackWard.IsMatch(suggestion, StartIndexOfPrefixText) Then
           positionOfNewLine_BackwardSearch = regex_NewLineBackWard.Match(suggestion, StartIndexOfPrefixText).Index
         End If
 
