@@ -471,7 +471,7 @@ Public Class BaseEmployeesTableControl
             
             ' 1) Find match in starting of words inside string 
             If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And currentLen <> 0) Then
-                regexpStr = AutoTypeAheadWordSeparators + prefixText
+                regexpStr = AutoTypeAheadWordSeparators + Regex.Escape(prefixText)
                 regexStatic = New Regex(regexpStr, RegexOptions.IgnoreCase)
                 If (regexStatic.IsMatch(resultItem)) Then
                     currentLen = regexStatic.Match(resultItem).Index
@@ -480,7 +480,7 @@ Public Class BaseEmployeesTableControl
                 If (Not resultItem.Chars(currentLen).ToString() = " ") Then
                     ' For case "... District of Columbia"
                     ' We need to do one more level match to find out "of" in "of Columbia". In other words, we treat "of" as part of "Columbia"
-                    regexpStr = "\\S*" + AutoTypeAheadWordSeparators + prefixText
+                    regexpStr = "\S*" + AutoTypeAheadWordSeparators + Regex.Escape(prefixText)
                     r = New Regex(regexpStr, RegexOptions.IgnoreCase)
                     If r.IsMatch(resultItem) Then
                         currentLen = r.Match(resultItem).Index
@@ -496,7 +496,7 @@ Public Class BaseEmployeesTableControl
                 ' FormatSuggestions using options for displaying suggestions according to user's selection
                 ' Choose first n characters
                 If (StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")) Then
-                    regexpStr = "\\S*" + prefixText
+                    regexpStr = "\S*" + Regex.Escape(prefixText)
                     If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
                         ' Find the matching string
                         r = New Regex(regexpStr, RegexOptions.IgnoreCase)
@@ -530,9 +530,9 @@ Public Class BaseEmployeesTableControl
                     If (Len(resultItem) <= columnLength) Then
                         resultstring = resultItem
                     Else If ((currentLen + Len(prefixText)) = columnLength) Then
-                        resultstring = "..." + resultItem.Substring(currentLen - columnLength, currentLen)
+                        resultstring = resultItem.Substring(0, columnLength) + "..."
                     Else If ((Len(resultItem) - currentLen) < n) Then
-                        resultstring = "..." + resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                        resultstring = "..." + resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                     Else If (currentLen <= n) Then
                         resultstring = resultItem.Substring(0, columnLength) + "..."
                     Else
@@ -580,7 +580,7 @@ Public Class BaseEmployeesTableControl
                 ' if the text had one.
                 regexStatic = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
                 Dim beginning As Integer = -1
-                If regexStatic.IsMatch(resultstring, currentLenInResult) Then
+                If currentLenInResult > -1 AndAlso regexStatic.IsMatch(resultstring, currentLenInResult) Then
                     beginning = regexStatic.Match(resultstring, currentLenInResult).Index
                 End If
                 If beginning > -1 Then
@@ -597,7 +597,7 @@ Public Class BaseEmployeesTableControl
                 ' Searching right to left finds the last line break before the match. Only the
                 ' text after it is kept.
                 regexStatic = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-                If (regexStatic.IsMatch(resultstring, currentLenInResult)) Then
+                If (currentLenInResult > -1 AndAlso regexStatic.IsMatch(resultstring, currentLenInResult)) Then
                     ending = regexStatic.Match(resultstring, currentLenInResult).Index
                 End If
 
