@@ -666,16 +666,15 @@ Public Class BaseShippersRecordControl
           ' does not occur in resultItem.
           Dim indexAutoTypeAheadSearch As Integer = resultItem.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture).IndexOf(prefixText.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture))
           If (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And indexAutoTypeAheadSearch <> 0) Then
-            ' prefixText is placed into the pattern as-is, so any regex characters in it act as
-            ' pattern syntax, not literal text.
-            Dim autoTypeAheadWordMatchRegex As Regex = new Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+            ' prefixText is escaped, so any regex characters in it match as literal text.
+            Dim autoTypeAheadWordMatchRegex As Regex = new Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
             If autoTypeAheadWordMatchRegex.IsMatch(resultItem) Then
               indexAutoTypeAheadSearch = autoTypeAheadWordMatchRegex.Match(resultItem).Index
               searchTermFound = true
             End If
 
             If resultItem(indexAutoTypeAheadSearch).ToString() <> " "
-              Dim searchTermMatch As Regex = new Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText , RegexOptions.IgnoreCase)
+              Dim searchTermMatch As Regex = new Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText) , RegexOptions.IgnoreCase)
               If searchTermMatch.IsMatch(resultItem) 'search term present in the middle of the resultItem
                 indexAutoTypeAheadSearch = searchTermMatch.Match(resultItem).Index
                 searchTermFound = true
@@ -688,7 +687,7 @@ Public Class BaseShippersRecordControl
           If (indexAutoTypeAheadSearch = 0 Or searchTermFound Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) Then
             'If start or word or within the matched string; or AutoTypeAheadSearch is set to "AnywhereInString"
             If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                  Dim autoTypeAheadMatchRegex As Regex = new Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                  Dim autoTypeAheadMatchRegex As Regex = new Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                   If (BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso autoTypeAheadMatchRegex.IsMatch(resultItem)) Then
                     indexAutoTypeAheadSearch = autoTypeAheadMatchRegex.Match(resultItem).Index
                     searchTermFound = true
@@ -724,7 +723,7 @@ Public Class BaseShippersRecordControl
                   Else
                     If indexAutoTypeAheadSearch + len(prefixText) = columnLength Then
                         'if search index from start to end is less than the column size
-                        val = "..." & resultItem.Substring(indexAutoTypeAheadSearch-columnLength, indexAutoTypeAheadSearch)
+                        val = resultItem.Substring(0, columnLength) & "..."
                     Else
                       ' A match near the end shows the last columnLength characters. A match near
                       ' the start shows the first columnLength characters. Otherwise the window
@@ -776,7 +775,7 @@ Public Class BaseShippersRecordControl
               ' text.
               Dim newLinefound As Regex = new Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
               Dim minVal As Integer = -1
-              If newLinefound.IsMatch(val, idx) Then
+              If idx > -1 AndAlso newLinefound.IsMatch(val, idx) Then
                     ' The text is cut at the first line break after the match, keeping a trailing
                     ' "..." if one was there.
                     minVal = newLinefound.Match(val, idx).Index
@@ -792,7 +791,7 @@ Public Class BaseShippersRecordControl
               ' RightToLeft from the match position finds the last line break before it, so only
               ' the line holding the match remains.
               Dim newLinefindLast As Regex = new Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-              If newLinefindLast.IsMatch(val, idx) Then
+              If idx > -1 AndAlso newLinefindLast.IsMatch(val, idx) Then
                     maxVal = newLinefindLast.Match(val, idx).Index
               End If
               If maxVal > -1 Then
