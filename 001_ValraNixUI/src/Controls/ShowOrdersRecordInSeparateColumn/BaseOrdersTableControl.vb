@@ -488,8 +488,8 @@ Public Class BaseOrdersTableControl
                 If searchText.StartsWith("...") Then
                    t = searchText.Substring(3, searchText.Length - 3)
                 End If
-				If searchText.EndsWith("...") Then
-                   t = searchText.Substring(0, searchText.Length - 3)
+				If t.EndsWith("...") Then
+                   t = t.Substring(0, t.Length - 3)
                 End If
                 t = t.Trim()
 
@@ -624,13 +624,13 @@ Public Class BaseOrdersTableControl
             ' In word-start mode a match that is not at position 0 is moved to the nearest match
             ' that follows a separator. Only such matches count as words.
             If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And idx <> 0)
-                Dim keyRegex As Regex = new Regex(AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                Dim keyRegex As Regex = new Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If (keyRegex.IsMatch(resultItem))
                    idx = keyRegex.Match(resultItem).Index
                    wordMatches = True
                 End If
                 If (resultItem(idx).ToString() <> " ")
-                    Dim keyRegex2 As Regex = new Regex("\\S*" & AutoTypeAheadWordSeparators & prefixText, RegexOptions.IgnoreCase)
+                    Dim keyRegex2 As Regex = new Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If (keyRegex2.IsMatch(resultItem))
                        idx = keyRegex2.Match(resultItem).Index
                        wordMatches = True
@@ -643,7 +643,7 @@ Public Class BaseOrdersTableControl
             If (idx = 0 Or wordMatches Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring"))
 
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring")
-                    Dim seekRegex As Regex = new Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim seekRegex As Regex = new Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") 
                        If seekRegex.IsMatch(resultItem)
                            idx = seekRegex.Match(resultItem).Index
@@ -675,9 +675,9 @@ Public Class BaseOrdersTableControl
                     If Len(resultItem) <= columnLength
                        match2 = resultItem
                     ElseIf idx + Len(prefixText) = columnLength
-                       match2 = "..." & resultItem.Substring(idx - columnLength, idx)
+                       match2 = resultItem.Substring(0, columnLength) & "..."
                     ElseIf Len(resultItem) - idx < rightAlign
-                       match2 = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                       match2 = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                     ElseIf idx <= rightAlign
                        match2 = resultItem.Substring(0, columnLength) & "..."
                     Else
@@ -715,7 +715,7 @@ Public Class BaseOrdersTableControl
                 Dim j As Integer = match2.IndexOf(prefixText, System.StringComparison.CurrentCultureIgnoreCase)
                 Dim newlineRegex As Regex = new Regex("(" & ChrW(13) & ChrW(10) & "|" & ChrW(10) & ")", RegexOptions.IgnoreCase)
                 Dim m As Integer = -1
-                If newlineRegex.IsMatch(match2, j)
+                If j > -1 AndAlso newlineRegex.IsMatch(match2, j)
                    m = newlineRegex.Match(match2, j).Index
                 End If
                 If m > -1
@@ -727,7 +727,7 @@ Public Class BaseOrdersTableControl
                 End If
                 Dim backNewlineRegex As Regex = new Regex("(" & ChrW(13) & ChrW(10) & "|" & ChrW(10) & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft  )
                 Dim n As Integer = -1
-                If backNewlineRegex.IsMatch(match2, j)
+                If j > -1 AndAlso backNewlineRegex.IsMatch(match2, j)
                    n = backNewlineRegex.Match(match2, j).Index
                 End If
                 If n > -1
