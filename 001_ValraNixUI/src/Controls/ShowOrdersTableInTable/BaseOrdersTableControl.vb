@@ -278,8 +278,8 @@ Public Class BaseOrdersTableControl
                 If (searchText.StartsWith("...")) Then
                     formatedSearchValue = searchText.Substring(3, (searchText.Length - 3))
                 End If
-                If (searchText.EndsWith("...")) Then
-                    formatedSearchValue = searchText.Substring(0, (searchText.Length - 3))
+                If (formatedSearchValue.EndsWith("...")) Then
+                    formatedSearchValue = formatedSearchValue.Substring(0, (formatedSearchValue.Length - 3))
                 End If
                     formatedSearchValue = formatedSearchValue.Trim()
                 If (Utils.MiscUtils.IsValueSelected(formatedSearchValue)) Then
@@ -376,13 +376,13 @@ Public Class BaseOrdersTableControl
             Dim addSuggestion As Boolean = False
             Dim filteredResult As Boolean = False
             If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And searchIndex <> 0) Then
-                Dim expression As New Regex(AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
+                Dim expression As New Regex(AutoTypeAheadWordSeparators + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                 If expression.IsMatch(resultItem) Then
                     searchIndex = expression.Match(resultItem).Index
                     matchIsAtWordBeginning = True
                 End If
                 If resultItem(searchIndex).ToString() <> " " Then
-                    Dim wordStartExp As New Regex("\\S*" + AutoTypeAheadWordSeparators + prefixText, RegexOptions.IgnoreCase)
+                    Dim wordStartExp As New Regex("\S*" + AutoTypeAheadWordSeparators + Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If wordStartExp.IsMatch(resultItem) Then
                         searchIndex = wordStartExp.Match(resultItem).Index
                         matchIsAtWordBeginning = True
@@ -391,7 +391,7 @@ Public Class BaseOrdersTableControl
             End If
             If searchIndex = 0 Or matchIsAtWordBeginning Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then 'Display name starting from the first occurence of the searchstring in the resultItem
-                    Dim R3 As New Regex("\\S*" & prefixText, RegexOptions.IgnoreCase)
+                    Dim R3 As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                         If R3.IsMatch(resultItem) Then
                             searchIndex = R3.Match(resultItem).Index
@@ -417,9 +417,9 @@ Public Class BaseOrdersTableControl
                         searchResult = resultItem
                     Else
                         If (searchIndex + Len(prefixText)) = columnLength Then
-                            searchResult = "..." & resultItem.Substring(searchIndex - columnLength, searchIndex)
+                            searchResult = resultItem.Substring(0, columnLength) & "..."
                         ElseIf (Len(resultItem) - searchIndex) < padding Then
-                            searchResult = "..." & resultItem.Substring(Len(resultItem) - columnLength, Len(resultItem))
+                            searchResult = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                         ElseIf searchIndex <= padding Then
                             searchResult = resultItem.Substring(0, columnLength) & "..."
                         Else
@@ -453,7 +453,7 @@ Public Class BaseOrdersTableControl
                 Dim resultItemSearchStringIndex As Integer = searchResult.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim nextCrLfFromSearchString As Integer = -1
                 Dim R4 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
-                If R4.IsMatch(searchResult, resultItemSearchStringIndex) Then
+                If resultItemSearchStringIndex > -1 AndAlso R4.IsMatch(searchResult, resultItemSearchStringIndex) Then
                     nextCrLfFromSearchString = R4.Match(searchResult, resultItemSearchStringIndex).Index
                 End If
                 If nextCrLfFromSearchString > -1 Then
@@ -465,7 +465,7 @@ Public Class BaseOrdersTableControl
                 End If
                 Dim lastCrLfFromSearchString As Integer = -1
                 Dim R5 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-                If R5.IsMatch(searchResult, resultItemSearchStringIndex) Then
+                If resultItemSearchStringIndex > -1 AndAlso R5.IsMatch(searchResult, resultItemSearchStringIndex) Then
                     lastCrLfFromSearchString = R5.Match(searchResult, resultItemSearchStringIndex).Index
                 End If
                 If lastCrLfFromSearchString > -1 Then
