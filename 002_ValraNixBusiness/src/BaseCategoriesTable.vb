@@ -908,6 +908,8 @@ Public Class BaseCategoriesTable
         Dim recExists As Boolean = True
         Try
             GetRecord(kv, False)
+        Catch e As System.Data.Common.DbException
+            Throw
         Catch e As Exception
             recExists = False
         End Try

@@ -470,13 +470,14 @@ Public Class BaseCustomersTable
 	End Sub
 
 	''' <summary>
-	''' Any exception from the lookup gives False, not only a missing key, so a failed query also
-	''' reads as an absent record.
+	''' A database error is passed on. Any other exception from the lookup gives False.
 	''' </summary>
 	Public Shared Function DoesRecordExist(ByVal kv As KeyValue) As Boolean
 		DoesRecordExist = True
 		Try
 			GetRecord(kv, false)
+		Catch ex As System.Data.Common.DbException
+			Throw
 		Catch ex As Exception
 			DoesRecordExist = False
 		End Try

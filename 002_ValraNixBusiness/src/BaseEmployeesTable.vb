@@ -566,8 +566,7 @@ Public Class BaseEmployeesTable
     End Sub
     
     ''' <summary>
-    ''' Any exception during the lookup gives False, including failures unrelated to the key, such
-    ''' as a connection error.
+    ''' A database error is passed on. Any other exception during the lookup gives False.
     ''' </summary>
     Public Shared Function DoesRecordExist(ByVal kv As KeyValue) As Boolean
         
@@ -575,6 +574,8 @@ Public Class BaseEmployeesTable
         
         Try
             GetRecord(kv, false)
+        Catch ex As System.Data.Common.DbException
+            Throw
         Catch ex As System.Exception
             recordExists = False
         End Try

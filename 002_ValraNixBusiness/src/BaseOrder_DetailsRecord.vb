@@ -683,11 +683,12 @@ Public Class BaseOrder_DetailsTable
     ' That's why the Insert() function will throw an exception if it tries to insert a record
     ' which logically exists.
     Public Shared Function DoesRecordExist(ByVal kv As KeyValue) As Boolean
-      ' Any exception from GetRecord yields False, not only a missing record. A failed connection
-      ' therefore also reads as "does not exist".
+      ' A database error is passed on. Any other exception from GetRecord yields False.
       Dim bRet As Boolean = True
       Try
         GetRecord(kv, False)
+      Catch ex As System.Data.Common.DbException
+        Throw
       Catch ex As Exception
         bRet = False
       End Try

@@ -416,11 +416,13 @@ Public Class BaseProductsTable
 
   '   Return True if a record specified by a KeyValue exists.
   Public Shared Function DoesRecordExist(ByVal kv As KeyValue) As Boolean
-    ' Any exception from the lookup counts as the record not existing, whatever its cause.
+    ' A database error is passed on. Any other exception counts as the record not existing.
     Dim bRecordExists As Boolean = True
 
     Try
       GetRecord(kv, False)
+    Catch ex As System.Data.Common.DbException
+      Throw
     Catch ex As Exception
       bRecordExists = False
     End Try

@@ -404,8 +404,10 @@ Public Class BaseShippersTable
 		Try
 	 		' The record is loaded read-only (bMutable is false) only to test whether it exists.
 	 		GetRecord(kv, false)	  	
+	 	Catch e as System.Data.Common.DbException
+	 		Throw
 	 	Catch e as Exception
-	 		' Any exception counts as a missing record, including connection or query failures.
+	 		' Any other exception counts as a missing record.
 	 		bExists = False
 	 	End Try
 	 	return bExists

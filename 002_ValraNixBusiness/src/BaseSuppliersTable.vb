@@ -499,11 +499,12 @@ Public Class BaseSuppliersTable
     End Sub
 
     Public Shared Function DoesRecordExist(ByVal kv As KeyValue) As Boolean
-        ' Any exception from GetRecord yields False, not only a missing record, so a lost
-        ' connection looks like an absent row.
+        ' A database error is passed on. Any other exception from GetRecord yields False.
         DoesRecordExist = True
         Try
             GetRecord(kv, False)
+        Catch ex As System.Data.Common.DbException
+            Throw
         Catch ex As Exception
             DoesRecordExist = False
         End Try
