@@ -203,7 +203,7 @@ Public Class EditEmployeesTable
   ) As Object()
     Dim content As String
     Dim returnValue As Object()
-    content = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+    content = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & HttpUtility.HtmlAttributeEncode(recordID) & """/>"
     ReDim returnValue(6)
     returnValue(0) = title
     returnValue(1) = content

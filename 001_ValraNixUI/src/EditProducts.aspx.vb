@@ -143,7 +143,7 @@ End Function
 	
 Public Shared Function GetImage_Base (ByVal tableName As String, ByVal recordID As String, ByVal columnName As String, ByVal title As String, ByVal persist As Boolean, ByVal popupWindowHeight As Integer, ByVal popupWindowWidth As Integer, ByVal popupWindowScrollBar As Boolean) As Object()
 	Dim value As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & _
-		tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+		System.Web.HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & System.Web.HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & System.Web.HttpUtility.HtmlAttributeEncode(recordID) & """/>"
 	Return New Object() {title, value, persist, popupWindowWidth, popupWindowHeight, popupWindowScrollBar, Nothing}
 End Function
 #End Region

@@ -148,7 +148,7 @@ Public Class EditSuppliers
     End Function
       
     Public Shared Function GetImage_Base(ByVal tableName As String, ByVal recordID As String, ByVal columnName As String, ByVal title As String, ByVal persist As Boolean, ByVal popupWindowHeight As Integer, ByVal popupWindowWidth As Integer, ByVal popupWindowScrollBar As Boolean) As Object()
-            Dim recordData As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" + tableName + "&Field=" + columnName + "&Record=" + recordID + """/>"
+            Dim recordData As String = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" + System.Web.HttpUtility.HtmlAttributeEncode(tableName) + "&Field=" + System.Web.HttpUtility.HtmlAttributeEncode(columnName) + "&Record=" + System.Web.HttpUtility.HtmlAttributeEncode(recordID) + """/>"
             Dim fieldValue As Object() = {title, recordData, persist, popupWindowWidth, popupWindowHeight, popupWindowScrollBar, Nothing}
             Return fieldValue
     End Function

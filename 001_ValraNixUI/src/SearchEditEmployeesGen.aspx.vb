@@ -270,7 +270,7 @@ Public Class SearchEditEmployees
         , ByVal popupWindowScrollBar As Boolean) As Object()
         Dim content As String
         Dim returnValue As Object()
-        content = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+        content = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & System.Web.HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & System.Web.HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & System.Web.HttpUtility.HtmlAttributeEncode(recordID) & """/>"
         ReDim returnValue(6)
         returnValue(0) = title
         returnValue(1) = content

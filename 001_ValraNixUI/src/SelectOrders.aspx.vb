@@ -270,7 +270,7 @@ ByVal popupWindowWidth As Integer, ByVal popupWindowScrollBar As Boolean) As Obj
 
         Dim value As String
         Dim returnValue(6) As Object
-        value = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & tableName & "&Field=" & columnName & "&Record=" & recordID & """/>"
+        value = "<IMG src =""../Shared/ExportFieldValue.aspx?Table=" & System.Web.HttpUtility.HtmlAttributeEncode(tableName) & "&Field=" & System.Web.HttpUtility.HtmlAttributeEncode(columnName) & "&Record=" & System.Web.HttpUtility.HtmlAttributeEncode(recordID) & """/>"
     
         returnValue(0) = title
         returnValue(1) = value

@@ -199,7 +199,7 @@ Public Class ShowCategoriesTableInTable
   End Function
       
          Public Shared Function GetImage_Base(ByVal tableName As String, ByVal recordID As String, ByVal columnName As String, ByVal title As String, ByVal persist As Boolean, ByVal popupWindowHeight As Integer, ByVal popupWindowWidth As Integer, ByVal popupWindowScrollBar As Boolean) As Object()
-    Dim value As String = String.Format("<IMG src =""../Shared/ExportFieldValue.aspx?Table={0}&Field={1}&Record={2}""/>", tableName, columnName, recordID)
+    Dim value As String = String.Format("<IMG src =""../Shared/ExportFieldValue.aspx?Table={0}&Field={1}&Record={2}""/>", HttpUtility.HtmlAttributeEncode(tableName), HttpUtility.HtmlAttributeEncode(columnName), HttpUtility.HtmlAttributeEncode(recordID))
     Return New Object() {title, value, persist, popupWindowWidth, popupWindowHeight, popupWindowScrollBar, Nothing}
   End Function
       
