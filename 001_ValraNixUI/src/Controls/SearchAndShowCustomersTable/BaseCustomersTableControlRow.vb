@@ -256,37 +256,33 @@ End Sub
                 ' default instead.
                 If Not Me.DataSource Is Nothing AndAlso Me.DataSource.IsCreated Then
                 Dim foreignValue As String
-                ' The address is encoded once and used both in the href and as the link text,
+                ' The address is HTML-encoded in the href and in the link text,
                 ' because the Literal writes the whole string into the page as markup.
-                Dim emailValue As String = HttpUtility.HtmlEncode(EvaluateFormula("EmailAddress", Me.DataSource))
-                foreignValue = "<a href='mailto:" + emailValue + "'>" + emailValue + "</a>"
+                Dim emailValue As String = EvaluateFormula("EmailAddress", Me.DataSource)
+                foreignValue = "<a href='mailto:" + HttpUtility.HtmlEncode(emailValue) + "'>" + HttpUtility.HtmlEncode(emailValue) + "</a>"
                 
                 If (Not foreignValue Is Nothing) Then
                 
                     Dim maxLength As Integer = 100
                     
-                    Dim foreignValueLength As Integer = Len(foreignValue)
-                    ' Only links longer than 100 characters are HTML-encoded here, and their
-                    ' display length is capped at 100. A link of exactly 100 characters keeps its
-                    ' length, still reaches the popup branch below, and gets the "..." suffix.
+                    Dim foreignValueLength As Integer = Len(emailValue)
+                    ' The length is the bare address's, capped at 100. An address of exactly 100
+                    ' characters keeps its length, still reaches the popup branch below, and gets
+                    ' the "..." suffix.
                     If foreignValueLength > 100 Then
                        foreignValueLength = 100
-                       foreignValue = HttpUtility.HtmlEncode(foreignValue)
                     End If
                     
-                    If Len(foreignValue) >= maxLength Then
+                    If Len(emailValue) >= maxLength Then
                     
-                       ' When the link markup reaches 100 characters, a rollover popup anchor
-                       ' replaces it. The anchor shows only the first 100 characters,
+                       ' When the address reaches 100 characters, a rollover popup anchor
+                       ' replaces the link. The anchor shows only the first 100 characters,
                        ' display-encoded, and the full value is fetched by record ID on hover. The
-                       ' link wrapper adds 22 characters around two copies of the encoded address,
-                       ' so a 39-character address gives 22 + 78 = 100 and takes this branch,
-                       ' while a 38-character address gives 98 and stays a plain mailto link. The
                        ' ID is URL-encoded, and each backslash becomes four because the ID sits
                        ' inside a script string nested in another script string. Each of those two
                        ' levels removes one round of escaping.
                        foreignValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\"""  + HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") + "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" + _
-                        BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(foreignValue.Substring(0, foreignValueLength))
+                        BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(emailValue.Substring(0, foreignValueLength))
                         
                         If foreignValueLength = 100 Then
                            foreignValue += "..." + "</a>"
