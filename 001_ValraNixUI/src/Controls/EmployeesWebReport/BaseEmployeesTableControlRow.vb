@@ -361,8 +361,6 @@ Public Class BaseEmployeesTableControlRow
 			
             If Not Me.DataSource Is Nothing AndAlso Me.DataSource.NotesSpecified Then
                 Dim currentFormattedValue As String = Me.DataSource.Format(EmployeesTable.Notes)
-                
-                currentFormattedValue = HttpUtility.HtmlEncode(currentFormattedValue)
 
                 'handle the PopupWindow feature
                 If currentFormattedValue IsNot Nothing Then
@@ -389,9 +387,9 @@ Public Class BaseEmployeesTableControlRow
                         currentFormattedValue = BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(currentFormattedValue.Substring(0, textLength))
                         currentFormattedValue = currentFormattedValue & "..."
                     Else
-                        ' Notes shorter than 100 encoded characters get the same table wrapper
-                        ' without a popup.
-                        currentFormattedValue = "<table border=""0"" cellpadding=""0"" cellspacing=""0""><tr><td>" & currentFormattedValue & "</td></tr></table>"
+                        ' Notes shorter than 100 characters are encoded and get the same table
+                        ' wrapper without a popup.
+                        currentFormattedValue = "<table border=""0"" cellpadding=""0"" cellspacing=""0""><tr><td>" & HttpUtility.HtmlEncode(currentFormattedValue) & "</td></tr></table>"
                     End If
                 End If
                 'End PopupWindow
