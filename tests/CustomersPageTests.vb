@@ -47,13 +47,16 @@ Public Class CustomersPageTests
         b.Get("Customers/EditCustomersTable.aspx")
         b.Post(imageButton:=P & "CustomersAddButton")
         Dim n = Row(b, "")
-        b.Post(Form(n & "CustomerID", "NEWCO", n & "CompanyName", "New Company", Row(b, "ANATR") & "ContactName", "Ana Changed"), P & "CustomersSaveButton")
+        b.Post(Form(n & "CustomerID", "NEWCO", n & "CompanyName", "New Company", Row(b, "ANATR") & "ContactName", "Ana Changed",
+                    Row(b, "ANATR") & "EmailAddress", "ana.trujillo.sales-department@anatr.example"), P & "CustomersSaveButton")
         Assert.Contains("value=""New Company""", b.Html)
         b.Post(imageButton:=Row(b, "NEWCO") & "CustomersRowDeleteButton")
         b.Post(imageButton:=P & "CustomersSaveButton")
         b.Get("Customers/EditCustomersTable.aspx")
         Assert.Contains("value=""Ana Changed""", b.Html)
         Assert.DoesNotContain("NEWCO", b.Html)
+        b.Get("Customers/ShowCustomersTable.aspx")
+        Assert.Contains("<a href='mailto:ana.trujillo.sales-department@anatr.example'", b.Html)
     End Sub
 
     <Fact> Public Sub EditCustomersTable_RefusesAnEmptyRequiredField()

@@ -63,5 +63,7 @@ Public Class SharedPageTests
         Dim items = Regex.Matches(b.Html.Substring(b.Html.IndexOf("[")), """((?:[^""\\]|\\.)*)""").Cast(Of Match)().Select(Function(m) Regex.Unescape(m.Groups(1).Value).Trim(""""c, "."c, " "c)).ToList()
         Assert.NotEmpty(items)
         Assert.All(items, Sub(s) Assert.StartsWith("ber", s, StringComparison.OrdinalIgnoreCase))
+        b.PostJson("Customers/ShowCustomersTable.aspx/GetAutoCompletionList_CustomersSearch", "{""prefixText"":""suey"",""count"":10}")
+        Assert.Contains("Chop-suey Chinese", b.Html)
     End Sub
 End Class
