@@ -1,5 +1,0 @@
-Imports System.Web.UI.WebControls
-
-Partial Public Class Footer
-  
-End Class
