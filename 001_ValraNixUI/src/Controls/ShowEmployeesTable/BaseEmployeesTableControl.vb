@@ -175,7 +175,7 @@ Public Class BaseEmployeesTableControl
       Return CType(resultList.ToArray(GetType(String)), String())
     End Function
 
-    ' A suggestion as the first commit's employees table control makes it: a value whose word starts with the typed text.
+    ' A suggestion as SelectEditEmployees' employees table control makes it: a value whose word starts with the typed text.
     Public Overridable Function FormatSuggestions(ByVal prefixText As String, ByVal resultItem As String, ByVal columnLength As Integer, ByVal AutoTypeAheadDisplayFoundText As String, ByVal autoTypeAheadSearch As String, ByVal AutoTypeAheadWordSeparators As String, ByVal resultList As ArrayList) As Boolean
       Return New ValraNix.UI.Controls.SelectEditEmployees.EmployeesTableControl().FormatSuggestions(prefixText, resultItem, columnLength, AutoTypeAheadDisplayFoundText, autoTypeAheadSearch, AutoTypeAheadWordSeparators, resultList)
     End Function

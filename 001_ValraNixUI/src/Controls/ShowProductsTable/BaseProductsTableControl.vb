@@ -151,7 +151,7 @@ Public Class BaseProductsTableControl
         Return CType(resultList.ToArray(GetType(String)), String())
     End Function
 
-    ' A suggestion as the first commit's products record control makes it.
+    ' A suggestion as EditProducts' products record control makes it.
     Public Overridable Function FormatSuggestions(ByVal prefixText As String, ByVal resultItem As String, ByVal columnLength As Integer, ByVal AutoTypeAheadDisplayFoundText As String, ByVal autoTypeAheadSearch As String, ByVal AutoTypeAheadWordSeparators As String, ByVal resultList As ArrayList) As Boolean
         Return New ValraNix.UI.Controls.EditProducts.ProductsRecordControl().FormatSuggestions(prefixText, resultItem, columnLength, AutoTypeAheadDisplayFoundText, autoTypeAheadSearch, AutoTypeAheadWordSeparators, resultList)
     End Function
