@@ -785,9 +785,8 @@ Public Class BaseCategoriesTable
     ''' <see cref="BaseColumn.UniqueName">BaseColumn.UniqueName</see> property.
     ''' </remarks>
     Public Overloads Shared Function GetColumn(ByVal uniqueColumnName As String) As BaseColumn
-        Dim col As BaseColumn = CategoriesTable.Instance.TableDefinition.ColumnList _
+        Return CategoriesTable.Instance.TableDefinition.ColumnList _
             .GetByUniqueName(uniqueColumnName)
-        Return col
     End Function
 
 #End Region

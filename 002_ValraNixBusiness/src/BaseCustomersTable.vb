@@ -38,14 +38,14 @@ Public Class BaseCustomersTable
 
 		Me.TableDefinition = New TableDefinition
 		Me.TableDefinition.TableClassName = _
-            CType([Assembly].CreateQualifiedName("ValraNix.Business", "ValraNix.Business.CustomersTable"), String)
+            [Assembly].CreateQualifiedName("ValraNix.Business", "ValraNix.Business.CustomersTable")
 
 		' The column list is filled from the XML definition here. The column accessors and the
 		' CodeName assignments below depend on this step having run first.
 		tableDef.InitializeTableDefinition(Me.TableDefinition)
 
         Me.ConnectionName = tableDef.GetConnectionName()
-        Me.RecordClassName = CType([Assembly].CreateQualifiedName("ValraNix.Business", "ValraNix.Business.CustomersRecord"), String)
+        Me.RecordClassName = [Assembly].CreateQualifiedName("ValraNix.Business", "ValraNix.Business.CustomersRecord")
 		Me.ApplicationName = "ValraNix"
 
 		Me.DataAdapter = New CustomersSqlTable
@@ -428,8 +428,7 @@ Public Class BaseCustomersTable
  	End Function
 
  	Public Shared Function GetColumn(byVal uniqueColumnName As String) As BaseColumn
-		 Dim columnToFind As BaseColumn = CustomersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
-		 Return columnToFind
+		 Return CustomersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
  	End Function
 
 

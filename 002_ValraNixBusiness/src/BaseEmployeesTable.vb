@@ -491,8 +491,7 @@ Public Class BaseEmployeesTable
     End Function
 
     Public Shared Function GetColumn(ByVal uniqueColumnName As String) As BaseColumn
-        Dim c As BaseColumn = EmployeesTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
-        Return c
+        Return EmployeesTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
     End Function
     
     ''' <summary>
@@ -556,8 +555,7 @@ Public Class BaseEmployeesTable
         newRec.SetString(NotesValue, Me.NotesColumn)
         ' Create must run before GetID so that the returned key belongs to the inserted row.
         newRec.Create()
-        Dim retKey As KeyValue = newRec.GetID()
-        Return retKey
+        Return newRec.GetID()
         
     End Function
 

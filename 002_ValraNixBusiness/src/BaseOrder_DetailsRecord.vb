@@ -636,8 +636,7 @@ Public Class BaseOrder_DetailsTable
   End Function
 
   Public Shared Function GetColumn(ByVal uniqueColumnName as String) as BaseColumn
-    Dim column As BaseColumn = Order_DetailsTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
-    Return column
+    Return Order_DetailsTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
   End Function
 
 

@@ -645,8 +645,7 @@ Public Class BaseOrdersTable
 	''' Returns the column object when given the column name of this table.
 	''' </summary>
 	Public Shared Function GetColumn(uniqueColumnName As String) As BaseColumn
-		Dim bCol As BaseColumn = OrdersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
-		Return bCol
+		Return OrdersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
 	End Function
 
 	#End Region

@@ -358,9 +358,7 @@ Public Class BaseProductsTable
 
   ' Get Column given unique name
   Public Shared Function GetColumn(ByVal uniqueColumnName As String) As BaseColumn
-    Dim col As BaseColumn
-    col = ProductsTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
-    Return col
+    Return ProductsTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
   End Function
 
   '   End methods of base table

@@ -354,10 +354,7 @@ Public Class BaseShippersTable
 	public Shared Function GetColumn(ByVal uniqueColumnName as String) As BaseColumn
 
 		' Get the column by its unique name
-		Dim col as BaseColumn
-		col = ShippersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
-
-		Return col
+		Return ShippersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
 	
 	End Function
 

@@ -454,9 +454,7 @@ Public Class BaseSuppliersTable
     End Function
     Public Shared Function GetColumn(ByVal uniqueColumnName As String) As BaseColumn
 
-        Dim column As BaseColumn
-        column = SuppliersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
-        Return column
+        Return SuppliersTable.Instance.TableDefinition.ColumnList.GetByUniqueName(uniqueColumnName)
 
     End Function
 
