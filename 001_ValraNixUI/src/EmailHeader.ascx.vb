@@ -3,7 +3,7 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports BaseClasses.Utils
 Imports BaseClasses.Data
-Imports Foo = System.Web.UI.WebControls
+Imports WebControls = System.Web.UI.WebControls
 Imports ValraNix.Business
 
 Partial Class EmailHeader
@@ -144,9 +144,9 @@ Partial Class EmailHeader
 	 System.ComponentModel.Category("Behavior"), _
 	 System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Content), _
 	 System.ComponentModel.NotifyParentProperty(True)> _
-	Public ReadOnly Property Logo() As Foo.Image Implements IEmailHeader.Logo
+	Public ReadOnly Property Logo() As WebControls.Image Implements IEmailHeader.Logo
 		Get
-			Return CType(MiscUtils.FindControlRecursively(Me, "_Logo"), Foo.Image)
+			Return CType(MiscUtils.FindControlRecursively(Me, "_Logo"), WebControls.Image)
 		End Get
 	End Property
 

@@ -3,7 +3,7 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports BaseClasses.Utils
 Imports BaseClasses.Data
-Imports Foo = System.Web.UI.WebControls
+Imports WebControls = System.Web.UI.WebControls
 Imports ValraNix.Business
 
 Partial Class Footer
@@ -134,9 +134,9 @@ Partial Class Footer
 	 System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Content), _
 	 System.ComponentModel.NotifyParentProperty(True), _
 	 System.ComponentModel.DefaultValue("")> _
-	Public ReadOnly Property Copyright() As Foo.Literal Implements IFooter.Copyright
+	Public ReadOnly Property Copyright() As WebControls.Literal Implements IFooter.Copyright
 		Get
-			Return CType(MiscUtils.FindControlRecursively(Me, "_Copyright"), Foo.Literal)
+			Return CType(MiscUtils.FindControlRecursively(Me, "_Copyright"), WebControls.Literal)
 		End Get
 	End Property
 
