@@ -285,16 +285,16 @@ Public Class BaseOrdersRecordControl
                     Me.RecordUniqueId = Me.DataSource.GetID.ToXmlString()
                 End If
 
-                Dim adc As Order_DetailsTableControl
+                Dim detailsTable As Order_DetailsTableControl
                 Dim bDataBind As Boolean = False
                 ' The lookup starts at the page rather than this control, so the order-line list
                 ' can sit anywhere on the page.
-                adc = CType(MiscUtils.FindControlRecursively(Me.Page, "Order_DetailsTableControl"), ValraNix.UI.Controls.ShowOrders.Order_DetailsTableControl)
+                detailsTable = CType(MiscUtils.FindControlRecursively(Me.Page, "Order_DetailsTableControl"), ValraNix.UI.Controls.ShowOrders.Order_DetailsTableControl)
                 ' bDataBind is never set True here, so the child list is reset only on a page
                 ' refresh.
-                If bDataBind OrElse Me.Page.IsPageRefresh Then adc.ResetControl()
-                adc.LoadData()
-                adc.DataBind()
+                If bDataBind OrElse Me.Page.IsPageRefresh Then detailsTable.ResetControl()
+                detailsTable.LoadData()
+                detailsTable.DataBind()
             End If
 
         End Sub

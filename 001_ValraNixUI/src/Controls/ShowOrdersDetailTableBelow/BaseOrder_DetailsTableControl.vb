@@ -400,19 +400,19 @@ Public Class BaseOrder_DetailsTableControl
             Order_DetailsTable.Instance.InnerFilter = Nothing
             Dim wc As WhereClause = New WhereClause()
                 Dim keyVal As New KeyValue()
-                Dim imdfcv As KeyValue = Nothing
+                Dim selectedOrderKey As KeyValue = Nothing
                 Dim myOrdersTable As OrdersTableControl 
                 myOrdersTable = CType(BaseClasses.Utils.MiscUtils.FindControlRecursively(Page, "OrdersTableControl"), OrdersTableControl)
                 ' The filter comes from the row selected in OrdersTableControl, read from that
                 ' control's session entry. With no selection, or no OrderID in the stored key,
                 ' RunQuery is set False and callers show no lines.
                 If (Me.GetFromSession(myOrdersTable, "selectedRowID", Nothing) IsNot Nothing) Then
-                  imdfcv = KeyValue.XmlToKey(Me.GetFromSession(myOrdersTable, "selectedRowID", Nothing))
-                  If Not IsNothing(imdfcv) _
-                AndAlso imdfcv.ContainsColumn(OrdersTable.OrderID) Then
+                  selectedOrderKey = KeyValue.XmlToKey(Me.GetFromSession(myOrdersTable, "selectedRowID", Nothing))
+                  If Not IsNothing(selectedOrderKey) _
+                AndAlso selectedOrderKey.ContainsColumn(OrdersTable.OrderID) Then
                     
-                    wc.iAND( Order_DetailsTable.OrderID, BaseFilter.ComparisonOperator.EqualsTo, imdfcv.GetColumnValue(OrdersTable.OrderID).ToString())
-                        keyVal.AddElement(Order_DetailsTable.OrderID.InternalName, imdfcv.GetColumnValue(OrdersTable.OrderID).ToString())
+                    wc.iAND( Order_DetailsTable.OrderID, BaseFilter.ComparisonOperator.EqualsTo, selectedOrderKey.GetColumnValue(OrdersTable.OrderID).ToString())
+                        keyVal.AddElement(Order_DetailsTable.OrderID.InternalName, selectedOrderKey.GetColumnValue(OrdersTable.OrderID).ToString())
                   Else
                      wc.RunQuery = False
                     Return wc
