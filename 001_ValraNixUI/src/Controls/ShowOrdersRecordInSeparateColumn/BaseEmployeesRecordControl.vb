@@ -617,7 +617,7 @@ Public Class BaseEmployeesRecordControl
           ' This section of the code can be modified to customize the where clause 
           ' based on criteria other than the UI Search Panels and filters.
           Dim wc As WhereClause = new WhereClause()
-          Dim jfk As New BaseClasses.Data.KeyValue() 
+          Dim filterKey As New BaseClasses.Data.KeyValue() 
           
           ' Get the parent Panel's Factory.
           Dim parentFactory as OrdersTableControlRow = CType(Utils.MiscUtils.GetParentControlObject(Me, "OrdersTableControlRow"), OrdersTableControlRow)
@@ -625,7 +625,7 @@ Public Class BaseEmployeesRecordControl
               ' The employee shown is the one whose EmployeeID is on the parent order row's
               ' record.
               wc.iAND(EmployeesTable.EmployeeID, BaseFilter.ComparisonOperator.EqualsTo, CType(parentFactory.GetRecord, OrdersRecord).EmployeeID.ToString) 
-              jfk.AddElement(EmployeesTable.EmployeeID.InternalName, CType(parentFactory.GetRecord, OrdersRecord).EmployeeID.ToString)
+              filterKey.AddElement(EmployeesTable.EmployeeID.InternalName, CType(parentFactory.GetRecord, OrdersRecord).EmployeeID.ToString)
           Else
             ' Without a parent row, record or EmployeeID, RunQuery is False and LoadData shows the
             ' hidden empty record.
@@ -633,7 +633,7 @@ Public Class BaseEmployeesRecordControl
             Return wc 
           End If
           ' The type-ahead overload reads this session key to build its filter.
-          HttpContext.Current.Session("EmployeesRecordControlWhereClause") = jfk.ToXmlString()
+          HttpContext.Current.Session("EmployeesRecordControlWhereClause") = filterKey.ToXmlString()
           Return wc
         End Function
 
@@ -646,17 +646,17 @@ Public Class BaseEmployeesRecordControl
           ' This section of the code can be modified to customize the where clause 
           ' based on criteria other than the UI Search Panels and filters.
           Dim wc As WhereClause = new WhereClause()
-          Dim jfk As BaseClasses.Data.KeyValue 
+          Dim filterKey As BaseClasses.Data.KeyValue 
           ' appRelativeVirtualPath is read but not used below.
           Dim appRelativeVirtualPath As String = CType(HttpContext.Current.Session("AppRelativeVirtualPath"), String)
           Dim xmlKey As String = DirectCast(HttpContext.Current.Session("EmployeesRecordControlWhereClause"), String)
           If xmlKey IsNot Nothing Then
             If BaseClasses.Data.KeyValue.IsXmlKey(xmlKey) Then
-              jfk = BaseClasses.Data.KeyValue.XmlToKey(xmlKey)
+              filterKey = BaseClasses.Data.KeyValue.XmlToKey(xmlKey)
                 ' The filter on EmployeeID is added only when the stored key holds that column.
                 ' Otherwise an empty where clause is returned.
-                If Not IsNothing(jfk) AndAlso jfk.ContainsColumn(EmployeesTable.EmployeeID)
-                    wc.iAND(EmployeesTable.EmployeeID, BaseFilter.ComparisonOperator.EqualsTo, jfk.GetColumnValue(EmployeesTable.EmployeeID).ToString)
+                If Not IsNothing(filterKey) AndAlso filterKey.ContainsColumn(EmployeesTable.EmployeeID)
+                    wc.iAND(EmployeesTable.EmployeeID, BaseFilter.ComparisonOperator.EqualsTo, filterKey.GetColumnValue(EmployeesTable.EmployeeID).ToString)
                 
                 End If
             End If
@@ -788,31 +788,31 @@ Public Class BaseEmployeesRecordControl
                 ' The suggestion is sent to JavaScript on one line. Text is cut at the first line
                 ' break at or after the match, and anything up to the last line break before the
                 ' match is dropped. A leading or trailing "..." is put back after each cut.
-                Dim endOfMatch As Integer = finalResult.IndexOf(prefixText, System.StringComparison.CurrentCultureIgnoreCase)
+                Dim matchStart As Integer = finalResult.IndexOf(prefixText, System.StringComparison.CurrentCultureIgnoreCase)
                 'Return no line breaks to the JavaScript
-                Dim newIndex1 As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase) 'find line break after matched, if there is one
-                Dim newI1 As Integer = -1
-                If endOfMatch > -1 AndAlso newIndex1.IsMatch(finalResult, endOfMatch) Then
-                    newI1 = newIndex1.Match(finalResult, endOfMatch).Index
+                Dim lineBreakRegex As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase) 'find line break after matched, if there is one
+                Dim lineBreakAfterIndex As Integer = -1
+                If matchStart > -1 AndAlso lineBreakRegex.IsMatch(finalResult, matchStart) Then
+                    lineBreakAfterIndex = lineBreakRegex.Match(finalResult, matchStart).Index
                 End If
-                If newI1 > -1 Then 'line break found, qualifies as a cut-off-able event for the string
+                If lineBreakAfterIndex > -1 Then 'line break found, qualifies as a cut-off-able event for the string
                     If finalResult.EndsWith("...") Then
-                        finalResult = finalResult.Substring(0, newI1) & "..."
+                        finalResult = finalResult.Substring(0, lineBreakAfterIndex) & "..."
                     Else
-                        finalResult = finalResult.Substring(0, newI1)
+                        finalResult = finalResult.Substring(0, lineBreakAfterIndex)
                     End If
                 End If
                 
-                Dim newIndex2 As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft) 'find line break before matched, if there is one
-                Dim newI2 As Integer = -1
-                If endOfMatch > -1 AndAlso newIndex2.IsMatch(finalResult, endOfMatch) Then
-                    newI2 = newIndex2.Match(finalResult, endOfMatch).Index
+                Dim lineBreakBackRegex As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft) 'find line break before matched, if there is one
+                Dim lineBreakBeforeIndex As Integer = -1
+                If matchStart > -1 AndAlso lineBreakBackRegex.IsMatch(finalResult, matchStart) Then
+                    lineBreakBeforeIndex = lineBreakBackRegex.Match(finalResult, matchStart).Index
                 End If
-                If newI2 > -1 Then 'line break found, qualifies as a cut-off-able event for the string
+                If lineBreakBeforeIndex > -1 Then 'line break found, qualifies as a cut-off-able event for the string
                     If finalResult.StartsWith("...") Then
-                        finalResult = "..." & finalResult.Substring(newI2 + newIndex2.Match(finalResult, endOfMatch).Length)
+                        finalResult = "..." & finalResult.Substring(lineBreakBeforeIndex + lineBreakBackRegex.Match(finalResult, matchStart).Length)
                     Else
-                        finalResult = finalResult.Substring(newI2 + newIndex2.Match(finalResult, endOfMatch).Length)
+                        finalResult = finalResult.Substring(lineBreakBeforeIndex + lineBreakBackRegex.Match(finalResult, matchStart).Length)
                     End If
                 End If
                 
