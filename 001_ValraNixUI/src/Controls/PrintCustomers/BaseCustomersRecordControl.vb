@@ -806,12 +806,12 @@ Public Class BaseCustomersRecordControl
 
             ' Handle "Words Beginning with Search String" case.
             ' check if any part of the resultItem matches AutoTypeAheadWordSeparators followed by prefixText
-            Dim rg As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim wordStartRegex As New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
             ' AutoTypeAheadWordSeparators is joined into a regex pattern as it is, so any regex
             ' syntax in it acts as pattern syntax; prefixText is matched literally.
-            If rg.IsMatch(resultItem) Then
-                indexOfMatchedString = (rg.Match(resultItem).Index)
+            If wordStartRegex.IsMatch(resultItem) Then
+                indexOfMatchedString = (wordStartRegex.Match(resultItem).Index)
                 regularExpressionMatched = True
             End If
 
@@ -820,9 +820,9 @@ Public Class BaseCustomersRecordControl
                 ' indexOfMatchedString should point to either "" or the WordSeparator char.
                 ' check if the word containing the matched string is preceded with other word separator
                 ' Include all word separators that appear before the matched word.
-                Dim rg2 As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                If rg2.IsMatch(resultItem) Then
-                    indexOfMatchedString = (rg2.Match(resultItem).Index)
+                Dim wordPrefixRegex As New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                If wordPrefixRegex.IsMatch(resultItem) Then
+                    indexOfMatchedString = (wordPrefixRegex.Match(resultItem).Index)
                     regularExpressionMatched = True
                 End If
             End If
@@ -836,13 +836,13 @@ Public Class BaseCustomersRecordControl
                 ' found phrase will be displayed at the beginning
 
                 ' beginning of the string has to be the beginning of the matched string
-                Dim rg5 As New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim anywhereWordRegex As New System.Text.RegularExpressions.Regex("\S*" & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
                 ' Count the number of characters from the begining of 
                 ' of the match to the end of the string
                 If (StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring")) _
-                    AndAlso rg5.IsMatch(resultItem) Then
-                    indexOfMatchedString = (rg5.Match(resultItem).Index)
+                    AndAlso anywhereWordRegex.IsMatch(resultItem) Then
+                    indexOfMatchedString = (anywhereWordRegex.Match(resultItem).Index)
                     regularExpressionMatched = True
                 End If
 
@@ -908,12 +908,12 @@ Public Class BaseCustomersRecordControl
 
                 ' Found phrase will be at the end.
                 ' Find the end of the matching word
-                Dim rg3 As New System.Text.RegularExpressions.Regex("\s", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim whitespaceRegex As New System.Text.RegularExpressions.Regex("\s", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 ' This moves the index from the start of the match to the next whitespace after
                 ' it, which is the end of the matched word. For "red apple pie" matched at 4, the
                 ' index becomes 9, so a wide enough column shows "red apple...".
-                If rg3.IsMatch(resultItem, indexOfMatchedString + 1) Then
-                    indexOfMatchedString = rg3.Match(resultItem, (indexOfMatchedString + 1)).Index
+                If whitespaceRegex.IsMatch(resultItem, indexOfMatchedString + 1) Then
+                    indexOfMatchedString = whitespaceRegex.Match(resultItem, (indexOfMatchedString + 1)).Index
                 Else
                     ' The prefix at the end of the result string
                     indexOfMatchedString = resultItem.Length
