@@ -440,15 +440,15 @@ Public Class BaseOrdersTableControl
         If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring") And FoundTextStart <> 0 Then
             ' AutoTypeAheadWordSeparators is joined into the pattern as it stands and read as
             ' regular expression syntax; prefixText is escaped so it matches literally.
-            Dim where1 As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
-            If where1.IsMatch(resultItem) Then
-                FoundTextStart = where1.Match(resultItem).Index
+            Dim wordStartRegex As New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+            If wordStartRegex.IsMatch(resultItem) Then
+                FoundTextStart = wordStartRegex.Match(resultItem).Index
                 startFromWordBeginning = True
             End If
             If resultItem(FoundTextStart).ToString() <> " " Then
-                Dim where2 As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
-                If where2.IsMatch(resultItem) Then
-                    FoundTextStart = where2.Match(resultItem).Index
+                Dim wordPrefixRegex As New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+                If wordPrefixRegex.IsMatch(resultItem) Then
+                    FoundTextStart = wordPrefixRegex.Match(resultItem).Index
                     startFromWordBeginning = True
                 End If
             End If
@@ -503,12 +503,12 @@ Public Class BaseOrdersTableControl
                     End If
             ElseIf BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atendofmatchedstring") Then
                 ' displaying found text at end of string
-                    Dim where As New Regex("\s", RegexOptions.IgnoreCase)
+                    Dim whitespaceRegex As New Regex("\s", RegexOptions.IgnoreCase)
                     ' Moves the cut to the first whitespace after the match start, or to the end
                     ' of the item. Example: "red apple pie" matched at 4 cuts at 9, giving "red
                     ' apple..." when columnLength is at least 9.
-                    If where.IsMatch(resultItem, FoundTextStart + 1) Then
-                        FoundTextStart = where.Match(resultItem, FoundTextStart + 1).Index
+                    If whitespaceRegex.IsMatch(resultItem, FoundTextStart + 1) Then
+                        FoundTextStart = whitespaceRegex.Match(resultItem, FoundTextStart + 1).Index
                     Else
                         FoundTextStart = resultItem.Length
                     End If
