@@ -391,10 +391,10 @@ Public Class BaseOrdersTableControl
             End If
             If searchIndex = 0 Or matchIsAtWordBeginning Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then 'Display name starting from the first occurence of the searchstring in the resultItem
-                    Dim R3 As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+                    Dim anywhereWordRegex As New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
-                        If R3.IsMatch(resultItem) Then
-                            searchIndex = R3.Match(resultItem).Index
+                        If anywhereWordRegex.IsMatch(resultItem) Then
+                            searchIndex = anywhereWordRegex.Match(resultItem).Index
                             matchIsAtWordBeginning = True
                         End If
                     End If
@@ -427,9 +427,9 @@ Public Class BaseOrdersTableControl
                         End If
                     End If
                 ElseIf StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atendofmatchedstring") Then 'Display name ending with the search string
-                    Dim R2 As New Regex("\s", RegexOptions.IgnoreCase)
-                    If R2.IsMatch(resultItem, searchIndex + 1) Then
-                        searchIndex = R2.Match(resultItem, searchIndex + 1).Index
+                    Dim whitespaceRegex As New Regex("\s", RegexOptions.IgnoreCase)
+                    If whitespaceRegex.IsMatch(resultItem, searchIndex + 1) Then
+                        searchIndex = whitespaceRegex.Match(resultItem, searchIndex + 1).Index
                     Else
                         searchIndex = resultItem.Length
                     End If
@@ -452,9 +452,9 @@ Public Class BaseOrdersTableControl
                 End If
                 Dim resultItemSearchStringIndex As Integer = searchResult.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
                 Dim nextCrLfFromSearchString As Integer = -1
-                Dim R4 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
-                If resultItemSearchStringIndex > -1 AndAlso R4.IsMatch(searchResult, resultItemSearchStringIndex) Then
-                    nextCrLfFromSearchString = R4.Match(searchResult, resultItemSearchStringIndex).Index
+                Dim lineBreakRegex As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
+                If resultItemSearchStringIndex > -1 AndAlso lineBreakRegex.IsMatch(searchResult, resultItemSearchStringIndex) Then
+                    nextCrLfFromSearchString = lineBreakRegex.Match(searchResult, resultItemSearchStringIndex).Index
                 End If
                 If nextCrLfFromSearchString > -1 Then
                     If searchResult.EndsWith("...") Then
@@ -464,15 +464,15 @@ Public Class BaseOrdersTableControl
                     End If
                 End If
                 Dim lastCrLfFromSearchString As Integer = -1
-                Dim R5 As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-                If resultItemSearchStringIndex > -1 AndAlso R5.IsMatch(searchResult, resultItemSearchStringIndex) Then
-                    lastCrLfFromSearchString = R5.Match(searchResult, resultItemSearchStringIndex).Index
+                Dim lineBreakBackRegex As New Regex("(" & vbCr & vbLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+                If resultItemSearchStringIndex > -1 AndAlso lineBreakBackRegex.IsMatch(searchResult, resultItemSearchStringIndex) Then
+                    lastCrLfFromSearchString = lineBreakBackRegex.Match(searchResult, resultItemSearchStringIndex).Index
                 End If
                 If lastCrLfFromSearchString > -1 Then
                     If searchResult.StartsWith("...") Then
-                        searchResult = "..." & searchResult.Substring(lastCrLfFromSearchString + R5.Match(searchResult, resultItemSearchStringIndex).Length)
+                        searchResult = "..." & searchResult.Substring(lastCrLfFromSearchString + lineBreakBackRegex.Match(searchResult, resultItemSearchStringIndex).Length)
                     Else
-                        searchResult = searchResult.Substring(lastCrLfFromSearchString + R5.Match(searchResult, resultItemSearchStringIndex).Length)
+                        searchResult = searchResult.Substring(lastCrLfFromSearchString + lineBreakBackRegex.Match(searchResult, resultItemSearchStringIndex).Length)
                     End If
                 End If
                 If searchResult IsNot Nothing AndAlso Not resultList.Contains("""" & searchResult & """") Then
