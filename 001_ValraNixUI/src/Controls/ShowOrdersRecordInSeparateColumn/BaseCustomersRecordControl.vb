@@ -520,9 +520,9 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
     'for display.
     '****************************************************************************
 		Dim matchLocation As Integer = resultItem.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture).IndexOf(prefixText.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture))				    	
-		Dim x1 As Integer
-    Dim x2 As Integer
-    Dim x3 As Integer
+		Dim lineBreakAfterIndex As Integer
+    Dim matchStart As Integer
+    Dim lineBreakBeforeIndex As Integer
 
     Dim tempString As String
     Dim isResultHasPrefixAtWordStart As Boolean
@@ -534,32 +534,32 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
     ' In word-start mode, a match inside the item counts only when a word separator comes before
     ' it. That separator position then becomes the match location.
     If ((BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("wordsstartingwithsearchstring")) And (matchLocation <> 0)) Then
-            Dim spaceString As Regex = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)						      
-            If spaceString.IsMatch(resultItem) Then
-                matchLocation = spaceString.Match(resultItem).Index				
+            Dim wordStartRegex As Regex = New Regex(AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)						      
+            If wordStartRegex.IsMatch(resultItem) Then
+                matchLocation = wordStartRegex.Match(resultItem).Index				
 								isResultHasPrefixAtWordStart = True
             End If			
             If resultItem(matchLocation).ToString = " " Then
             Else
-								Dim spaceString3 As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)						      
-                If spaceString3.IsMatch(resultItem) Then
-                     matchLocation = spaceString3.Match(resultItem).Index				
+								Dim wordPrefixRegex As Regex = New Regex("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText), RegexOptions.IgnoreCase)						      
+                If wordPrefixRegex.IsMatch(resultItem) Then
+                     matchLocation = wordPrefixRegex.Match(resultItem).Index				
 								isResultHasPrefixAtWordStart = True
 								End If 
             End If			
     End If    
-    Dim spaceString2 As Regex
-    Dim spaceString4 As Regex
-    Dim x6 As Integer
+    Dim lineBreakBackRegex As Regex
+    Dim anywhereWordRegex As Regex
+    Dim halfColumnLength As Integer
     Dim spaceString5 As Regex
-    Dim newLineString As Regex
+    Dim lineBreakRegex As Regex
     ' Items are formatted only when the match is at the very start or at a word start, or when the
     ' mode accepts matches anywhere. Any other item is not added, and the function returns False.
     If matchLocation = 0 Or isResultHasPrefixAtWordStart = True Or BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
             If BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then				
-                spaceString4 = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
-                If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso spaceString4.IsMatch(resultItem) Then
-                    matchLocation = spaceString4.Match(resultItem).Index
+                anywhereWordRegex = New Regex("\S*" & Regex.Escape(prefixText), RegexOptions.IgnoreCase)
+                If BaseClasses.Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") AndAlso anywhereWordRegex.IsMatch(resultItem) Then
+                    matchLocation = anywhereWordRegex.Match(resultItem).Index
                     isResultHasPrefixAtWordStart = True
                 End If                
                 ' Three or six characters are held back for the "..." markers so the suggestion
@@ -583,20 +583,20 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
                 ' Half the width, so the match sits near the middle of the window. CInt rounds to
                 ' even, so 15 / 2 gives 8. With columnLength 20 and a match at 40 in a
                 ' 100-character item, it shows "...", characters 30 to 49, and "...".
-                x6 = CInt(columnLength / 2)
+                halfColumnLength = CInt(columnLength / 2)
                 If Len(resultItem) <= columnLength Then
                     tempString = resultItem
                 Else
                     If matchLocation + Len(prefixText) = columnLength Then
                         tempString = resultItem.Substring(0, columnLength) & "..."
                     Else
-                        If Len(resultItem) - matchLocation < x6 Then
+                        If Len(resultItem) - matchLocation < halfColumnLength Then
                             tempString = "..." & resultItem.Substring(Len(resultItem) - columnLength, columnLength)
                         Else
-                            If matchLocation <= x6 Then
+                            If matchLocation <= halfColumnLength Then
                                 tempString = resultItem.Substring(0, columnLength) & "..."
                             Else
-                                tempString = "..." & resultItem.Substring(matchLocation - x6, columnLength) & "..."
+                                tempString = "..." & resultItem.Substring(matchLocation - halfColumnLength, columnLength) & "..."
                             End If
                         End If
                     End If
@@ -632,34 +632,34 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
             End If            
             ' Position of the prefix in the shortened text. The two line-break searches below
             ' start there, so only the line holding the prefix is kept.
-            x2 = tempString.IndexOf(prefixText, System.StringComparison.CurrentCultureIgnoreCase)
+            matchStart = tempString.IndexOf(prefixText, System.StringComparison.CurrentCultureIgnoreCase)
             ' Cuts at the first line break after the prefix and keeps a trailing "..." marker if
             ' one was there.
-            newLineString = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
-            x1 = -1
-            If x2 > -1 AndAlso newLineString.IsMatch(tempString, x2) Then
-                x1 = newLineString.Match(tempString, x2).Index
+            lineBreakRegex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
+            lineBreakAfterIndex = -1
+            If matchStart > -1 AndAlso lineBreakRegex.IsMatch(tempString, matchStart) Then
+                lineBreakAfterIndex = lineBreakRegex.Match(tempString, matchStart).Index
             End If
-            If x1 > -1 Then
+            If lineBreakAfterIndex > -1 Then
                 If tempString.EndsWith("...") Then
-                    tempString = tempString.Substring(0, x1) & "..."
+                    tempString = tempString.Substring(0, lineBreakAfterIndex) & "..."
                 Else
-                    tempString = tempString.Substring(0, x1)
+                    tempString = tempString.Substring(0, lineBreakAfterIndex)
                 End If
             End If           
             ' RightToLeft finds the last line break before the prefix. Everything up to and
             ' including it is dropped, and a leading "..." marker is put back.
-            spaceString2 = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-            x3 = -1
-            If x2 > -1 AndAlso spaceString2.IsMatch(tempString, x2) Then
-                x3 = spaceString2.Match(tempString, x2).Index
+            lineBreakBackRegex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+            lineBreakBeforeIndex = -1
+            If matchStart > -1 AndAlso lineBreakBackRegex.IsMatch(tempString, matchStart) Then
+                lineBreakBeforeIndex = lineBreakBackRegex.Match(tempString, matchStart).Index
             End If
             
-            If x3 > -1 Then
+            If lineBreakBeforeIndex > -1 Then
                 If tempString.StartsWith("...") Then
-                    tempString = "..." & tempString.Substring(x3 + spaceString2.Match(tempString, x2).Length)
+                    tempString = "..." & tempString.Substring(lineBreakBeforeIndex + lineBreakBackRegex.Match(tempString, matchStart).Length)
                 Else
-                    tempString = tempString.Substring(x3 + spaceString2.Match(tempString, x2).Length)
+                    tempString = tempString.Substring(lineBreakBeforeIndex + lineBreakBackRegex.Match(tempString, matchStart).Length)
                 End If
             End If
 
