@@ -551,7 +551,7 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
     Dim lineBreakBackRegex As Regex
     Dim anywhereWordRegex As Regex
     Dim halfColumnLength As Integer
-    Dim spaceString5 As Regex
+    Dim whitespaceRegex As Regex
     Dim lineBreakRegex As Regex
     ' Items are formatted only when the match is at the very start or at a word start, or when the
     ' mode accepts matches anywhere. Any other item is not added, and the function returns False.
@@ -604,9 +604,9 @@ Namespace Controls.ShowOrdersRecordInSeparateColumn
             ElseIf BaseClasses.Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atendofmatchedstring") Then               
                 ' The cut point moves to the first whitespace after the match start, or to the end
                 ' of the item, so the matched word is shown whole.
-                spaceString5 = New Regex("\s", RegexOptions.IgnoreCase)                
-                If spaceString5.IsMatch(resultItem, matchLocation + 1) Then
-                    matchLocation = spaceString5.Match(resultItem, matchLocation + 1).Index
+                whitespaceRegex = New Regex("\s", RegexOptions.IgnoreCase)                
+                If whitespaceRegex.IsMatch(resultItem, matchLocation + 1) Then
+                    matchLocation = whitespaceRegex.Match(resultItem, matchLocation + 1).Index
                 Else
                     matchLocation = resultItem.Length
                 End If                
