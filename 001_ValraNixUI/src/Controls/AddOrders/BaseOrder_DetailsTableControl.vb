@@ -613,19 +613,19 @@ End Sub
         ElseIf StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("inmiddleofmatchedstring") Then
           ' VB "/" divides as floating point, and assigning to Integer rounds to even. So 15 gives
           ' 8 and 25 gives 12.
-          Dim MoFT As Integer = columnLength / 2
+          Dim halfColumnLength As Integer = columnLength / 2
           If Len(resultItem) <= columnLength Then
             buffFoundText = resultItem 
           ElseIf indexOf +Len(prefixText) = columnLength Then
             buffFoundText = resultItem.Substring(0, columnLength) & "..."
-          ElseIf Len(resultItem)-indexOf < MoFT Then
+          ElseIf Len(resultItem)-indexOf < halfColumnLength Then
             buffFoundText = "..." & resultItem.Substring(Len(resultItem)-columnLength, columnLength)                
-          ElseIf indexOf <= MoFT Then
+          ElseIf indexOf <= halfColumnLength Then
             buffFoundText = resultItem.Substring(0, columnLength) & "..."
           Else          
-            ' This centres the match: the window starts MoFT characters before it and is
+            ' This centres the match: the window starts halfColumnLength characters before it and is
             ' columnLength characters long.
-            buffFoundText = "..." & resultItem.Substring(indexOf-MoFT, columnLength) & "..."
+            buffFoundText = "..." & resultItem.Substring(indexOf-halfColumnLength, columnLength) & "..."
           End If
               
         ElseIf StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atendofmatchedstring") Then
