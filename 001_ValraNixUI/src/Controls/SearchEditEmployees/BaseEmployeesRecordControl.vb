@@ -1127,15 +1127,15 @@ Public Class BaseEmployeesRecordControl
                 Dim values As String() = ReportsToFilter_Ajax.Split(","c)
                 Dim val As String
                 Dim idx2 As Integer = 0
-                Dim fWC As WhereClause = new WhereClause()
+                Dim ReportsToFilterWC As WhereClause = new WhereClause()
                 For Each val In values
                     If idx2 = 0 AndAlso val.ToString().Equals("") Then
                         Continue For
                     End If
-                    fWC.iOR(ValraNix.Business.EmployeesTable.ReportsTo, BaseFilter.ComparisonOperator.EqualsTo, val, false, False)
+                    ReportsToFilterWC.iOR(ValraNix.Business.EmployeesTable.ReportsTo, BaseFilter.ComparisonOperator.EqualsTo, val, false, False)
                     idx2 = idx2 + 1
                 Next
-                wc.iAND(fWC)
+                wc.iAND(ReportsToFilterWC)
             End If
 		
             Dim qs As String = DirectCast(System.Web.HttpContext.Current.Session("QueryString in SearchEditEmployees"), String)
@@ -1309,9 +1309,9 @@ Public Class BaseEmployeesRecordControl
                     
                     'Setting the start index as the whitespace before the search string starts
                     
-                    Dim wordSeparators As New System.Text.RegularExpressions.Regex("\s", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                    If wordSeparators.IsMatch(resultItem, startIndex + 1) Then
-                        startIndex = wordSeparators.Match(resultItem, startIndex + 1).Index
+                    Dim whitespaceRegex As New System.Text.RegularExpressions.Regex("\s", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    If whitespaceRegex.IsMatch(resultItem, startIndex + 1) Then
+                        startIndex = whitespaceRegex.Match(resultItem, startIndex + 1).Index
                     Else
                         startIndex = resultItem.Length
                     End If
@@ -1337,10 +1337,10 @@ Public Class BaseEmployeesRecordControl
                 End If
             
                 Dim res As Integer = returnResult.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
-                Dim cWSR As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim lineBreakRegex As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 Dim lbReturn As Integer = -1
-                If res >= 0 AndAlso cWSR.IsMatch(returnResult, res) Then
-                    lbReturn = cWSR.Match(returnResult, res).Index
+                If res >= 0 AndAlso lineBreakRegex.IsMatch(returnResult, res) Then
+                    lbReturn = lineBreakRegex.Match(returnResult, res).Index
                 End If
                 If (lbReturn > -1) Then
                     If (returnResult.EndsWith("...")) Then
@@ -1350,17 +1350,17 @@ Public Class BaseEmployeesRecordControl
                     End If
                 End If
 							
-                Dim rcWSR As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
+                Dim lineBreakBackRegex As New System.Text.RegularExpressions.Regex("(" & vbCrLf & "|" & vbLf & ")", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.RightToLeft)
                 Dim rbReturn As Integer = -1
-                If res >= 0 AndAlso rcWSR.IsMatch(returnResult, res) Then
-                    rbReturn = rcWSR.Match(returnResult, res).Index
+                If res >= 0 AndAlso lineBreakBackRegex.IsMatch(returnResult, res) Then
+                    rbReturn = lineBreakBackRegex.Match(returnResult, res).Index
                 End If
                     
                 If (rbReturn > -1) Then
                     If (returnResult.StartsWith("...")) Then
-                        returnResult = "..." + returnResult.Substring(rbReturn + rcWSR.Match(returnResult, res).Length)
+                        returnResult = "..." + returnResult.Substring(rbReturn + lineBreakBackRegex.Match(returnResult, res).Length)
                     Else
-                        returnResult = returnResult.Substring(rbReturn + rcWSR.Match(returnResult, res).Length)
+                        returnResult = returnResult.Substring(rbReturn + lineBreakBackRegex.Match(returnResult, res).Length)
                     End If
                 End If
                 
