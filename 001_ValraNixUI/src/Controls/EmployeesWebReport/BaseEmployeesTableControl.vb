@@ -414,10 +414,10 @@ Public Class BaseEmployeesTableControl
             ' and the total stays within columnLength.
             If matchIndex = 0 Or bWholeWordsMatchFound = True Or StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
                 If StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
-                    Dim lastIndex As New System.Text.RegularExpressions.Regex("\S*" + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim anywhereWordRegex As New System.Text.RegularExpressions.Regex("\S*" + System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
-                        If lastIndex.IsMatch(resultItem) Then
-                            matchIndex = lastIndex.Match(resultItem).Index
+                        If anywhereWordRegex.IsMatch(resultItem) Then
+                            matchIndex = anywhereWordRegex.Match(resultItem).Index
                             bWholeWordsMatchFound = True
                         End If
                     End If
@@ -468,9 +468,9 @@ Public Class BaseEmployeesTableControl
                     ' AtEndOfMatchedString cuts at the first whitespace after the match starts.
                     ' For example, "John Smith Jones" matching "Sm" at 5 cuts at index 10 and
                     ' gives "John Smith...".
-                    Dim lastIndex As New System.Text.RegularExpressions.Regex("\s", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                    If lastIndex.IsMatch(resultItem, matchIndex + 1) Then
-                        matchIndex = lastIndex.Match(resultItem, matchIndex + 1).Index
+                    Dim whitespaceRegex As New System.Text.RegularExpressions.Regex("\s", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    If whitespaceRegex.IsMatch(resultItem, matchIndex + 1) Then
+                        matchIndex = whitespaceRegex.Match(resultItem, matchIndex + 1).Index
                     Else
                         matchIndex = resultItem.Length
                     End If
