@@ -821,11 +821,11 @@ Public Class BaseSuppliersTableControl
             ElseIf StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atendofmatchedstring") Then
                 ' In at-end mode the window ends at the first whitespace after the match, or at
                 ' the end of the value, so the whole matched word is shown.
-                Dim columnLengthBeforeprefixText As New Regex("\s", RegexOptions.IgnoreCase)
+                Dim whitespaceRegex As New Regex("\s", RegexOptions.IgnoreCase)
 
-                If (columnLengthBeforeprefixText.IsMatch(resultItem, index + 1)) Then
+                If (whitespaceRegex.IsMatch(resultItem, index + 1)) Then
                     ' Index of first word separator after the prefix text.
-                    index = columnLengthBeforeprefixText.Match(resultItem, index + 1).Index
+                    index = whitespaceRegex.Match(resultItem, index + 1).Index
  
                 Else 
                     index = resultItem.Length
