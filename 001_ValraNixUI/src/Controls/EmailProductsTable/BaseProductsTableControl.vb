@@ -338,9 +338,9 @@ End Sub
 		        ' The separators string is joined into the pattern as regex syntax, and prefixText
 		        ' is escaped so it matches literally. A match moves index to where the
 		        ' separator begins.
-		        Dim r As Regex = New Regex((AutoTypeAheadWordSeparators & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
-		        If (r.IsMatch(resultItem)) Then
-		            index = r.Match(resultItem).Index
+		        Dim wordStartRegex As Regex = New Regex((AutoTypeAheadWordSeparators & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
+		        If (wordStartRegex.IsMatch(resultItem)) Then
+		            index = wordStartRegex.Match(resultItem).Index
 		            preferFirstLetterOnWord = True
 		        End If
 		        If Not resultItem.Chars(index).ToString() = " " Then 
@@ -359,10 +359,10 @@ End Sub
 				If Utils.StringUtils.InvariantLCase(AutoTypeAheadDisplayFoundText).Equals("atbeginningofmatchedstring") Then
 	
 					' Shows the text from the beginning of matched string.
-					Dim beginMatchLocation As Regex = New Regex(("\S*" & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
+					Dim anywhereWordRegex As Regex = New Regex(("\S*" & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
 					If Utils.StringUtils.InvariantLCase(autoTypeAheadSearch).Equals("anywhereinstring") Then
-						If (beginMatchLocation.IsMatch(resultItem)) Then
-							index = beginMatchLocation.Match(resultItem).Index
+						If (anywhereWordRegex.IsMatch(resultItem)) Then
+							index = anywhereWordRegex.Match(resultItem).Index
 							preferFirstLetterOnWord = True
 						End If
 					End If
@@ -409,9 +409,9 @@ End Sub
 				
 					' This moves index to the first whitespace after the match start, or to the
 					' end of the item. The text shown therefore ends with the matched word.
-					Dim endMatchLocation As Regex = New Regex("\s", RegexOptions.IgnoreCase)
-					If (endMatchLocation.IsMatch(resultItem, (index + 1))) Then
-						index = endMatchLocation.Match(resultItem, (index + 1)).Index
+					Dim whitespaceRegex As Regex = New Regex("\s", RegexOptions.IgnoreCase)
+					If (whitespaceRegex.IsMatch(resultItem, (index + 1))) Then
+						index = whitespaceRegex.Match(resultItem, (index + 1)).Index
 					Else
 						index = resultItem.Length
 					End If
@@ -438,10 +438,10 @@ End Sub
 	
 				' Text after the first line break following the match is removed. A trailing "..."
 				' is kept if there was one.
-				Dim searchText As Regex = New Regex("(\r\n|\n)", RegexOptions.IgnoreCase)
+				Dim lineBreakRegex As Regex = New Regex("(\r\n|\n)", RegexOptions.IgnoreCase)
 				Dim formattedIndexStart As Integer = -1
-				If formattedIndex >= 0 AndAlso (searchText.IsMatch(formattedResultItem, formattedIndex)) Then
-					formattedIndexStart = searchText.Match(formattedResultItem, formattedIndex).Index
+				If formattedIndex >= 0 AndAlso (lineBreakRegex.IsMatch(formattedResultItem, formattedIndex)) Then
+					formattedIndexStart = lineBreakRegex.Match(formattedResultItem, formattedIndex).Index
 				End If
 				If formattedIndexStart > -1 Then
 					If formattedResultItem.EndsWith("...") Then 	  
@@ -453,16 +453,16 @@ End Sub
 
 				' Text before the last line break preceding the match is removed, leaving only the
 				' line that holds the match.
-				Dim searchTextFromRight As Regex = New Regex("(\r\n|\n)", (RegexOptions.IgnoreCase Or RegexOptions.RightToLeft))
+				Dim lineBreakBackRegex As Regex = New Regex("(\r\n|\n)", (RegexOptions.IgnoreCase Or RegexOptions.RightToLeft))
 				Dim formattedIndexEnd As Integer = -1
-				If formattedIndex >= 0 AndAlso (searchTextFromRight.IsMatch(formattedResultItem, formattedIndex)) Then
-					formattedIndexEnd = searchTextFromRight.Match(formattedResultItem, formattedIndex).Index
+				If formattedIndex >= 0 AndAlso (lineBreakBackRegex.IsMatch(formattedResultItem, formattedIndex)) Then
+					formattedIndexEnd = lineBreakBackRegex.Match(formattedResultItem, formattedIndex).Index
 				End If
 				If formattedIndexEnd > -1 Then
 					If formattedResultItem.StartsWith("...") Then 	  
-						formattedResultItem = "..." & formattedResultItem.Substring(formattedIndexEnd + searchTextFromRight.Match(formattedResultItem, formattedIndex).Length)
+						formattedResultItem = "..." & formattedResultItem.Substring(formattedIndexEnd + lineBreakBackRegex.Match(formattedResultItem, formattedIndex).Length)
 					Else
-						formattedResultItem = formattedResultItem.Substring(formattedIndexEnd + searchTextFromRight.Match(formattedResultItem, formattedIndex).Length)
+						formattedResultItem = formattedResultItem.Substring(formattedIndexEnd + lineBreakBackRegex.Match(formattedResultItem, formattedIndex).Length)
 					End If
 				End If
 
