@@ -1238,10 +1238,10 @@ Public Class BaseEmployeesRecordControl
                 ' search runs forward from the match to the next line break and drops everything
                 ' after it. The trailing "..." is kept when it was there.
                 Dim j As Integer = result.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
-                Dim str1 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
+                Dim lineBreakRegex As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
                 Dim br1len As Integer = -1
-                If j > -1 AndAlso str1.IsMatch(result, j) Then
-                    br1len = str1.Match(result, j).Index
+                If j > -1 AndAlso lineBreakRegex.IsMatch(result, j) Then
+                    br1len = lineBreakRegex.Match(result, j).Index
                 End If
                 If Not br1len = -1 Then
                     If result.EndsWith("...") Then
@@ -1253,16 +1253,16 @@ Public Class BaseEmployeesRecordControl
                 ' With RightToLeft, the match position j becomes the end point, so this finds the
                 ' last line break before the match and drops everything up to and including it.
                 ' For "x" & vbLf & "ab cd" and the prefix "ab", the result is "ab cd".
-                Dim str2 As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+                Dim lineBreakBackRegex As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
                 Dim br2len As Integer = -1
-                If j > -1 AndAlso str2.IsMatch(result, j) Then
-                    br2len = str2.Match(result, j).Index
+                If j > -1 AndAlso lineBreakBackRegex.IsMatch(result, j) Then
+                    br2len = lineBreakBackRegex.Match(result, j).Index
                 End If
                 If Not br2len = -1 Then
                     If result.StartsWith("...") Then
-                        result = "..." & result.Substring(br2len + str2.Match(result, j).Length)
+                        result = "..." & result.Substring(br2len + lineBreakBackRegex.Match(result, j).Length)
                     Else
-                        result = result.Substring(br2len + str2.Match(result, j).Length)
+                        result = result.Substring(br2len + lineBreakBackRegex.Match(result, j).Length)
                     End If
                 End If
                 ' A duplicate is not added and False is returned, so the caller goes on to try the
