@@ -816,29 +816,29 @@ Public Class BaseCategoriesRecordControl
 
             'To remove the new line character from the search result
             Dim index1 As Integer = matchVal.IndexOf(prefixText, StringComparison.CurrentCultureIgnoreCase)
-            Dim newloc As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
-            Dim loc1 As Integer = -1
-            If index1 >= 0 AndAlso newloc.IsMatch(matchVal, index1) Then
-                loc1 = newloc.Match(matchVal, index1).Index
+            Dim lineBreakRegex As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase)
+            Dim lineBreakAfterIndex As Integer = -1
+            If index1 >= 0 AndAlso lineBreakRegex.IsMatch(matchVal, index1) Then
+                lineBreakAfterIndex = lineBreakRegex.Match(matchVal, index1).Index
             End If
-            If loc1 > -1 Then
+            If lineBreakAfterIndex > -1 Then
                 If matchVal.EndsWith("...") Then
-                    matchVal = matchVal.Substring(0, loc1) + "..."
+                    matchVal = matchVal.Substring(0, lineBreakAfterIndex) + "..."
                 Else
-                    matchVal = matchVal.Substring(0, loc1)
+                    matchVal = matchVal.Substring(0, lineBreakAfterIndex)
                 End If
             End If
 
-            Dim revLoc As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+            Dim lineBreakBackRegex As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             Dim revLoc1 As Integer = -1
-            If index1 >= 0 AndAlso revLoc.IsMatch(matchVal, index1) Then
-                revLoc1 = revLoc.Match(matchVal, index1).Index
+            If index1 >= 0 AndAlso lineBreakBackRegex.IsMatch(matchVal, index1) Then
+                revLoc1 = lineBreakBackRegex.Match(matchVal, index1).Index
             End If
             If revLoc1 > -1 Then
                 If matchVal.StartsWith("...") Then
-                    matchVal = "..." + matchVal.Substring(revLoc1 + revLoc.Match(matchVal, index1).Length)
+                    matchVal = "..." + matchVal.Substring(revLoc1 + lineBreakBackRegex.Match(matchVal, index1).Length)
                 Else
-                    matchVal = matchVal.Substring(revLoc1 + revLoc.Match(matchVal, index1).Length)
+                    matchVal = matchVal.Substring(revLoc1 + lineBreakBackRegex.Match(matchVal, index1).Length)
                 End If
             End If
 
