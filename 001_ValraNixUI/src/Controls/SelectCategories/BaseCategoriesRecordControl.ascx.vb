@@ -830,15 +830,15 @@ Public Class BaseCategoriesRecordControl
             End If
 
             Dim lineBreakBackRegex As Regex = New Regex("(" & vbCrLf & "|" & vbLf & ")", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-            Dim revLoc1 As Integer = -1
+            Dim lineBreakBeforeIndex As Integer = -1
             If index1 >= 0 AndAlso lineBreakBackRegex.IsMatch(matchVal, index1) Then
-                revLoc1 = lineBreakBackRegex.Match(matchVal, index1).Index
+                lineBreakBeforeIndex = lineBreakBackRegex.Match(matchVal, index1).Index
             End If
-            If revLoc1 > -1 Then
+            If lineBreakBeforeIndex > -1 Then
                 If matchVal.StartsWith("...") Then
-                    matchVal = "..." + matchVal.Substring(revLoc1 + lineBreakBackRegex.Match(matchVal, index1).Length)
+                    matchVal = "..." + matchVal.Substring(lineBreakBeforeIndex + lineBreakBackRegex.Match(matchVal, index1).Length)
                 Else
-                    matchVal = matchVal.Substring(revLoc1 + lineBreakBackRegex.Match(matchVal, index1).Length)
+                    matchVal = matchVal.Substring(lineBreakBeforeIndex + lineBreakBackRegex.Match(matchVal, index1).Length)
                 End If
             End If
 
