@@ -483,20 +483,20 @@ Public Class BaseProductsTableControl
             '''         Look for the search string at the start of a word, using a regular expression
             '''         so that the word separators decide where a word begins.
             ''' 
-            Dim WordStartMatchString As System.Text.RegularExpressions.Regex
+            Dim wordStartRegex As System.Text.RegularExpressions.Regex
             ' AutoTypeAheadWordSeparators is used as regex pattern syntax, while prefixText is
             ' escaped so that its characters match literally.
-            WordStartMatchString = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            If WordStartMatchString.IsMatch(resultItem) Then
-                startIndex = WordStartMatchString.Match(resultItem).Index
+            wordStartRegex = New System.Text.RegularExpressions.Regex(AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If wordStartRegex.IsMatch(resultItem) Then
+                startIndex = wordStartRegex.Match(resultItem).Index
                 foundMatch = True
             End If
             ' this substring shouldn't be necessary, but will leave just in case
             If Not resultItem.Chars(startIndex).ToString = " " Then
-                Dim WordPartialMatchString As System.Text.RegularExpressions.Regex
-                WordPartialMatchString = New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                If WordPartialMatchString.IsMatch(resultItem) Then
-                    startIndex = WordPartialMatchString.Match(resultItem).Index
+                Dim wordPrefixRegex As System.Text.RegularExpressions.Regex
+                wordPrefixRegex = New System.Text.RegularExpressions.Regex("\S*" & AutoTypeAheadWordSeparators & System.Text.RegularExpressions.Regex.Escape(prefixText), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                If wordPrefixRegex.IsMatch(resultItem) Then
+                    startIndex = wordPrefixRegex.Match(resultItem).Index
                     foundMatch = True
                 End If
             End If
