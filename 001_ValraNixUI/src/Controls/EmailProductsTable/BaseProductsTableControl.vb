@@ -344,9 +344,9 @@ End Sub
 		            preferFirstLetterOnWord = True
 		        End If
 		        If Not resultItem.Chars(index).ToString() = " " Then 
-		            Dim r2 As Regex = New Regex(("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
-		            If (r2.IsMatch(resultItem)) Then
-		                index = r2.Match(resultItem).Index
+		            Dim wordPrefixRegex As Regex = New Regex(("\S*" & AutoTypeAheadWordSeparators & Regex.Escape(prefixText)), RegexOptions.IgnoreCase)
+		            If (wordPrefixRegex.IsMatch(resultItem)) Then
+		                index = wordPrefixRegex.Match(resultItem).Index
 		                preferFirstLetterOnWord = True
 		            End If
 		        End If 
