@@ -5,7 +5,7 @@ set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 PORT=${PORT:-8080}
 RUN=$ROOT/run
-WEB=$ROOT/001_ValraNixUI/src
+WEB=$ROOT/ValraNix.UI
 cd "$ROOT"
 if [ -z "$NO_BUILD" ]; then dotnet build ValraNix.sln -nologo -v q; fi
 mkdir -p "$WEB/App_Data" "$RUN/tmp-$PORT"

@@ -19,7 +19,7 @@ Public Class Site
     Public Sub New()
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start() : Port = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
-        File.Delete(Path.Combine(Root, "001_ValraNixUI", "src", "App_Data", "ValraNix.db"))
+        File.Delete(Path.Combine(Root, "ValraNix.UI", "App_Data", "ValraNix.db"))
         Run("start.sh")
     End Sub
 
