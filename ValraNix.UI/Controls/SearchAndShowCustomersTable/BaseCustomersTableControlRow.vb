@@ -259,7 +259,8 @@ End Sub
                 ' The address is HTML-encoded in the href and in the link text,
                 ' because the Literal writes the whole string into the page as markup.
                 Dim emailValue As String = EvaluateFormula("EmailAddress", Me.DataSource)
-                foreignValue = "<a href='mailto:" + HttpUtility.HtmlEncode(emailValue) + "'>" + HttpUtility.HtmlEncode(emailValue) + "</a>"
+                Dim encodedEmail As String = HttpUtility.HtmlEncode(emailValue)
+                foreignValue = "<a href='mailto:" + encodedEmail + "'>" + encodedEmail + "</a>"
                 
                 If (Not foreignValue Is Nothing) Then
                 

@@ -372,7 +372,8 @@ Public Class BaseCustomersRecordControl
 
     If Not DataSource Is Nothing AndAlso DataSource.IsCreated Then
       Dim emailValue As String = DataSource.Format(CustomersTable.EmailAddress)
-      Dim formattedValue As String = "<a href='mailto:" & System.Web.HttpUtility.HtmlEncode(emailValue) & "'>" & System.Web.HttpUtility.HtmlEncode(emailValue) & "</a>"
+      Dim encodedEmail As String = System.Web.HttpUtility.HtmlEncode(emailValue)
+      Dim formattedValue As String = "<a href='mailto:" & encodedEmail & "'>" & encodedEmail & "</a>"
       If Not formattedValue Is Nothing Then
         Dim tableWidth As Integer = 100
         ' The length is measured on the bare address. Example: a 40-character address is

@@ -359,7 +359,8 @@ Public Class BaseEmployeesTableControlRow
       If DataSource IsNot Nothing AndAlso Me.DataSource.IsCreated Then
         ' Convert the value to a string
         Dim email As String = Me.EvaluateFormula("EmailAddress", Me.DataSource)
-        Dim value As String = "<a href='mailto:" & HttpUtility.HtmlEncode(email) & "'>" & HttpUtility.HtmlEncode(email) & "</a>"
+        Dim encodedEmail As String = HttpUtility.HtmlEncode(email)
+        Dim value As String = "<a href='mailto:" & encodedEmail & "'>" & encodedEmail & "</a>"
 
         If value IsNot Nothing Then
           Dim maxSize As Integer = 100
