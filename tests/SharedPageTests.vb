@@ -54,11 +54,17 @@ Public Class SharedPageTests
         Assert.StartsWith("Beverages", b.Html)
     End Sub
 
+    ' A long note's rollover (the GetRecordFieldValue page method) with the names that the page wrote, and with plain ones.
     <Fact> Public Sub PageMethodsAnswerFieldValueAndSuggestions()
         Dim b = site.NewBrowser()
-        b.PostJson("Customers/ShowCustomersTable.aspx/GetRecordFieldValue", "{""tableName"":""ValraNix.Business.CustomersTable, ValraNix.Business"",""recordID"":""ALFKI"",""columnName"":""City""," &
-                   """fieldName"":""City"",""title"":""City"",""persist"":false,""popupWindowHeight"":200,""popupWindowWidth"":300,""popupWindowScrollBar"":true}")
-        Assert.Contains("""Berlin""", b.Html)
+        b.Get("Employees/ShowEmployeesTable.aspx")
+        Dim args = Regex.Match(WebUtility.HtmlDecode(b.Html), "PageMethods\.GetRecordFieldValue\(\\""([^\\]*)\\"",\\""([^\\]*)\\"", \\""([^\\]*)\\""").Groups
+        Dim rest = """,""fieldName"":""Notes"",""title"":""Notes"",""persist"":false,""popupWindowHeight"":200,""popupWindowWidth"":300,""popupWindowScrollBar"":true}"
+        b.PostJson("Employees/ShowEmployeesTable.aspx/GetRecordFieldValue", "{""tableName"":""" & args(1).Value & """,""recordID"":""" & args(2).Value & """,""columnName"":""" & args(3).Value & rest)
+        Assert.Contains("after years as a sales representative.", b.Html)
+        b.PostJson("Employees/ShowEmployeesTable.aspx/GetRecordFieldValue", "{""tableName"":""ValraNix.Business.EmployeesTable, ValraNix.Business"",""recordID"":""" & args(2).Value & """,""columnName"":""Password" & rest)
+        Assert.False(b.Response.IsSuccessStatusCode)
+        Assert.DoesNotContain("andrew123", b.Html)
         b.PostJson("Customers/ShowCustomersTable.aspx/GetAutoCompletionList_CustomersSearch", "{""prefixText"":""ber"",""count"":10}")
         Dim items = Regex.Matches(b.Html.Substring(b.Html.IndexOf("[")), """((?:[^""\\]|\\.)*)""").Cast(Of Match)().Select(Function(m) Regex.Unescape(m.Groups(1).Value).Trim(""""c, "."c, " "c)).ToList()
         Assert.NotEmpty(items)

@@ -212,7 +212,7 @@ Public Class BaseCustomersTableControlRow
 						 ' The key is URL-encoded, then each backslash becomes four, because the
 						 ' key sits inside a script string that is itself passed as a string to
 						 ' delayRolloverPopup within an HTML attribute.
-						 formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""" & "PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\""" & HttpUtility.UrlEncode(DirectCast(Me.DataSource, BaseClasses.Data.PrimaryKeyRecord).GetID.ToString()).Replace("\", "\\\\") & "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0,nLength))
+						 formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""" & "PageMethods.GetRecordFieldValue(\""" & Page.Encrypt("ValraNix.Business.CustomersTable, ValraNix.Business") & "\"",\""" & HttpUtility.UrlEncode(DirectCast(Me.DataSource, BaseClasses.Data.PrimaryKeyRecord).GetID.ToString()).Replace("\", "\\\\") & "\"", \""" & Page.Encrypt("EmailAddress") & "\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0,nLength))
 						If nLength = 100 Then
 							 formattedValue = formattedValue & "..." & "</a>"
 						 else

@@ -218,13 +218,13 @@ Public Class BaseEmployeesTableControlRow
 
                     If Len(currentFormattedValue) >= maxLength Then
                         ' The hover popup fetches the full value from the server through
-                        ' PageMethods.GetRecordFieldValue, using the table type name, the record
-                        ' id and the EmailAddress field. It waits 500 ms after mouseover, so a
+                        ' PageMethods.GetRecordFieldValue, using the encrypted table type name, the record
+                        ' id and the encrypted EmailAddress field. It waits 500 ms after mouseover, so a
                         ' quick pass of the pointer makes no call. A click sets gPersist so the
                         ' popup stays open. The id is URL-encoded before it is embedded, because
                         ' it sits inside a script string that is itself inside a single-quoted
                         ' HTML attribute.
-                        display = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.EmployeesTable, ValraNix.Business\"",\""" & HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""EmailAddress" & "\"", \""EmailAddress" & "\"", \""Email Address" & "\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>"
+                        display = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & Page.Encrypt("ValraNix.Business.EmployeesTable, ValraNix.Business") & "\"",\""" & HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""" & Page.Encrypt("EmailAddress") & "\"", \""EmailAddress" & "\"", \""Email Address" & "\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>"
                         display = display & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(currentFormattedValue.Substring(0, textLength))
                         If textLength = 100 Then
                             display = display & "...</a>"
@@ -374,7 +374,7 @@ Public Class BaseEmployeesTableControlRow
 
                     If Len(currentFormattedValue) >= maxLength Then
                         ' Same popup call as the email column, but for the Notes field.
-                        display = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.EmployeesTable, ValraNix.Business\"",\""" & HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""Notes" & "\"", \""Notes" & "\"", \""Notes" & "\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>"
+                        display = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & Page.Encrypt("ValraNix.Business.EmployeesTable, ValraNix.Business") & "\"",\""" & HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""" & Page.Encrypt("Notes") & "\"", \""Notes" & "\"", \""Notes" & "\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>"
                         display = display & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(currentFormattedValue.Substring(0, textLength))
                         If textLength = 100 Then
                             display = display & "...</a>"

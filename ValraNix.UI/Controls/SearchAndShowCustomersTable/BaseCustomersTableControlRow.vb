@@ -282,7 +282,7 @@ End Sub
                        ' ID is URL-encoded, and each backslash becomes four because the ID sits
                        ' inside a script string nested in another script string. Each of those two
                        ' levels removes one round of escaping.
-                       foreignValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\"""  + HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") + "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" + _
+                       foreignValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" + Page.Encrypt("ValraNix.Business.CustomersTable, ValraNix.Business") + "\"",\"""  + HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") + "\"", \""" + Page.Encrypt("EmailAddress") + "\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" + _
                         BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(emailValue.Substring(0, foreignValueLength))
                         
                         If foreignValueLength = 100 Then

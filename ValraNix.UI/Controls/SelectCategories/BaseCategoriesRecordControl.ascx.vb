@@ -343,7 +343,7 @@ Public Class BaseCategoriesRecordControl
                 If Len(formattedVal) >= COLUMN_WIDTH_LIMIT Then
                     ' The record ID sits inside a script string that is itself passed as a string
                     ' to delayRolloverPopup, so each backslash is escaped for both levels.
-                    formattedVal = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CategoriesTable, ValraNix.Business\"",\""" & HttpUtility.UrlEncode(Me.DataSource.GetID().ToString()).Replace("\", "\\\\") & "\"", \""Description\"", \""Description\"", \""Description\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedVal.Substring(0, i))
+                    formattedVal = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & Page.Encrypt("ValraNix.Business.CategoriesTable, ValraNix.Business") & "\"",\""" & HttpUtility.UrlEncode(Me.DataSource.GetID().ToString()).Replace("\", "\\\\") & "\"", \""" & Page.Encrypt("Description") & "\"", \""Description\"", \""Description\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedVal.Substring(0, i))
                     If i = 100 Then
                         formattedVal = formattedVal & "..." & "</a>"
                     Else

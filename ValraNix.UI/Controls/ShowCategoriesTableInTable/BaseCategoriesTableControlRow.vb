@@ -199,7 +199,7 @@ Public Class BaseCategoriesTableControlRow
                     ' characters, then "...", with a hover
                     ' popup for the full text. A description of exactly 100 characters shows in
                     ' full inside the popup link, with no ellipsis, wrapped in a table.
-                    formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CategoriesTable, ValraNix.Business\"",\""" & System.Web.HttpUtility.UrlEncode(DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""Description\"", \""Description\"", \""Description\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, currentlen))
+                    formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & Page.Encrypt("ValraNix.Business.CategoriesTable, ValraNix.Business") & "\"",\""" & System.Web.HttpUtility.UrlEncode(DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""" & Page.Encrypt("Description") & "\"", \""Description\"", \""Description\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, currentlen))
           If currentlen = 100 Then
             formattedValue &= "...</a>"
             

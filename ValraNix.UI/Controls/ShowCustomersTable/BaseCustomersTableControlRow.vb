@@ -359,7 +359,7 @@ Public Class BaseCustomersTableControlRow
                         ' The record key is URL-encoded and has its backslashes escaped because it
                         ' is embedded in a quoted script string, which is itself inside the quoted
                         ' string passed to delayRolloverPopup.
-                        formattedValue = "<a href='mailto:" + encodedEmail + "' onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.CustomersTable, ValraNix.Business\"",\""" + HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") + "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'" + ">" + NetUtils.EncodeStringForHtmlDisplay(emailValue.Substring(0, formattedValueLength))
+                        formattedValue = "<a href='mailto:" + encodedEmail + "' onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" + Page.Encrypt("ValraNix.Business.CustomersTable, ValraNix.Business") + "\"",\""" + HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") + "\"", \""" + Page.Encrypt("EmailAddress") + "\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'" + ">" + NetUtils.EncodeStringForHtmlDisplay(emailValue.Substring(0, formattedValueLength))
                         If         formattedValueLength = maxLength Then
                             formattedValue += "..." + "</a>"
                         Else

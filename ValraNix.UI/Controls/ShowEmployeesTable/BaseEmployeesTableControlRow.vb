@@ -371,8 +371,8 @@ Public Class BaseEmployeesTableControlRow
           If email.Length >= maxSize Then
             value = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' " & _
       "onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & _
-      "ValraNix.Business.EmployeesTable, ValraNix.Business" & "\"",\""" & System.Web.HttpUtility.UrlEncode(Me.DataSource.GetID.ToString).Replace("\", "\\\\") & _
-              "\"", \""EmailAddress\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" &
+      Page.Encrypt("ValraNix.Business.EmployeesTable, ValraNix.Business") & "\"",\""" & System.Web.HttpUtility.UrlEncode(Me.DataSource.GetID.ToString).Replace("\", "\\\\") & _
+              "\"", \""" & Page.Encrypt("EmailAddress") & "\"", \""EmailAddress\"", \""Email Address\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" &
              NetUtils.EncodeStringForHtmlDisplay(email.Substring(0, endIndex))
             If endIndex = 100 Then
               value += "...</a>"
@@ -448,8 +448,8 @@ Public Class BaseEmployeesTableControlRow
             ' Display link
             value = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' " & _
                     "onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & _
-                    "ValraNix.Business.EmployeesTable, ValraNix.Business" & "\"",\""" & System.Web.HttpUtility.UrlEncode(Me.DataSource.GetID.ToString).Replace("\", "\\\\") & _
-                            "\"", \""Notes\"", \""Notes\"", \""Notes\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & _
+                    Page.Encrypt("ValraNix.Business.EmployeesTable, ValraNix.Business") & "\"",\""" & System.Web.HttpUtility.UrlEncode(Me.DataSource.GetID.ToString).Replace("\", "\\\\") & _
+                            "\"", \""" & Page.Encrypt("Notes") & "\"", \""Notes\"", \""Notes\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & _
                            NetUtils.EncodeStringForHtmlDisplay(value.Substring(0, endIndex))
             If endIndex = 100 Then
               value += "...</a>"

@@ -321,7 +321,7 @@ Public Class BaseEmployeesRecordControl
                 ' field through PageMethods.GetRecordFieldValue. A note of exactly 100 characters
                 ' also gets the link and popup, without "...", wrapped in a one-cell table.
                 ' Example: a 250-character note shows 100 characters plus "...".
-                formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.EmployeesTable, ValraNix.Business\"",\""" & HttpUtility.UrlEncode(DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""Notes\"", \""Notes\"", \""Notes\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, len))
+                formattedValue = "<a onclick = 'gPersist=true;' onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & Page.Encrypt("ValraNix.Business.EmployeesTable, ValraNix.Business") & "\"",\""" & HttpUtility.UrlEncode(DataSource.GetID.ToString()).Replace("\", "\\\\") & "\"", \""" & Page.Encrypt("Notes") & "\"", \""Notes\"", \""Notes\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, len))
                 If len = 100
                   formattedValue = formattedValue & "..." & "</a>"
                 Else

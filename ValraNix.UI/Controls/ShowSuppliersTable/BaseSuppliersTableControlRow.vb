@@ -187,9 +187,9 @@ Namespace Controls.ShowSuppliersTable
                     If Len(formattedValue) >= widthSize Then
                         'Add the See More link
                         formattedValue = "<a onclick = 'gPersist=true;' " & _
-                        "onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""ValraNix.Business.SuppliersTable, ValraNix.Business\"",\""" & _
+                        "onmouseout='detailRolloverPopupClose();' onmouseover='SaveMousePosition(event); delayRolloverPopup(""PageMethods.GetRecordFieldValue(\""" & Page.Encrypt("ValraNix.Business.SuppliersTable, ValraNix.Business") & "\"",\""" & _
                         HttpUtility.UrlEncode(Me.DataSource.GetID.ToString()).Replace("\", "\\\\") & _
-                        "\"", \""HomePage\"", \""HomePage\"", \""Home Page\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, length))
+                        "\"", \""" & Page.Encrypt("HomePage") & "\"", \""HomePage\"", \""Home Page\"", false, 200, 300, true, PopupDisplayWindowCallBackWith20);"", 500);'>" & BaseClasses.Utils.NetUtils.EncodeStringForHtmlDisplay(formattedValue.Substring(0, length))
                         ' The ellipsis is added whenever the visible part was capped at 100.
                         If length = 100 Then
                             formattedValue &= "...</a>"

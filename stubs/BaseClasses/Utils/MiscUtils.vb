@@ -140,12 +140,13 @@ Namespace BaseClasses.Utils
             End Using
         End Function
 
-        ' Text of one field: table by assembly-qualified class name, record by its ID (KeyValue text or XML form), column by any name;
-        ' each of them plain or encrypted (CryptoUtils).
+        ' Text of one field: table by assembly-qualified class name, record by its ID (KeyValue text or XML form), column by any name.
+        ' The table and column names only as a page encrypted them (CryptoUtils), so that a caller reads no field that no page
+        ' shows; the record ID plain or encrypted.
         Public Function GetFieldData(tableName As String, recordId As String, columnName As String) As String
-            tableName = CryptoUtils.DecryptIfEncrypted(tableName)
+            tableName = CryptoUtils.Decrypt(tableName)
             recordId = CryptoUtils.DecryptIfEncrypted(recordId)
-            columnName = CryptoUtils.DecryptIfEncrypted(columnName)
+            columnName = CryptoUtils.Decrypt(columnName)
             Dim table As PrimaryKeyTable = CType(BaseTable.CreateInstance(tableName), PrimaryKeyTable)
             Dim rec As PrimaryKeyRecord = CType(table.GetRecordData(recordId, False), PrimaryKeyRecord)
             Return rec.Format(table.TableDefinition.ColumnList.GetByAnyName(columnName))
